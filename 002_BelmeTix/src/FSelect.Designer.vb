@@ -1,0 +1,77 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class FSelect
+    Inherits Dallaza.FormSimpleDialog
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.lblTitle = New System.Windows.Forms.Label()
+        Me.cboSelections = New System.Windows.Forms.ComboBox()
+        Me.SuspendLayout()
+        '
+        'grpSeparator
+        '
+        Me.grpSeparator.Location = New System.Drawing.Point(8, 101)
+        Me.grpSeparator.Size = New System.Drawing.Size(330, 8)
+        '
+        'cmdOk
+        '
+        Me.cmdOk.Location = New System.Drawing.Point(178, 117)
+        '
+        'cmdCancel
+        '
+        Me.cmdCancel.Location = New System.Drawing.Point(258, 117)
+        '
+        'lblTitle
+        '
+        Me.lblTitle.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblTitle.Location = New System.Drawing.Point(8, 9)
+        Me.lblTitle.Name = "lblTitle"
+        Me.lblTitle.Size = New System.Drawing.Size(325, 48)
+        Me.lblTitle.TabIndex = 3
+        Me.lblTitle.Text = "Selection"
+        Me.lblTitle.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'cboSelections
+        '
+        Me.cboSelections.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboSelections.FormattingEnabled = True
+        Me.cboSelections.Location = New System.Drawing.Point(50, 71)
+        Me.cboSelections.Name = "cboSelections"
+        Me.cboSelections.Size = New System.Drawing.Size(244, 21)
+        Me.cboSelections.TabIndex = 4
+        '
+        'FSelect
+        '
+        Me.ClientSize = New System.Drawing.Size(342, 146)
+        Me.Controls.Add(Me.lblTitle)
+        Me.Controls.Add(Me.cboSelections)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.Name = "FSelect"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Controls.SetChildIndex(Me.cboSelections, 0)
+        Me.Controls.SetChildIndex(Me.lblTitle, 0)
+        Me.Controls.SetChildIndex(Me.grpSeparator, 0)
+        Me.Controls.SetChildIndex(Me.cmdOk, 0)
+        Me.Controls.SetChildIndex(Me.cmdCancel, 0)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents lblTitle As System.Windows.Forms.Label
+    Friend WithEvents cboSelections As System.Windows.Forms.ComboBox
+
+End Class

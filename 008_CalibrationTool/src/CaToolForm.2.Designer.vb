@@ -1,0 +1,67 @@
+Partial Public Class CaToolForm
+
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lbl_MultiRange As System.Windows.Forms.Label
+    Friend WithEvents txb_SampleCalPt0 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_SampleCalPt8 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_SampleCalPt5 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_SampleCalPt7 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_SampleCalPt4 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_SampleCalPt6 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_SampleCalPt3 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_SampleCalPt2 As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_ArrowCalPt As System.Windows.Forms.Label
+    Friend WithEvents but_CalAbort As System.Windows.Forms.Button
+    Friend WithEvents ckb_LiveUpdate As System.Windows.Forms.CheckBox
+    Friend WithEvents tbp_Settings As System.Windows.Forms.TabPage
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents tbp_Equalization As System.Windows.Forms.TabPage
+    Friend WithEvents lbl_EquCh8 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh16 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh15 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh14 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh13 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh12 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh11 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh10 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh9 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh7 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh6 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh5 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh4 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh3 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh2 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCh1 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquChannel As System.Windows.Forms.Label
+    Friend WithEvents but_EquStart As System.Windows.Forms.Button
+    Friend WithEvents lbl_Coeff8 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff16 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff15 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff14 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff13 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff12 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff11 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff10 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff9 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff7 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff6 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff5 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff4 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff3 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff2 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquCoefficient As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu9 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu7 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu6 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu5 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu4 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu3 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu2 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu1 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu8 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu10 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu16 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu15 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckEqu14 As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,53 @@
+Partial Class CaToolForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lbl_Overload As System.Windows.Forms.Label
+    Friend WithEvents lbl_Zero As System.Windows.Forms.Label
+    Friend WithEvents lbl_Coeff1 As System.Windows.Forms.Label
+    Friend WithEvents lbl_DecimalDigits As System.Windows.Forms.Label
+    Friend WithEvents lbl_WeightUnit As System.Windows.Forms.Label
+    Friend WithEvents cbx_WeightUnit As System.Windows.Forms.ComboBox
+    Friend WithEvents cbx_DecimalDigits As System.Windows.Forms.ComboBox
+    Friend WithEvents lbl_CalZoneG As System.Windows.Forms.Label
+    Friend WithEvents cbx_DisplayUnit As System.Windows.Forms.ComboBox
+    Friend WithEvents lbl_DisplayUnits As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_8 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_16 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_1 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_15 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_2 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_14 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_3 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_13 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_4 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_12 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_5 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_11 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_6 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_10 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_7 As System.Windows.Forms.Label
+    Friend WithEvents lbl_EquAdcPoints_9 As System.Windows.Forms.Label
+    Friend WithEvents but_EquBackToZero As System.Windows.Forms.Button
+    Friend WithEvents lbl_CalSampleLoad_0 As System.Windows.Forms.Label
+    Friend WithEvents tmr_MsgRestore As System.Windows.Forms.Timer
+    Friend WithEvents lbl_Filter As System.Windows.Forms.Label
+    Friend WithEvents cbx_Filter As System.Windows.Forms.ComboBox
+    Friend WithEvents but_Scan As System.Windows.Forms.Button
+    Friend WithEvents cbx_FilterEqu As System.Windows.Forms.ComboBox
+    Friend WithEvents cbx_FilterCal As System.Windows.Forms.ComboBox
+    Friend WithEvents lbl_FilterEqu As System.Windows.Forms.Label
+    Friend WithEvents lbl_FilterCal As System.Windows.Forms.Label
+    Friend WithEvents but_CalNewZero As System.Windows.Forms.Button
+    Friend WithEvents BackgroundWorker1 As System.ComponentModel.BackgroundWorker
+    Friend WithEvents ckb_OldPacketID As System.Windows.Forms.CheckBox
+    Friend WithEvents but_Default As System.Windows.Forms.Button
+    Friend WithEvents txb_CalPtMvVal_8 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_CalPtMvVal_7 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_CalPtMvVal_6 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_CalPtMvVal_5 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_CalPtMvVal_4 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_CalPtMvVal_3 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_CalPtMvVal_2 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_CalPtMvVal_1 As System.Windows.Forms.TextBox
+End Class

@@ -1,0 +1,62 @@
+Partial Class CaToolForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents tmr_Tick As System.Windows.Forms.Timer
+    Friend WithEvents pcb_Led As System.Windows.Forms.PictureBox
+    Friend WithEvents pcb_CompanyLogo As System.Windows.Forms.PictureBox
+    Friend WithEvents pan_CompanyLogo As System.Windows.Forms.Panel
+    Friend WithEvents pbx_Legal As System.Windows.Forms.PictureBox
+    Friend WithEvents but_Exit As System.Windows.Forms.Button
+    Friend WithEvents but_ExportXml As System.Windows.Forms.Button
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents but_Tongue As System.Windows.Forms.Button
+    Friend WithEvents txb_Message As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_ComPort As System.Windows.Forms.Label
+    Friend WithEvents but_ImportXml As System.Windows.Forms.Button
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents HelpProvider1 As System.Windows.Forms.HelpProvider
+    Friend WithEvents tbc_Pages As System.Windows.Forms.TabControl
+    Friend WithEvents tbp_Calibration As System.Windows.Forms.TabPage
+    Friend WithEvents txb_SampleCalPt1 As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_CalSampleLoad As System.Windows.Forms.Label
+    Friend WithEvents but_CalStart As System.Windows.Forms.Button
+    Friend WithEvents gbx_ActivePlatform As System.Windows.Forms.GroupBox
+    Friend WithEvents txb_Display As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_CheckCalPt0 As System.Windows.Forms.Label
+    Friend WithEvents gbx_Calibration As System.Windows.Forms.GroupBox
+    Friend WithEvents but_CalBack As System.Windows.Forms.Button
+    Friend WithEvents lbl_CheckCalPt8 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckCalPt7 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckCalPt6 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckCalPt5 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckCalPt4 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckCalPt3 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckCalPt2 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CheckCalPt1 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalPointCount As System.Windows.Forms.Label
+    Friend WithEvents gbx_Ranges As System.Windows.Forms.GroupBox
+    Friend WithEvents cbx_Div3 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbx_Div2 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbx_Div1 As System.Windows.Forms.ComboBox
+    Friend WithEvents lbl_Range3 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Range2 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Range1 As System.Windows.Forms.Label
+    Friend WithEvents lbl_Div As System.Windows.Forms.Label
+    Friend WithEvents lbl_Range As System.Windows.Forms.Label
+    Friend WithEvents txb_Range3 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_Range2 As System.Windows.Forms.TextBox
+    Friend WithEvents txb_Range1 As System.Windows.Forms.TextBox
+    Friend WithEvents cbx_MultiRange As System.Windows.Forms.ComboBox
+    Friend WithEvents lbl_CalSampleLoad_8 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalSampleLoad_7 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalSampleLoad_6 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalSampleLoad_5 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalSampleLoad_4 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalSampleLoad_3 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalSampleLoad_2 As System.Windows.Forms.Label
+    Friend WithEvents lbl_CalSampleLoad_1 As System.Windows.Forms.Label
+    Friend WithEvents but_CalCapture As System.Windows.Forms.Button
+    Friend WithEvents lbl_InstrumentAddress As System.Windows.Forms.Label
+    Friend WithEvents cbx_InstrumentAddress As System.Windows.Forms.ComboBox
+
+End Class
