@@ -5,13 +5,13 @@ Imports System.Globalization
 
 Public Class APIs
 
-    <DllImport("kernel32.dll", CharSet:=CharSet.Auto)> _
+    <DllImport("kernel32.dll", CharSet:=CharSet.Unicode)> _
  Public Shared Function GetPrivateProfileString(ByVal lpApplicationName As String, _
      ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, _
      ByVal nSize As Int32, ByVal lpFileName As String) As Int32
     End Function
 
-    <DllImport("kernel32.dll", CharSet:=CharSet.Auto)> _
+    <DllImport("kernel32.dll", CharSet:=CharSet.Unicode)> _
      Public Shared Function GetPrivateProfileSection(ByVal lpAppName As String, _
      ByVal lpReturnedString As String, ByVal nSize As Int32, ByVal lpFileName As String) As Int32
     End Function
