@@ -199,6 +199,7 @@ Public Class FTP
 #Region " Directory listing "
     Function DirList(Optional ByVal cDirectory As String = "..") As String
         Dim strTmp As String, intDataPort As Integer, memDir As New System.IO.MemoryStream
+        Dim strFN As String = ""
 
         'Check connection
         If mConnected = False Then Return ""
@@ -219,7 +220,7 @@ Public Class FTP
             strTmp = Me.GetResponse()
 
             memDir = Me.GetInfo(intDataPort) 'DataTransfer
-            Dim strFN As String = System.Text.Encoding.ASCII.GetString(memDir.ToArray, 0, memDir.Length)
+            strFN = System.Text.Encoding.ASCII.GetString(memDir.ToArray, 0, memDir.Length)
 
             'ASK SERVER WHETHER INITIATING FILE TRANSFER!
             strTmp = Me.GetResponse()
@@ -230,7 +231,7 @@ Public Class FTP
         Catch ex As Exception
             RaiseEvent ErrorOccured(EC.DirListFailed, ex.ToString)
         End Try
-        Return ""
+        Return strFN
     End Function
 #End Region
 
