@@ -6,10 +6,12 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Dallaza.slnx -v q -nologo || { echo "0 passed, 1 failed"; exit 1; }
 [ "${1:-}" = "--no-test" ] && exit 0
-runner=$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+runner=$(ls -d "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48)
 passed=0; failed=0
 for dll in tests/*/bin/Debug/*Tests.dll; do
-  out=$(cd "$(dirname "$dll")" && timeout 1200 xvfb-run -a mono "$runner" "$(basename "$dll")" -noappdomain -parallel none 2>&1)
+  # The runner runs from the test folder, so that Application.StartupPath is that folder.
+  cp "$runner"/* "$(dirname "$dll")/"
+  out=$(cd "$(dirname "$dll")" && timeout 1200 xvfb-run -a mono xunit.console.exe "$(basename "$dll")" -noappdomain -parallel none 2>&1)
   rc=$?
   echo "$out"
   line=$(echo "$out" | grep -E "Total: [0-9]+" | tail -1)
