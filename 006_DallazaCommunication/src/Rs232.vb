@@ -29,6 +29,7 @@ Public Class Rs232
         Com_Serial_port = 1
         Com_Socket = 2
         Com_Pipe = 3
+        GSM = 4
     End Enum
 
     ''**
@@ -732,6 +733,9 @@ Public Class Rs232
     ''
     Private miTimeout As Integer
 
+    Private miBufferSize As Integer
+    Private miDataBit As Integer
+
     ''' <summary>
     ''' XmlSerializer also assigns this during loading; mhRS is -1 then, so pSetTimeout changes
     ''' nothing.
@@ -961,11 +965,11 @@ Public Class Rs232
                     mSocket.BeginConnect(CType(ipRemoteEndPoint, EndPoint), AddressOf SubAsyncCallback, mSocket)
                     ' Timer counts seconds, so the attempt is abandoned after about 3 s,
                     ' checked every 10 ms.
-                    Dim t As Double = Timer
+                    Dim t As Double = DateAndTime.Timer
 
                     Do Until mConnectionTerminated
                         Threading.Thread.Sleep(10)
-                        If Timer - t > 3 Then
+                        If DateAndTime.Timer - t > 3 Then
                             bResult = False
                             mSocket.Shutdown(SocketShutdown.Both)
                             mSocket.Close()
@@ -1992,6 +1996,16 @@ Public Class Rs232
         ' Only this overload feeds the log window; the byte overload writes to the file alone.
         If mShowLog Then
             mFLog.AddLog(value)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Debug trace of the serial calls: with Log on, each step is appended to Datalog.trace
+    ''' beside LOG_FILE, one timestamped line each.
+    ''' </summary>
+    Sub FileLog(ByVal value As String)
+        If mLog Then
+            IO.File.AppendAllText(IO.Path.ChangeExtension(LOG_FILE, ".trace"), Now.ToString("yyyy-MM-dd HH:mm:ss.fff") & " " & value & vbCrLf)
         End If
     End Sub
 
