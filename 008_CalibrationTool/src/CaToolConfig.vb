@@ -36,6 +36,7 @@ Public Class CaToolConfig
     Public Structure EquAutoLoadDetect
         Public MinLoadAdcPoints As Integer
         Public MinRatioChannels As Single
+        Public RandomNoiseMaxAdcPoints As Integer
     End Structure
 
 

@@ -126,11 +126,24 @@ Partial Public Class CaToolForm
     ''' </summary>
     Public Sub New()
         InitializeComponent()
+        ReDim m_lblRanges(CAL_MAX_RANGES - 1), m_txbRanges(CAL_MAX_RANGES - 1), m_cbxDiv(CAL_MAX_RANGES - 1)
+        ReDim m_lblFilters(2), m_cbxFilters(2)
+        ReDim m_lblCalPt(CAL_MAX_POINTS), m_lblCalPtR(CAL_MAX_POINTS), m_lblCheckCalPt(CAL_MAX_POINTS)
+        ReDim m_txbCalPtSampleLoad(CAL_MAX_POINTS), m_txbCalPtConvVal(CAL_MAX_POINTS), m_txbCalPtMvVal(CAL_MAX_POINTS)
+        ReDim m_EquLblChannel(W06RJE.CHANNEL_COUNT_UBOUND), m_EquLblCheck(W06RJE.CHANNEL_COUNT_UBOUND)
+        ReDim m_EquLblAdcPoints(W06RJE.CHANNEL_COUNT_UBOUND), m_EquLblCoeff(W06RJE.CHANNEL_COUNT_UBOUND)
+        ' Slot 0 is the filtered total and slots 1 to 16 are the channels.
+        ReDim m_Channels(W06RJE.CHANNEL_COUNT_MAX)
+        ReDim m_DisplayUnits(W06RJE.CHANNEL_COUNT_UBOUND)
+        m_Dictionary = New Dictionary(Of String, String)
+        m_Languages = New List(Of Language)
         m_IsTerminating = False
         Dim FontFiles(0) As String
         FontFiles(0) = "LEDBDREV.TTF"
         m_Fonts = GetFont(FontFiles)
-        txb_Display.Font = New System.Drawing.Font(m_Fonts.Families(0), txb_Display.Font.Size)
+        ' The font is taken by the name that AddFontMemResourceEx registered: GDI+ under Mono cannot
+        ' measure a family of a PrivateFontCollection.
+        txb_Display.Font = New System.Drawing.Font(m_Fonts.Families(0).Name, txb_Display.Font.Size)
         theForm = Me
         m_LocalizedCombos = New List(Of LocalizedCombo)
         m_ComboValueList = New List(Of Integer)
@@ -399,6 +412,8 @@ Partial Public Class CaToolForm
             Close()
         End If
         m_ClientSize = New System.Drawing.Size(SIZE_FORM_X, SIZE_FORM_Y)
+        ' CaToolForm_Resize held the form at the empty size until now.
+        ClientSize = m_ClientSize
         cbx_PlatformSelect.Enabled = False
         cbx_PlatformSelect.SelectedIndex = 0
         cbx_PlatformSelect.Enabled = True

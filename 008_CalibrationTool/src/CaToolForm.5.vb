@@ -588,7 +588,7 @@ Partial Public Class CaToolForm
         ' change DisplayUnit to a supported value.
         ' mV is not supported in Cal yet when the instrument is 'non calibrated'
         If cbx_DisplayUnit.SelectedIndex = 2 Then
-            If m_SetupDataEdited.PlatformType(Me.PlatformSelectedIdx) = PlatformType.Isolated Then
+            If m_SetupDataEdited.PlatformType(Me.PlatformSelectedIdx) = SetupData.TypeOfPlatform.Isolated Then
                 cbx_DisplayUnit.SelectedIndex = 1
             Else
                 cbx_DisplayUnit.SelectedIndex = 0

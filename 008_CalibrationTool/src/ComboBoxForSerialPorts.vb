@@ -72,9 +72,12 @@ Public Class ComboBoxForSerialPorts
                 Dim portWithoutLastDigit As String
                 If port.StartsWith("COM") Then
                     ' A name ending in a non-digit loses that last character, e.g. "COM5x" becomes
-                    ' "COM5"; names not starting with "COM" are skipped.
+                    ' "COM5".
                     If Not Char.IsDigit(port, port.Length - 1) Then portWithoutLastDigit = port.Remove(port.Length - 1, 1) Else portWithoutLastDigit = port
                     If Not result.Contains(portWithoutLastDigit) Then result.Add(portWithoutLastDigit)
+                ElseIf port.StartsWith("/dev/") AndAlso Not result.Contains(port) Then
+                    ' This machine's serial ports, as Mono lists them on Linux.
+                    result.Add(port)
                 End If
             Next port
         Catch ex As Exception
@@ -95,9 +98,9 @@ Public Class ComboBoxForSerialPorts
             Else
                 For I As Integer = 0 To ComNames.Count - 1
                     Dim ItemStr As String = Items(I).ToString
-                    ' All items come from GetSerialPortNames, so every one starts with "COM" and
-                    ' is compared.
-                    If ItemStr.StartsWith("COM") Then
+                    ' All items come from GetSerialPortNames, so every one starts with "COM" or
+                    ' "/dev/" and is compared.
+                    If ItemStr.StartsWith("COM") Or ItemStr.StartsWith("/dev/") Then
                         If ItemStr <> ComNames(I) Then
                             NeedsFill = True
                             Exit For

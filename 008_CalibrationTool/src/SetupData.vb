@@ -9,6 +9,7 @@ Public Class SetupData
   Public Enum TypeOfPlatform
     Analog = 0
     Digital = 1
+    Isolated = 2
   End Enum
 
   Private M_Internal As SetupDataInternal

@@ -37,6 +37,8 @@ Public Class SmartSerialPort
 
         Try
             M_SerialPort.Open()
+            ' Mono on Linux never raises DataReceived, so the port is polled there instead.
+            M_RxPoll.Enabled = Type.GetType("Mono.Runtime") IsNot Nothing
             Return True
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation)
@@ -128,6 +130,24 @@ Public Class SmartSerialPort
         Catch ex As Exception
             If Not CheckPortUnpluggedIsHandled(ex) Then ErrorManager.ReportException(ex, "in M_SerialPort.DataReceived handler")
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A Windows Forms timer, so the bytes reach OnRx on the UI thread, also while a caller waits
+    ''' in a DoEvents loop.
+    ''' </summary>
+    Protected WithEvents M_RxPoll As New System.Windows.Forms.Timer With {.Interval = 10}
+    Private M_IsPolling As Boolean
+
+    Private Sub M_RxPoll_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles M_RxPoll.Tick
+        If M_IsPolling Then Return
+        If M_SerialPort Is Nothing OrElse Not M_SerialPort.IsOpen Then
+            M_RxPoll.Enabled = False
+            Return
+        End If
+        M_IsPolling = True
+        m_SerialPort_DataReceived(M_SerialPort, Nothing)
+        M_IsPolling = False
     End Sub
 
     Private Sub M_SerialPort_ErrorReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles M_SerialPort.ErrorReceived
