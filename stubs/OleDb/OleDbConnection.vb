@@ -11,7 +11,6 @@ Namespace System.Data.OleDb
     ''' missing, instead of creating an empty database.
     ''' </summary>
     Public Class OleDbConnection
-        Implements IDisposable
 
         Private mConnectionString As String = ""
         Friend Sqlite As SqliteConnection
@@ -33,7 +32,7 @@ Namespace System.Data.OleDb
         End Property
 
         ''' <summary>The Data Source of the connection string, as written there.</summary>
-        Public ReadOnly Property DataSource() As String
+        Private ReadOnly Property DataSource() As String
             Get
                 Dim m As Match = Regex.Match(mConnectionString, "(?:^|;)\s*Data Source\s*=\s*(""[^""]*""|'[^']*'|[^;]*)", RegexOptions.IgnoreCase)
                 If Not m.Success Then Return ""
@@ -64,10 +63,6 @@ Namespace System.Data.OleDb
                 Sqlite.Close()
                 Sqlite = Nothing
             End If
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
         End Sub
     End Class
 
