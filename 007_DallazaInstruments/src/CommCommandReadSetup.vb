@@ -25,9 +25,10 @@ Public Class CommCommandReadSetup : Inherits CommCommand
 
     ''' <summary>
     ''' Reads the flash setup area, then each RAM interval, passing every accepted frame to
-    ''' OnProgress. It blocks until finished and leaves the result in mResponse.
+    ''' OnProgress. It blocks until finished, leaves the result in mResponse and sets Done on every
+    ''' path.
     ''' </summary>
-    Public Sub Start()
+    Public Overrides Sub Start()
 
         Dim ByFrameInterval As Integer, CurrentBytes As Integer
         Dim TotalBytes As Integer, iframe As Integer
@@ -369,6 +370,7 @@ Public Class CommCommandReadSetup : Inherits CommCommand
         ElseIf dont_TryBaud = False AndAlso iBauds <> 115200 Then
             mCommPort.SetBaudRate(iBauds)
         End If
+        m_Done = True
 
     End Sub
 

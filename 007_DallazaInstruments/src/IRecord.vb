@@ -4,4 +4,5 @@
 Public Interface IRecord
     Property Value() As String
     Property Index() As Integer
+    Function Save() As Boolean
 End Interface

@@ -1,0 +1,256 @@
+' Stand-in for a weighing instrument on a serial line, which is not to be had here. The programs
+' reach it through Rs232's socket medium (Port.xml: Com_Socket, 127.0.0.1 and the port given on
+' the command line). It keeps its own state and answers from it the ASCII command lines of
+' 007_DallazaInstruments (one line each, ending in CRLF):
+'   VER, RELF, SN, READ, TARE, ZERO, PID, BAUD4, EEPRES, EERECS, EEFORMAT, EERREC,nnn
+' and ERRnn for what it refuses: ERR01 an unknown command, ERR03 a refused one (unstable weight,
+' zero out of range, weighing of nothing), ERR31 a record that is not there, ERR39 an empty list.
+' Its weight is set while it runs from its console ("w 12.5", "u" unstable, "s" stable, "total"
+' closes the list, "q" quits) or from a file it watches (text "12.5" or "12.5 u").
+Imports System.Globalization
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+
+Public Class Instrument
+    Public Const Firmware As String = "DFWSTAND 01.02.03"
+    ' Hardware 01, legal 00, release 01.02.03, name, language, key and pic levels, COM data.
+    Public Const Release As String = "0100010203STANDIN EN001100110011"
+    Public Const SerialNumber As String = "123456"
+    Public Const Capacity As Decimal = 150D
+    Public Const Decimals As Integer = 2
+    Public Const Unit As String = "kg"
+
+    Private ReadOnly mLock As New Object
+    Private mLoad As Decimal        ' what lies on the platform
+    Private mZero As Decimal        ' the load taken as zero
+    Private mTare As Decimal
+    Private mStable As Boolean = True
+    Private mPid As Integer
+    Private ReadOnly mList As New List(Of String)
+    Private mBaud As Integer = 9600
+    Private mListener As TcpListener
+
+    Public ReadOnly Property Baud() As Integer
+        Get
+            Return mBaud
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Listens on 127.0.0.1:port (0 takes a free one) and serves each client on its own thread.
+    ''' Returns the port.
+    ''' </summary>
+    Public Function Listen(ByVal port As Integer) As Integer
+        mListener = New TcpListener(IPAddress.Loopback, port)
+        mListener.Start()
+        Dim t As New Threading.Thread(AddressOf AcceptLoop) With {.IsBackground = True}
+        t.Start()
+        Return CType(mListener.LocalEndpoint, IPEndPoint).Port
+    End Function
+
+    Public Sub [Stop]()
+        mListener.Stop()
+    End Sub
+
+    Private Sub AcceptLoop()
+        Try
+            Do
+                Dim client As TcpClient = mListener.AcceptTcpClient()
+                Dim t As New Threading.Thread(Sub() Serve(client)) With {.IsBackground = True}
+                t.Start()
+            Loop
+        Catch ex As SocketException
+        Catch ex As ObjectDisposedException
+        End Try
+    End Sub
+
+    Private Sub Serve(ByVal client As TcpClient)
+        Try
+            Using client
+                Dim stream As NetworkStream = client.GetStream()
+                Dim line As New StringBuilder
+                Dim b As Integer = stream.ReadByte()
+                Do While b >= 0
+                    If b = 10 Then
+                        Dim reply As String = Answer(line.ToString().TrimEnd(ChrW(13)))
+                        Dim bytes As Byte() = Encoding.GetEncoding(28591).GetBytes(reply)
+                        stream.Write(bytes, 0, bytes.Length)
+                        line.Clear()
+                    Else
+                        line.Append(ChrW(b))
+                    End If
+                    b = stream.ReadByte()
+                Loop
+            End Using
+        Catch ex As IOException
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The protocol handler: the reply, CRLF included, to one command line.
+    ''' </summary>
+    Public Function Answer(ByVal line As String) As String
+        SyncLock mLock
+            Dim parts As String() = line.Split(","c)
+            Select Case parts(0)
+                Case "VER" : Return "VER," & Firmware & vbCrLf
+                Case "RELF" : Return "RELF," & Release & vbCrLf
+                Case "SN" : Return "SN: " & SerialNumber & vbCrLf
+                Case "READ" : Return "READ" & StabilityCode() & ",1," & Field(Gross - mTare) & Unit & vbCrLf
+                Case "TARE"
+                    If Not mStable OrElse Gross < 0 Then Return "ERR03" & vbCrLf
+                    mTare = Gross
+                    Return "OK" & vbCrLf
+                Case "ZERO"
+                    If Not mStable OrElse Math.Abs(mLoad) > Capacity * 0.02D Then Return "ERR03" & vbCrLf
+                    mZero = mLoad
+                    mTare = 0
+                    Return "OK" & vbCrLf
+                Case "PID" : Return Weighing()
+                Case "BAUD4"
+                    mBaud = 115200
+                    Return "OK" & vbCrLf
+                Case "EEPRES" : Return "OK" & vbCrLf
+                Case "EERECS"
+                    If mList.Count = 0 Then Return "ERR39" & vbCrLf
+                    Return "EERECS," & mList.Count.ToString("000") & vbCrLf
+                Case "EEFORMAT"
+                    mList.Clear()
+                    Return "OK" & vbCrLf
+                Case "EERREC"
+                    Dim n As Integer
+                    If parts.Length < 2 OrElse Not Integer.TryParse(parts(1), n) OrElse n < 1 OrElse n > mList.Count Then Return "ERR31" & vbCrLf
+                    Return mList(n - 1)
+            End Select
+            Return "ERR01" & vbCrLf
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' A console or file command: "w 12.5" sets the load, "u"/"s" the stability, "total" adds a
+    ''' closing record with the sum of the list's nets. Returns what to show.
+    ''' </summary>
+    Public Function Command(ByVal line As String) As String
+        Dim words As String() = line.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        If words.Length = 0 Then Return ""
+        SyncLock mLock
+            Select Case words(0).ToLowerInvariant()
+                Case "w", "weight"
+                    Dim value As Decimal
+                    If words.Length < 2 OrElse Not Decimal.TryParse(words(1), NumberStyles.Number, CultureInfo.InvariantCulture, value) Then Return "weight?"
+                    mLoad = value
+                    If words.Length > 2 Then mStable = Not words(2).StartsWith("u", StringComparison.OrdinalIgnoreCase)
+                Case "u" : mStable = False
+                Case "s" : mStable = True
+                Case "total"
+                    Dim total As Decimal = mTotal
+                    mTotal = 0
+                    mList.Add(ListRecord(mList.Count + 1, True, 0, 0, total))
+                Case Else
+                    Return "commands: w <weight> [u], u, s, total, q"
+            End Select
+            Return "gross " & Field(Gross).Trim & " " & Unit & ", tare " & Field(mTare).Trim & ", net " & Field(Gross - mTare).Trim & IIf(mStable, " (stable)", " (unstable)")
+        End SyncLock
+    End Function
+
+    Private mTotal As Decimal
+
+    Private ReadOnly Property Gross() As Decimal
+        Get
+            Return mLoad - mZero
+        End Get
+    End Property
+
+    Private Function StabilityCode() As String
+        Return IIf(mStable, "ST", "US")
+    End Function
+
+    Private Shared Function Field(ByVal value As Decimal) As String
+        Return value.ToString("F" & Decimals, CultureInfo.InvariantCulture).PadLeft(10)
+    End Function
+
+    ''' <summary>
+    ''' A weighing: the alibi record (PID number rising by one) and a record in the weigh list.
+    ''' </summary>
+    Private Function Weighing() As String
+        If Not mStable OrElse Gross <= 0 Then Return "ERR03" & vbCrLf
+        mPid += 1
+        Dim net As Decimal = Gross - mTare
+        mTotal += net
+        mList.Add(ListRecord(mList.Count + 1, False, Gross, mTare, net))
+        Return "PID" & StabilityCode() & ",1," & Field(Gross) & Unit & ",  " & Field(mTare) & Unit & ",00000-" & mPid.ToString("000000") & vbCrLf
+    End Function
+
+    ''' <summary>
+    ''' A weigh list record as EERREC,nnn returns it: the echo, two heading lines, the scale ("1*" on
+    ''' a closing record), date and time, gross/tare/net (net alone without tare), and CRC=XX, the
+    ''' sum of all characters before it, mod 256.
+    ''' </summary>
+    Private Shared Function ListRecord(ByVal n As Integer, ByVal closing As Boolean, ByVal gross As Decimal, ByVal tare As Decimal, ByVal net As Decimal) As String
+        Dim sb As New StringBuilder
+        sb.Append("EERREC," & n.ToString("000") & vbCrLf)
+        sb.Append("WEIGH LIST" & vbCrLf)
+        sb.Append("RECORD " & n.ToString("000") & vbCrLf)
+        sb.Append("SCALE 1" & IIf(closing, "*", "") & vbCrLf)
+        sb.Append(DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & vbCrLf)
+        If tare <> 0 Then
+            sb.Append("GROSS " & Field(gross).Trim & " " & Unit & vbCrLf)
+            sb.Append("TARE " & Field(tare).Trim & " " & Unit & vbCrLf)
+        End If
+        sb.Append("NET " & Field(net).Trim & " " & Unit & vbCrLf)
+        Dim sum As Integer = 0
+        For Each c As Char In sb.ToString()
+            sum = (sum + AscW(c)) Mod 256
+        Next
+        sb.Append("CRC=" & sum.ToString("X2") & vbCrLf)
+        Return sb.ToString()
+    End Function
+End Class
+
+Public Module Program
+    ''' <summary>
+    ''' Instrument.exe [port [weight file]]: port 4001 and weight.txt in the current folder unless
+    ''' given.
+    ''' </summary>
+    Public Function Main(ByVal args As String()) As Integer
+        Dim port As Integer = 4001
+        If args.Length > 0 Then port = Integer.Parse(args(0))
+        Dim weightFile As String = If(args.Length > 1, args(1), "weight.txt")
+        Dim inst As New Instrument
+        port = inst.Listen(port)
+        Console.WriteLine("Instrument stand-in on 127.0.0.1:" & port & ", weight file " & Path.GetFullPath(weightFile))
+        Dim watcher As New Threading.Thread(Sub() Watch(inst, weightFile)) With {.IsBackground = True}
+        watcher.Start()
+        Do
+            Dim line As String = Console.ReadLine()
+            If line Is Nothing Then
+                Threading.Thread.Sleep(Threading.Timeout.Infinite)
+            ElseIf line.Trim().ToLowerInvariant() = "q" Then
+                Exit Do
+            Else
+                Console.WriteLine(inst.Command(line))
+            End If
+        Loop
+        inst.Stop()
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' Applies the file's text ("12.5" or "12.5 u") as "w" each time the file changes.
+    ''' </summary>
+    Private Sub Watch(ByVal inst As Instrument, ByVal file As String)
+        Dim last As DateTime = DateTime.MinValue
+        Do
+            Try
+                If IO.File.Exists(file) AndAlso IO.File.GetLastWriteTimeUtc(file) <> last Then
+                    last = IO.File.GetLastWriteTimeUtc(file)
+                    Console.WriteLine(inst.Command("w " & IO.File.ReadAllText(file)))
+                End If
+            Catch ex As IOException
+            End Try
+            Threading.Thread.Sleep(200)
+        Loop
+    End Sub
+End Module
