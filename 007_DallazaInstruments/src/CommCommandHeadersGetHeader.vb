@@ -2,7 +2,8 @@ Imports Dallaza.Communication
 
 ''' <summary>
 ''' Reads heading line Number (1-4): "HEADER,n" answered "HEADER,n,ff,text" with the font and 24
-''' characters of text.
+''' characters of text, which may hold control characters. Text keeps the CR that ends them, the
+''' one character that 002's Header.ReverseFilter leaves out.
 ''' </summary>
 Public Class CommCommandHeadersGetHeader
     Inherits CommCommand
@@ -37,7 +38,7 @@ Public Class CommCommandHeadersGetHeader
 
     Public Overrides Sub Start()
         mValue = "HEADER," & mNumber.ToString & ControlChars.CrLf
-        ResponsePattern = "HEADER," & mNumber.ToString & ",(?<font>\d{2}),(?<text>[^\r\n]{24})\r\n"
+        ResponsePattern = "HEADER," & mNumber.ToString & ",(?<font>\d{2}),(?<text>[\s\S]{24}\r)\n"
         MyBase.Start()
     End Sub
 

@@ -1,9 +1,11 @@
 Imports Dallaza.Communication
 
 ''' <summary>
-''' Writes a setup read by CommCommandReadSetup: opens the setup area, sends each S2 line of the
-''' setup and waits for its OK, reporting progress, then closes the area. The first line that is
-''' not accepted ends the writing with its error. The link stays at its baud rate.
+''' Writes a setup read by CommCommandReadSetup: opens the flash setup area, sends each S2 line of
+''' the setup and waits for its OK, reporting progress, then closes the area. Lines past the flash
+''' area go to the RAM area, their addresses less the flash size, as CommCommandReadSetup reads
+''' them. The first line that is not accepted ends the writing with its error. The link stays at
+''' its baud rate.
 ''' </summary>
 Public Class CommCommandWriteSetup
     Inherits CommCommand
@@ -25,8 +27,22 @@ Public Class CommCommandWriteSetup
         If area.LastException.Number <> 0 Then
             mException = area.LastException
         Else
+            Dim flashSize As Integer = area.ToReadAdd + 1, inRam As Boolean = False
             For Each line As String In lines
-                Dim frame As New CommCommandSend(mCommPort, line)
+                Dim address As Integer = -1
+                If line.Length >= 10 Then Integer.TryParse(line.Substring(4, 6), Globalization.NumberStyles.HexNumber, Nothing, address)
+                If Not inRam AndAlso address >= flashSize Then
+                    Dim closeFlash As New CommCommandCloseSetupArea(mCommPort)
+                    closeFlash.Start(2000)
+                    Dim ram As New CommCommandSetSetupRamArea(mCommPort)
+                    ram.Start(2000)
+                    If ram.LastException.Number <> 0 Then
+                        mException = ram.LastException
+                        Exit For
+                    End If
+                    inRam = True
+                End If
+                Dim frame As New CommCommandSend(mCommPort, If(inRam, CommCommandReadSetup.MotAddFrameAddress(line & vbCrLf, -flashSize).TrimEnd(), line))
                 frame.ResponsePattern = "OK\r\n"
                 frame.Start(MyBase.TimeOut)
                 If frame.LastException.Number <> 0 Then

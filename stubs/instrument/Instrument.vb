@@ -3,17 +3,19 @@
 ' the command line). It keeps its own state and answers from it the ASCII command lines of
 ' 007_DallazaInstruments (one line each, ending in CRLF):
 '   VER, RELF, SN, READ, TARE, ZERO, PID, BAUD4, EEPRES, EERECS, EEFORMAT, EERREC,nnn
-' and ERRnn for what it refuses: ERR01 an unknown command, ERR03 a refused one (unstable weight,
-' zero out of range, weighing of nothing), ERR31 a record that is not there, ERR39 an empty list.
+' and those of its memory (setup, archives, formats, headings: InstrumentMemory.vb), and ERRnn for
+' what it refuses: ERR01 an unknown command, ERR03 a refused one (unstable weight, zero out of
+' range, weighing of nothing), ERR31 a record that is not there, ERR39 an empty list.
 ' Its weight is set while it runs from its console ("w 12.5", "u" unstable, "s" stable, "total"
-' closes the list, "q" quits) or from a file it watches (text "12.5" or "12.5 u").
+' closes the list, "password setup|format <value>" sets a password, "q" quits) or from a file it
+' watches (text "12.5" or "12.5 u").
 Imports System.Globalization
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 
-Public Class Instrument
+Partial Public Class Instrument
     Public Const Firmware As String = "DFWSTAND 01.02.03"
     ' Hardware 01, legal 00, release 01.02.03, name, language, key and pic levels, COM data.
     Public Const Release As String = "0100010203STANDIN EN001100110011"
@@ -124,7 +126,7 @@ Public Class Instrument
                     If parts.Length < 2 OrElse Not Integer.TryParse(parts(1), n) OrElse n < 1 OrElse n > mList.Count Then Return "ERR31" & vbCrLf
                     Return mList(n - 1)
             End Select
-            Return "ERR01" & vbCrLf
+            Return MemoryAnswer(line, parts)
         End SyncLock
     End Function
 
@@ -148,8 +150,14 @@ Public Class Instrument
                     Dim total As Decimal = mTotal
                     mTotal = 0
                     mList.Add(ListRecord(mList.Count + 1, True, 0, 0, total))
+                Case "password"
+                    ' "password setup 1234", "password format 42"; "password setup -" and
+                    ' "password format 0" ask none.
+                    If words.Length < 3 Then Return "password setup|format <value>"
+                    If words(1) = "format" Then FormatPassword = CInt(Val(words(2))) Else SetupPassword = If(words(2) = "-", "", words(2))
+                    Return "setup password '" & SetupPassword & "', format password " & FormatPassword
                 Case Else
-                    Return "commands: w <weight> [u], u, s, total, q"
+                    Return "commands: w <weight> [u], u, s, total, password setup|format <value>, q"
             End Select
             Return "gross " & Field(Gross).Trim & " " & Unit & ", tare " & Field(mTare).Trim & ", net " & Field(Gross - mTare).Trim & IIf(mStable, " (stable)", " (unstable)")
         End SyncLock
@@ -211,14 +219,14 @@ End Class
 
 Public Module Program
     ''' <summary>
-    ''' Instrument.exe [port [weight file]]: port 4001 and weight.txt in the current folder unless
-    ''' given.
+    ''' Instrument.exe [port [weight file [driver file]]]: port 4001, weight.txt in the current
+    ''' folder and STANDIN010203EN.XML beside the program unless given.
     ''' </summary>
     Public Function Main(ByVal args As String()) As Integer
         Dim port As Integer = 4001
         If args.Length > 0 Then port = Integer.Parse(args(0))
         Dim weightFile As String = If(args.Length > 1, args(1), "weight.txt")
-        Dim inst As New Instrument
+        Dim inst As Instrument = If(args.Length > 2, New Instrument(args(2)), New Instrument)
         port = inst.Listen(port)
         Console.WriteLine("Instrument stand-in on 127.0.0.1:" & port & ", weight file " & Path.GetFullPath(weightFile))
         Dim watcher As New Threading.Thread(Sub() Watch(inst, weightFile)) With {.IsBackground = True}

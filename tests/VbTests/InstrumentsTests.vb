@@ -9,13 +9,13 @@ Imports Xunit
 ''' </summary>
 Public Class InstrumentsTests
 
-    Private Shared Function Connect(ByVal inst As Instrument) As SerialPort
+    Friend Shared Function Connect(ByVal inst As Instrument) As SerialPort
         Dim rs As New Rs232 With {.CommunicationMedia = Rs232.ComMedia.Com_Socket, .Port = 0,
             .IPAddress = "127.0.0.1", .TCPPort = inst.Listen(0)}
         Return New SerialPort(rs)
     End Function
 
-    Private Shared Function Run(Of T As CommCommand)(ByVal cmd As T) As T
+    Friend Shared Function Run(Of T As CommCommand)(ByVal cmd As T) As T
         cmd.Start()
         Do Until cmd.Done
             Threading.Thread.Sleep(10)
@@ -147,14 +147,15 @@ Public Class InstrumentsTests
     Public Sub UnknownCommandsAreRefusedAndReadSetupEndsDone()
         Dim inst As New Instrument
         Dim port As SerialPort = Connect(inst)
+        Assert.Equal(1, Run(New CommCommand(port, "", "XYZ" & vbCrLf, 1000, CommCommand.CommPriority.Low, "OK\r\n")).LastException.Number)
         Dim vers = Run(New CommCommandVers(port))
-        Assert.Equal(1, vers.LastException.Number)
+        Assert.Equal(3, vers.LastException.Number)
         Assert.Equal("", vers.Response)
         Dim setup As New CommCommandReadSetup(port, Nothing)
         setup.Dont_TryBaud = True
         setup.Start()
         Assert.True(setup.Done)
-        Assert.Equal(1, setup.LastException.Number)
+        Assert.Equal(3, setup.LastException.Number)
         Assert.Equal("", setup.Response)
         port.Close()
     End Sub
