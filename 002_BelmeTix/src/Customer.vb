@@ -80,7 +80,20 @@ Public Class Customer
 
 
 
-    Default Public ReadOnly Property Scales(Optional ByVal dmanager As DataManager = Nothing, Optional ByVal id As Integer = -1) As Scales
+    ''' <summary>
+    ''' The scales of this customer, or with an id of 0 or more of that customer, in dmanager.
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal dmanager As DataManager, Optional ByVal id As Integer = -1) As Scales
+        Get
+            Return Scales(dmanager, id)
+        End Get
+    End Property
+
+    Public Function GetScale(ByVal dmanager As DataManager, ByVal id As Integer) As Scales
+        Return Scales(dmanager, id)
+    End Function
+
+    Public ReadOnly Property Scales(Optional ByVal dmanager As DataManager = Nothing, Optional ByVal id As Integer = -1) As Scales
         Get
             Dim mID As Integer = m_ID
             ' The default id of -1 means this customer's own ID. A value of 0 or more loads the
