@@ -86,6 +86,12 @@ Public Class Base
     ''' This is not part of IBase, so it is reached only through a Base reference. Callers must
     ''' accept Nothing, which means there is no list row.
     ''' </summary>
+    Default Public ReadOnly Property Item(ByVal objroot As Object) As ListViewItem Implements IBase.Item
+        Get
+            Return ListItem(objroot)
+        End Get
+    End Property
+
     Public Overridable ReadOnly Property ListItem(Optional ByVal objroot As Object = Nothing) As ListViewItem
         Get
             Return Nothing
@@ -156,7 +162,7 @@ Public Class Base
         Return (Me.GetType.ToString)
     End Function
 
-    Public Overridable ReadOnly Property Items() As System.Collections.CollectionBase
+    Public Overridable ReadOnly Property Items() As System.Collections.CollectionBase Implements IBase.Items
         Get
             ' The live collection is returned, not a copy, so changes made through it change
             ' this item.
@@ -301,6 +307,12 @@ Public Class BaseCollection
         End Get
     End Property
 
+    Default Public ReadOnly Property Item(ByVal objroot As Object) As ListViewItem Implements IBase.Item
+        Get
+            Return ListItem(objroot)
+        End Get
+    End Property
+
     Public Overridable ReadOnly Property ListItem(Optional ByVal objroot As Object = Nothing) As ListViewItem
         Get
             Return Nothing
@@ -360,7 +372,7 @@ Public Class BaseCollection
         Return (Me.GetType.ToString)
     End Function
 
-    Public Overridable ReadOnly Property Items() As System.Collections.CollectionBase
+    Public Overridable ReadOnly Property Items() As System.Collections.CollectionBase Implements IBase.Items
         Get
             ' The collection itself is returned, so changes to Items change this object.
             Return Me

@@ -179,7 +179,7 @@ Public Class ByteAsciiEncoding
     ''' Lenght bytes, low byte first: extra high bytes are cut and missing ones padded with "00".
     ''' For example, &amp;H1234 with length 4 gives "34120000".
     ''' </summary>
-    Public Shared Function NumberToBytes(ByVal ByteAsciiNumber As Long, ByVal Lenght As Integer, ByVal addval As String) As String
+    Public Shared Function NumberToBytes(ByVal ByteAsciiNumber As Long, ByVal Lenght As Integer, Optional ByVal addval As String = "") As String
         Dim ret As String = ""
         If addval <> "" Then
             If ByteAsciiNumber < CInt(addval) Then

@@ -812,7 +812,7 @@ Public Class Customer
                     If r.Read Then
                         Dim sv As String = r.Item("ST_VERSION").ToString
                         r.Close()
-                        Dim cv As New Version(Application.ProductVersion)
+                        Dim cv As New System.Version(Application.ProductVersion)
                         ' The running version is formatted like ST_VERSION for the comparison,
                         ' e.g. 3.2.15 becomes "3.02.15" and 12.1.4 becomes "12.01.04". The two
                         ' values are compared as strings.
@@ -1150,7 +1150,7 @@ Public Class Customer
                     If r.Read Then
                         Dim sv As String = r.Item("ST_VERSION").ToString
                         r.Close()
-                        Dim cv As New Version(Application.ProductVersion)
+                        Dim cv As New System.Version(Application.ProductVersion)
                         Dim ccv As String = IIf(cv.Major < 10, Format(cv.Major, "0"), Format(cv.Major.ToString, "00")) & "." & Format(cv.Minor, "00") & "." & Format(cv.Build, "00")
                         If sv > ccv Then
                             If MessageBox.Show(String.Format(FMain.Dictionary.GetText("TXT_IMPORTDB_NEWER", DTXT_IMPORTDB_NEWER), Product.ProductName), Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then

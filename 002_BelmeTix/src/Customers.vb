@@ -229,7 +229,7 @@ Public Class Customers
                         'long comparison
                         Dim stversion As String = reader("ST_VERSION").ToString
                         reader.Close()
-                        Dim appVers As New Version(Application.ProductVersion)
+                        Dim appVers As New System.Version(Application.ProductVersion)
                         ' Builds the application version in the same layout as ST_VERSION so the
                         ' two can be compared as text. Major is one digit below 10, otherwise two,
                         ' and minor and build get two digits each. For example, 4.2.7 becomes

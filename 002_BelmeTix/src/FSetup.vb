@@ -571,7 +571,7 @@ Public Class FSetup
             ' Timer counts seconds since midnight. The absolute difference keeps this wait from
             ' hanging across midnight. Example: last exchange at 100.0, now 101.2, so the loop
             ' sleeps in 100 ms steps until 102.5.
-            While Math.Abs(Timer - m_LastTxRx) < WAIT_BETWEEN_RXTX
+            While Math.Abs(DateAndTime.Timer - m_LastTxRx) < WAIT_BETWEEN_RXTX
                 Threading.Thread.Sleep(100)
             End While
         End If
@@ -592,7 +592,7 @@ Public Class FSetup
             ReadParameter = True
             ' The time is taken only when the port was found, so a failed scan does not delay the
             ' next exchange.
-            m_LastTxRx = Timer
+            m_LastTxRx = DateAndTime.Timer
         End If
         Me.Cursor = Cursors.Default
         EnableKeys(True)
@@ -1256,7 +1256,7 @@ Public Class FSetup
         EnableKeys(False)
         Me.Cursor = Cursors.WaitCursor
         If m_LastTxRx >= 0 Then
-            While Math.Abs(Timer - m_LastTxRx) < WAIT_BETWEEN_RXTX
+            While Math.Abs(DateAndTime.Timer - m_LastTxRx) < WAIT_BETWEEN_RXTX
                 Threading.Thread.Sleep(100)
             End While
         End If
@@ -1314,7 +1314,7 @@ Public Class FSetup
             End If
             If ReadSuccess Then
                 mSendSuccess = WriteSetup()
-                m_LastTxRx = Timer
+                m_LastTxRx = DateAndTime.Timer
             End If
         End If
         EnableKeys(True)

@@ -28,7 +28,7 @@ Public Class FVersion : Inherits Dallaza.FormSimpleDialog
 #End Region
 
     Private Sub FVersion_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim VersionApp As Version
+        Dim VersionApp As System.Version
         Dim VersionMajor As New StringBuilder("0")
         Dim VersionMinor As New StringBuilder("00")
         Dim VersionBuild As New StringBuilder("00")
@@ -40,7 +40,7 @@ Public Class FVersion : Inherits Dallaza.FormSimpleDialog
         LoadLanguage()
 
         ' Get the version information.
-        VersionApp = New Version(Application.ProductVersion)
+        VersionApp = New System.Version(Application.ProductVersion)
         VersionMajor.Append(VersionApp.Major.ToString)
         VersionMinor.Append(VersionApp.Minor.ToString)
         VersionBuild.Append(VersionApp.Build.ToString)

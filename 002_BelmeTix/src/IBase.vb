@@ -28,6 +28,14 @@ Public Interface IBase
     ReadOnly Property CanDelete() As Boolean
     ReadOnly Property IsUpdatable() As Boolean
     ReadOnly Property CanSave() As Boolean
+    ''' <summary>
+    ''' The children of the item, shown under its node.
+    ''' </summary>
+    ReadOnly Property Items() As System.Collections.CollectionBase
+    ''' <summary>
+    ''' The list row of the item under objroot; Nothing when it has none.
+    ''' </summary>
+    Default ReadOnly Property Item(ByVal objroot As Object) As System.Windows.Forms.ListViewItem
     Event Refresh()
     Event AfterDelete()
     Event AfterAdd(ByVal Item As IBase)

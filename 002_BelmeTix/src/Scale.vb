@@ -2710,10 +2710,10 @@ Public Class Scale
                 Loop
                 If hbr_comm.LastException.Number <> 0 Then
                     'Se è la prima volta devo aspettare quanto la scala riavvie per fare lo switch a 115200 baud
-                    Dim s As Double = Timer
+                    Dim s As Double = DateAndTime.Timer
                     ' Timer counts seconds, so this spins for about three seconds without
                     ' yielding.
-                    Do Until Math.Abs(Timer - s) >= 3
+                    Do Until Math.Abs(DateAndTime.Timer - s) >= 3
                     Loop
                 Else
                     ' The port moves to 115200 only after the scale has acknowledged the command.

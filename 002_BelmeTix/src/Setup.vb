@@ -561,7 +561,7 @@ Public Class Setup
                             If lena = 0 Then lena = 2
                             Try
                                 tmps = str.Substring(startb, lena)
-                                tmpr = myE.Item(tmps, "")
+                                tmpr = myE.ValueString(tmps, "")
                                 totval = myE.Union
                                 ' The text is replaced only when it differs and has the same
                                 ' length, so the flat string never changes length and the
@@ -1745,7 +1745,7 @@ handle_frame:
                                     End Select
                                 End If
                                 Dim valstr As String
-                                valstr = myE.Item("0", val)
+                                valstr = myE.ValueString("0", val)
                                 ' valstr is forced to exactly 2*Dimension characters, padded
                                 ' with "0" or cut (Dimension 0 counts as one byte). For
                                 ' example, "1A" becomes "1A00" for Dimension 2.

@@ -89,7 +89,7 @@ Partial Public Class UData
 
 
     Private Sub MNUUpSelectedRecord_Click(ByVal Sender As Object, ByVal e As System.EventArgs) Handles MNUUpSelectedRecord.Click
-        Dim oldindex = Integer.Parse(mSelectedObject.SubItems(0).Text)
+        Dim oldindex = Integer.Parse(mSelectedObject(Nothing).SubItems(0).Text)
         Dim newindex = oldindex - 1
 
         Dim rec As Record = mSelectedObject
@@ -109,7 +109,7 @@ Partial Public Class UData
 
 
     Private Sub MNUDownSelectedRecord_Click(ByVal Sender As Object, ByVal e As System.EventArgs) Handles MNUDownSelectedRecord.Click
-        Dim oldindex = Integer.Parse(mSelectedObject.SubItems(0).Text)
+        Dim oldindex = Integer.Parse(mSelectedObject(Nothing).SubItems(0).Text)
         Dim newindex = oldindex + 1
 
         Dim rec As Record = mSelectedObject
@@ -751,7 +751,7 @@ Partial Public Class UData
                 lvi.SubItems.Add(Hex(car))
             Next
         Else
-            Dim enc As Text.Encoding = Text.Encoding.GetEncoding(mEditingPrintVector.PrinterObj.CodePage)
+            Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding(mEditingPrintVector.PrinterObj.CodePage)
             lstAscii.Items.Clear()
             For i As Integer = 0 To 255
                 Dim car As Integer = i

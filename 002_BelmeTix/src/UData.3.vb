@@ -16,11 +16,6 @@ Partial Public Class UData
     ''' set. A handler that touches these controls must marshal back to the UI thread first.
     ''' </summary>
     Private WithEvents mPreviewTimer As System.Timers.Timer
-    ''' <summary>
-    ''' Because this field is WithEvents, assigning a new browser moves the Handles-bound handlers
-    ''' from the old instance to the new one. Setting it to Nothing detaches them.
-    ''' </summary>
-    Private WithEvents mWebBrowser As WebBrowser
 
 #End Region
 

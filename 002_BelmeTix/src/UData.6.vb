@@ -270,7 +270,7 @@ Partial Public Class UData
     Dim scInfo As SCROLLINFO
     scInfo = New SCROLLINFO()
     scInfo.cbSize = Marshal.SizeOf(scInfo)
-    scInfo.fMask = ScrollInfoMask.Position
+    scInfo.fMask = ScrollInfoMask.SIF_POS
     GetScrollInfo(RTFData.Handle, ScrollBarDirection.SB_HORZ, scInfo)
     Return 3 - scInfo.nPos
   End Function
@@ -279,7 +279,7 @@ Partial Public Class UData
     Dim scInfo As SCROLLINFO
     scInfo = New SCROLLINFO()
     scInfo.cbSize = Marshal.SizeOf(scInfo)
-    scInfo.fMask = ScrollInfoMask.Position
+    scInfo.fMask = ScrollInfoMask.SIF_POS
     scInfo.nPos = pos
     SetScrollInfo(RTFData.Handle, ScrollBarDirection.SB_HORZ, scInfo, True)
     ' Lets the control process the scroll before the ruler reads the position back.

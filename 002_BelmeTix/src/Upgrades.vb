@@ -96,7 +96,7 @@ Public Class Upgrades
         Else
             m_DB = mDataManager
         End If
-        Dim version As New Version(Application.ProductVersion)
+        Dim version As New System.Version(Application.ProductVersion)
         ' Same widths as the script names, e.g. version 1.2.3 gives "1.02.03".
         Dim version_str As String = IIf(version.Major < 10, Format(version.Major, "0"), Format(version.Major.ToString(), "00")) & "." & Format(version.Minor, "00") & "." & Format(version.Build, "00")
         Dim squery As String = "SELECT * FROM VERSION"

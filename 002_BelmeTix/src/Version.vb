@@ -109,6 +109,40 @@ Public Class Version
         End Set
     End Property
 
+    ''' <summary>
+    ''' The version string of ay, under the name the forms use.
+    ''' </summary>
+    <XmlIgnore()> _
+    Public Property Version() As String
+        Get
+            Return ay
+        End Get
+        Set(ByVal Value As String)
+            ay = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' ay, as the scales are matched by.
+    ''' </summary>
+    <XmlIgnore()> _
+    Public ReadOnly Property VersionString() As String
+        Get
+            Return ay
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The 28-character RELF of the firmware: ay without the COM data, as driver files and
+    ''' archive structures carry it.
+    ''' </summary>
+    <XmlIgnore()> _
+    Public ReadOnly Property FirmWareReleaseID() As String
+        Get
+            Return ay.Substring(0, 28)
+        End Get
+    End Property
+
     <XmlIgnore()> _
     Public ReadOnly Property Flag() As Boolean
         Get

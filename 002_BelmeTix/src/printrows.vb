@@ -46,7 +46,7 @@ Public Class PrintRow
     ''' Other values are shown as a character, recoded through the printer when recode is set
     ''' and a printer name is given.
     ''' </summary>
-    ReadOnly Property PrintValue(ByVal mScale As Scale, Optional ByVal recode As Boolean = True) As String
+    Default ReadOnly Property PrintValue(ByVal mScale As Scale, Optional ByVal recode As Boolean = True) As String
         Get
             PrintValue = ""
             Dim Cmacro As New Macro()

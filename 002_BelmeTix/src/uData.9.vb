@@ -494,7 +494,7 @@ Partial Public Class UData
         lblPreview.Text = mDictionary.GetText("TXT_PRN_PPREVIEW", DTXT_PRN_PPREVIEW)
       End If
     ElseIf TypeOf mSelectedObject Is Header Then
-      Dim conf As Config = Configuration.DeSerializeConfiguration()
+      Dim conf As Configuration = Configuration.DeSerializeConfiguration()
       Dim hh As Header = mSelectedObject
       Dim p As New Printer(hh.Printer)
       p.SetDefaultColumns()
