@@ -265,7 +265,7 @@ Public Class SetupElements
             k += 1
         End While
         m_LoadedNodes += 1
-        If m_TotalNodes > 0 Then RaiseEvent OnProgress((m_LoadedNodes * 100 \ m_TotalNodes).ToString + "%")
+        If m_TotalNodes > 0 Then RaiseEvent OnProgress(Math.Min(100, m_LoadedNodes * 100 \ m_TotalNodes).ToString + "%")
         Return loaded
     End Function
 

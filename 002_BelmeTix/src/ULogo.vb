@@ -68,12 +68,12 @@ Public Class ULogo
     ''' anything past the logo are left out, and missing bytes are blank.
     ''' </summary>
     Public Sub LoadLogo(ByVal value As String)
-        Dim logo(m_Logo.Length - 1) As Byte
+        Dim bytes(m_Logo.Length - 1) As Byte
         If value Is Nothing Then value = ""
-        For i As Integer = 0 To logo.Length - 1
-            If value.Length >= 2 * i + 2 Then logo(i) = Convert.ToByte(value.Substring(2 * i, 2), 16)
+        For i As Integer = 0 To bytes.Length - 1
+            If value.Length >= 2 * i + 2 Then bytes(i) = Convert.ToByte(value.Substring(2 * i, 2), 16)
         Next
-        Logo = logo
+        Logo = bytes
     End Sub
 
     ''' <summary>
