@@ -29,7 +29,7 @@ Partial Public Class UData
     ''' </summary>
     Private mCopiedRecord As Record
 
-    Private mConfiguration As Configuration
+    Private mConfiguration As Dallaza.Configuration
 
     Private gCustomers As Customers
 

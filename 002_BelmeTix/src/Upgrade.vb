@@ -14,7 +14,7 @@ Public Class Upgrade
     Public Shared SavedOldDb As Boolean = False
     Public Shared SavedDb As String = """"
     Dim m_Name As String
-    Private mConfig As BelmeTix.Configuration
+    Private mConfig As Configuration
 #End Region
 
 #Region "Properties"
