@@ -246,7 +246,7 @@ Public Class ArchivesStructure
 
     End Function
 
-    Public Sub DeleteAll()
+    Public Sub DeleteAll() Implements Dallaza.Instruments.IArchivesStructure.DeleteAll
         ' The list is cleared only after the database delete succeeds.
         If DataManager.getSingletonDataManager.ExecuteCommand("DELETE * From ARCHIVES WHERE ID_SCL = " & CStr(Me.m_IDScale) & " ") Then
             InnerList.Clear()
