@@ -80,7 +80,20 @@ Public Class Customer
 
 
 
-    Default Public ReadOnly Property Scales(Optional ByVal dmanager As DataManager = Nothing, Optional ByVal id As Integer = -1) As Scales
+    ''' <summary>
+    ''' The scales of this customer, or with an id of 0 or more of that customer, in dmanager.
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal dmanager As DataManager, Optional ByVal id As Integer = -1) As Scales
+        Get
+            Return Scales(dmanager, id)
+        End Get
+    End Property
+
+    Public Function GetScale(ByVal dmanager As DataManager, ByVal id As Integer) As Scales
+        Return Scales(dmanager, id)
+    End Function
+
+    Public ReadOnly Property Scales(Optional ByVal dmanager As DataManager = Nothing, Optional ByVal id As Integer = -1) As Scales
         Get
             Dim mID As Integer = m_ID
             ' The default id of -1 means this customer's own ID. A value of 0 or more loads the
@@ -799,7 +812,7 @@ Public Class Customer
                     If r.Read Then
                         Dim sv As String = r.Item("ST_VERSION").ToString
                         r.Close()
-                        Dim cv As New Version(Application.ProductVersion)
+                        Dim cv As New System.Version(Application.ProductVersion)
                         ' The running version is formatted like ST_VERSION for the comparison,
                         ' e.g. 3.2.15 becomes "3.02.15" and 12.1.4 becomes "12.01.04". The two
                         ' values are compared as strings.
@@ -1137,7 +1150,7 @@ Public Class Customer
                     If r.Read Then
                         Dim sv As String = r.Item("ST_VERSION").ToString
                         r.Close()
-                        Dim cv As New Version(Application.ProductVersion)
+                        Dim cv As New System.Version(Application.ProductVersion)
                         Dim ccv As String = IIf(cv.Major < 10, Format(cv.Major, "0"), Format(cv.Major.ToString, "00")) & "." & Format(cv.Minor, "00") & "." & Format(cv.Build, "00")
                         If sv > ccv Then
                             If MessageBox.Show(String.Format(FMain.Dictionary.GetText("TXT_IMPORTDB_NEWER", DTXT_IMPORTDB_NEWER), Product.ProductName), Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
