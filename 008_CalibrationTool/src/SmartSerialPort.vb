@@ -40,6 +40,8 @@ Public Class SmartSerialPort
             ' Mono on Linux never raises DataReceived, so the port is polled there instead.
             M_RxPoll.Enabled = Type.GetType("Mono.Runtime") IsNot Nothing
             Return True
+        Catch ex As System.IO.IOException When Type.GetType("Mono.Runtime") IsNot Nothing AndAlso OpenPty(SerialPortName)
+            Return True
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation)
             ' Listeners learn of the failed open only after the message box is dismissed.
@@ -50,6 +52,11 @@ Public Class SmartSerialPort
 
     Public Sub Close()
         M_IsClosedByUser = True
+        If M_PtyStream IsNot Nothing Then
+            M_PtyStream.Close()
+            M_PtyStream = Nothing
+            Return
+        End If
         Try
             M_SerialPort.Close()
         Catch ex As Exception
@@ -61,6 +68,12 @@ Public Class SmartSerialPort
 
     Public Function Write(ByVal text As String) As Boolean
         Try
+            If M_PtyStream IsNot Nothing Then
+                Dim Bytes As Byte() = System.Text.Encoding.ASCII.GetBytes(text)
+                M_PtyStream.Write(Bytes, 0, Bytes.Length)
+                M_PtyStream.Flush()
+                Return True
+            End If
             M_SerialPort.Write(text)
             Return True
         Catch ex As Exception
@@ -70,13 +83,14 @@ Public Class SmartSerialPort
     End Function
 
     Public Sub DiscardOutBuffer()
+        If M_PtyStream IsNot Nothing Then Return
         M_SerialPort.DiscardOutBuffer()
     End Sub
 
     Public Sub WaitForWriteEnd()
         ' Sleeps 10 ms per pass and pumps the message loop, so the UI stays responsive until
         ' the output buffer drains.
-        Do While M_SerialPort.BytesToWrite
+        Do While M_PtyStream Is Nothing AndAlso M_SerialPort.BytesToWrite
             System.Threading.Thread.Sleep(10)
             My.Application.DoEvents()
         Loop
@@ -84,7 +98,7 @@ Public Class SmartSerialPort
 
     Public ReadOnly Property IsOpen() As Boolean
         Get
-            Return M_SerialPort.IsOpen
+            Return M_PtyStream IsNot Nothing OrElse M_SerialPort.IsOpen
         End Get
     End Property
 #End Region
@@ -141,6 +155,12 @@ Public Class SmartSerialPort
 
     Private Sub M_RxPoll_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles M_RxPoll.Tick
         If M_IsPolling Then Return
+        If M_PtyStream IsNot Nothing Then
+            M_IsPolling = True
+            PtyReceive()
+            M_IsPolling = False
+            Return
+        End If
         If M_SerialPort Is Nothing OrElse Not M_SerialPort.IsOpen Then
             M_RxPoll.Enabled = False
             Return
@@ -148,6 +168,47 @@ Public Class SmartSerialPort
         M_IsPolling = True
         m_SerialPort_DataReceived(M_SerialPort, Nothing)
         M_IsPolling = False
+    End Sub
+
+    ''' <summary>
+    ''' A pty, such as the socat pair that stands in for the serial line on this machine, has no
+    ''' modem lines, so Mono's SerialPort cannot open it: it is then read and written as a stream,
+    ''' in the raw mode that socat gives it.
+    ''' </summary>
+    Protected M_PtyStream As System.IO.FileStream
+
+    <System.Runtime.InteropServices.DllImport("libc", EntryPoint:="ioctl", SetLastError:=True)>
+    Private Shared Function IoCtl(ByVal fd As Integer, ByVal request As UInteger, ByRef count As Integer) As Integer
+    End Function
+
+    Private Const FIONREAD As UInteger = &H541B
+
+    Private Function OpenPty(ByVal PortName As String) As Boolean
+        Try
+            M_PtyStream = New System.IO.FileStream(PortName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.ReadWrite, 1)
+        Catch ex As Exception
+            Return False
+        End Try
+        M_RxPoll.Enabled = True
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Reads only the bytes that are waiting, so the UI thread never blocks.
+    ''' </summary>
+    Private Sub PtyReceive()
+        Try
+            Dim Count As Integer = 0
+            Do While M_PtyStream IsNot Nothing AndAlso IoCtl(M_PtyStream.SafeFileHandle.DangerousGetHandle().ToInt32(), FIONREAD, Count) = 0 AndAlso Count > 0
+                Dim Buffer(Count - 1) As Byte
+                Dim Received As Integer = M_PtyStream.Read(Buffer, 0, Count)
+                For i As Integer = 0 To Received - 1
+                    RaiseEvent OnRx(Chr(Buffer(i)))
+                Next
+            Loop
+        Catch ex As Exception
+            ErrorManager.ReportException(ex, "in SmartSerialPort.PtyReceive()")
+        End Try
     End Sub
 
     Private Sub M_SerialPort_ErrorReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles M_SerialPort.ErrorReceived
