@@ -43,8 +43,8 @@ Partial Public Class CaToolForm
         End If
         If Ok Then
             m_PlatformSelected = PlatformIdx
+            m_Preferences.PlatformSelectedIndex = PlatformIdx
             If UpdateInterface Then
-                m_Preferences.PlatformSelectedIndex = PlatformIdx
                 ' The unit stored for this platform may not be allowed on it, so the combo falls
                 ' back to its first entry.
                 If Not DisplayUnitIsAllowed(PlatformIdx, m_DisplayUnits(PlatformIdx)) Then

@@ -853,9 +853,9 @@ Partial Public Class CaToolForm
                 cbx_DisplayChannel.SelectedIndex = 1
                 m_EquArrow.Top = lbl_EquCh1.Top - 4
                 ShowMessage("_EquPointMsg", "", False, -1)
-                ' m_EquState was already set to ZeroDone above; changing NewState here only
-                ' affects what OldState records.
+                ' The channels are captured from here on.
                 NewState = EquState.Channels
+                m_EquState = NewState
             Case EquState.Failed
                 m_EquArrow.Show(False, False)
                 ShowMessageThenRestore("_EquFailedMsgBoxText", "", True, -1, 3000, True)
@@ -910,7 +910,7 @@ Partial Public Class CaToolForm
         ' ChannelNo is 1-based, so its check mark is at index ChannelNo - 1.
         m_EquLblCheck(ChannelNo - 1).Visible = True
         Dim ChannelIdx As Integer
-        For ChannelIdx = 1 To m_SetupDataEdited.ChannelCount(PlatformSelectedIdx)
+        For ChannelIdx = 0 To m_SetupDataEdited.ChannelCount(PlatformSelectedIdx) - 1
             m_EquLblCheck(ChannelIdx).BringToFront()
         Next
     End Sub

@@ -116,14 +116,12 @@ Partial Public Class CaToolForm
                             EquSetState(EquState.Completed)
                         End If
                     Else
-                        but_CalBack.Enabled = True
                         ' Allow to decide 'abort' 
-                        but_CalAbort.Enabled = True
-                        EquOnChannelDone(CByte(m_EquCurrentChannel))
+                        but_EquAbort.Enabled = True
                     End If
                 Else
                     ' corresponding channel text is marked as 'error', so ...
-                    EquErrorMark(CByte(m_EquCurrentChannel))
+                    EquErrorMark(CByte(m_EquCurrentChannel - 1))
                 End If
                 BusyEnd()
             End If
@@ -640,6 +638,7 @@ Partial Public Class CaToolForm
     Protected Sub AppSetState(ByVal NewState As MyState)
         Select Case NewState
             Case MyState.NotConnected
+                SetLedOff()
                 '  no data to show
                 DisplayBlank()
                 ''  leds off and display disabled
@@ -661,10 +660,12 @@ Partial Public Class CaToolForm
                 ShowMessage("_MsgConnectToStart", "", False, -1)
 
             Case MyState._ActivateProtocolWRJE
+                SetLedOrange()
                 ' Sets the protocol-activation counter to 6.
                 m_CntProtocolActivation = 6
 
             Case MyState._ConnectionEstablished
+                SetLedGreen()
                 ' stop autoconnecting
                 Connection.PeriodicRequestStop()
                 ''  protected sub enables       
@@ -692,6 +693,7 @@ Partial Public Class CaToolForm
                 but_Default.Visible = True
 
             Case MyState._ConnectionInterrupted
+                SetLedRed()
                 ' the filters bound to serial port have to be removed
                 m_FilterMgr.FilterCustomRemove(m_cbxFilters)
                 ' restore status to 'nonCal Nor Equ nor NO_NO_POINT
@@ -705,6 +707,9 @@ Partial Public Class CaToolForm
                         ActivePlatformEnable(False)
                         cbx_PlatformSelect.Enabled = False
                 End Select
+
+            Case MyState._ConnectionRestored
+                SetLedGreen()
 
             Case MyState.Calibrating
                 OnEquOrCalStart()

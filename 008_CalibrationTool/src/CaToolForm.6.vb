@@ -123,6 +123,7 @@ Partial Public Class CaToolForm
                                 Connection.PeriodicRequestStart(RxCmdFilteredRequest, AddressOf OnRxFilteredDelegate,
                                                                 Nothing, RX_TIMEOUT_MS, False)
                             Else
+                                BusyEnd()
                                 ErrorManager.ReportMessage("ReceiveAndRenderAllSetupData() returned False in TimerTick_Tick()")
                             End If
 

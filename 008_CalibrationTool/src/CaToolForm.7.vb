@@ -285,12 +285,14 @@ Partial Public Class CaToolForm
         ' Transmit the digital cell brand
         If Not VerifyTxOk(Connection.TxAndWaitOk("DCBRAND", m_SetupDataEdited.DigitalCellBrandValueId)) Then
 
+            Connection.PeriodicRequestResume()
             Return False
         End If
 
         ' Transmit the number of plaforms
         If Not VerifyTxOk(Connection.TxAndWaitOk("PLNUM", m_SetupDataEdited.PlatformCount)) Then
 
+            Connection.PeriodicRequestResume()
             Return False
         End If
 
@@ -336,6 +338,7 @@ Partial Public Class CaToolForm
         RetVal = VerifyTxOk(Connection.TxAndWaitOk("USEZONE", m_SetupDataEdited.UseZoneG))
 
         If Not RetVal Then
+            Connection.PeriodicRequestResume()
             Return False
         End If
 

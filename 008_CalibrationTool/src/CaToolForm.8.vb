@@ -125,7 +125,7 @@ Partial Public Class CaToolForm
     End Sub
 
 
-    Private Sub ComboBaudRate_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComboBaudRate_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBaudRate.SelectedIndexChanged
         Dim Value As Object
         Value = CInt(ComboBaudRate.Text)
         ' Preferences are saved only when the baud rate actually changes.
@@ -278,7 +278,7 @@ Partial Public Class CaToolForm
         End If
     End Sub
 
-    Private Sub CalPtConvVal_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txb_CalPtMvVal_8.KeyPress, txb_CalPtMvVal_7.KeyPress, txb_CalPtMvVal_6.KeyPress, txb_CalPtMvVal_5.KeyPress, txb_CalPtMvVal_4.KeyPress, txb_CalPtMvVal_3.KeyPress, txb_CalPtMvVal_2.KeyPress, txb_CalPtMvVal_1.KeyPress
+    Private Sub CalPtConvVal_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txb_CalPtConvVal_8.KeyPress, txb_CalPtConvVal_7.KeyPress, txb_CalPtConvVal_6.KeyPress, txb_CalPtConvVal_5.KeyPress, txb_CalPtConvVal_4.KeyPress, txb_CalPtConvVal_3.KeyPress, txb_CalPtConvVal_2.KeyPress, txb_CalPtConvVal_1.KeyPress
         If e.KeyChar = ChrW(27) Then
             Dim index As Integer
             index = Util.GetIndexFromName(sender.Name)
@@ -298,7 +298,7 @@ Partial Public Class CaToolForm
         End If
     End Sub
 
-    Private Sub CalPtConvVal_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub CalPtConvVal_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txb_CalPtConvVal_8.Validating, txb_CalPtConvVal_7.Validating, txb_CalPtConvVal_6.Validating, txb_CalPtConvVal_5.Validating, txb_CalPtConvVal_4.Validating, txb_CalPtConvVal_3.Validating, txb_CalPtConvVal_2.Validating, txb_CalPtConvVal_1.Validating
         If Not Util.IsDigitsOnly(sender.Text) Then
             ShowMessageThenRestore("_ErrValue", "", True, 4, 5000, True)
             sender.SelectAll()
@@ -307,7 +307,7 @@ Partial Public Class CaToolForm
         End If
     End Sub
 
-    Private Sub CalPtConvVal_Validated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CalPtConvVal_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txb_CalPtConvVal_8.Validated, txb_CalPtConvVal_7.Validated, txb_CalPtConvVal_6.Validated, txb_CalPtConvVal_5.Validated, txb_CalPtConvVal_4.Validated, txb_CalPtConvVal_3.Validated, txb_CalPtConvVal_2.Validated, txb_CalPtConvVal_1.Validated
         Dim index As Integer
         index = Util.GetIndexFromName(sender.Name)
         ' Counts are stored only when a paired mV/V box exists for this index.

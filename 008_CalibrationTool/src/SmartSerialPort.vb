@@ -54,6 +54,7 @@ Public Class SmartSerialPort
         M_IsClosedByUser = True
         If M_PtyStream IsNot Nothing Then
             M_PtyStream.Close()
+            M_PtyOutput.Close()
             M_PtyStream = Nothing
             Return
         End If
@@ -70,8 +71,8 @@ Public Class SmartSerialPort
         Try
             If M_PtyStream IsNot Nothing Then
                 Dim Bytes As Byte() = System.Text.Encoding.ASCII.GetBytes(text)
-                M_PtyStream.Write(Bytes, 0, Bytes.Length)
-                M_PtyStream.Flush()
+                M_PtyOutput.Write(Bytes, 0, Bytes.Length)
+                M_PtyOutput.Flush()
                 Return True
             End If
             M_SerialPort.Write(text)
@@ -173,9 +174,11 @@ Public Class SmartSerialPort
     ''' <summary>
     ''' A pty, such as the socat pair that stands in for the serial line on this machine, has no
     ''' modem lines, so Mono's SerialPort cannot open it: it is then read and written as a stream,
-    ''' in the raw mode that socat gives it.
+    ''' in the raw mode that socat gives it. Reading and writing take a stream each: Mono's FileStream
+    ''' would send its read buffer again along with a short write.
     ''' </summary>
     Protected M_PtyStream As System.IO.FileStream
+    Protected M_PtyOutput As System.IO.FileStream
 
     <System.Runtime.InteropServices.DllImport("libc", EntryPoint:="ioctl", SetLastError:=True)>
     Private Shared Function IoCtl(ByVal fd As Integer, ByVal request As UInteger, ByRef count As Integer) As Integer
@@ -185,7 +188,8 @@ Public Class SmartSerialPort
 
     Private Function OpenPty(ByVal PortName As String) As Boolean
         Try
-            M_PtyStream = New System.IO.FileStream(PortName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.ReadWrite, 1)
+            M_PtyStream = New System.IO.FileStream(PortName, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite, 1)
+            M_PtyOutput = New System.IO.FileStream(PortName, System.IO.FileMode.Open, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite, 1)
         Catch ex As Exception
             Return False
         End Try

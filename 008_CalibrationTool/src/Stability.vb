@@ -37,7 +37,7 @@ Public Class Stability
     End Sub
 
     Private Sub SetMinMax(ByVal Value As Integer)
-        If Value > M_Max Then M_Max = Value Else M_Min = Value
+        If Value > M_Max Then M_Max = Value Else If Value < M_Min Then M_Min = Value
     End Sub
 
     Private Sub SetSampleTick0(ByVal Value As Integer)

@@ -47,6 +47,7 @@ Public Class Instrument
     Public ReadOnly Address As String
     Private ReadOnly m_SetupFile As String
     Private ReadOnly m_Port As Stream
+    Private ReadOnly m_Output As Stream
     Private ReadOnly m_Random As New Random()
     Private m_Setup As InstrumentSetup
     Private m_Selected As Integer
@@ -64,8 +65,13 @@ Public Class Instrument
     Private m_CalWeights As Integer(), m_CalAdcs As Integer(), m_CalLast As Integer = -1
     Private m_EquZero As Integer(), m_EquDelta As Integer()
 
-    Public Sub New(ByVal Port As Stream, ByVal Address As String, ByVal SetupFile As String)
+    ''' <summary>
+    ''' Port and Output are the same serial line, read and written through a stream each (Mono's
+    ''' FileStream would send its read buffer again along with a short write).
+    ''' </summary>
+    Public Sub New(ByVal Port As Stream, ByVal Output As Stream, ByVal Address As String, ByVal SetupFile As String)
         m_Port = Port
+        m_Output = Output
         Me.Address = Address
         m_SetupFile = SetupFile
         m_Setup = New InstrumentSetup
@@ -185,8 +191,8 @@ Public Class Instrument
 
     Private Sub Send(ByVal Text As String)
         Dim Bytes As Byte() = Encoding.ASCII.GetBytes(Text)
-        m_Port.Write(Bytes, 0, Bytes.Length)
-        m_Port.Flush()
+        m_Output.Write(Bytes, 0, Bytes.Length)
+        m_Output.Flush()
     End Sub
 
     ''' <summary>Serves the port until it closes.</summary>
@@ -469,8 +475,9 @@ Public Module Program
         End If
         Dim Address As String = If(Args.Length > 1, Args(1), "01")
         Dim SetupFile As String = If(Args.Length > 2, Args(2), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "instrument-" & Address & ".xml"))
-        Using Port As New FileStream(Args(0), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
-            Dim Device As New Instrument(Port, Address, SetupFile)
+        Using Port As New FileStream(Args(0), FileMode.Open, FileAccess.Read, FileShare.ReadWrite, 1),
+              Output As New FileStream(Args(0), FileMode.Open, FileAccess.Write, FileShare.ReadWrite, 1)
+            Dim Device As New Instrument(Port, Output, Address, SetupFile)
             Dim Input As New Threading.Thread(
                 Sub()
                     Dim Line As String = Console.ReadLine()
