@@ -49,6 +49,9 @@ Public Class InstrumentFixture
         For Each Started As Process In {m_Instrument, m_Socat}
             If Not Started.HasExited Then Started.Kill()
         Next
+        For Each Link As String In {PortName, PortName.Replace("_tool", "_instrument")}
+            If File.Exists(Link) Then File.Delete(Link)
+        Next
     End Sub
 End Class
 
@@ -202,6 +205,7 @@ Public Class CalibrationToolTests
         Back.Div(1, 1) = 5
         Assert.True(Back <> Setup)
         Assert.False(New SetupData().Deserialize(FileName & ".missing"))
+        File.Delete(FileName)
     End Sub
 
     <Fact>
