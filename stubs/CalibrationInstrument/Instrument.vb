@@ -58,6 +58,7 @@ Public Class Instrument
     Private m_TimeoutSec As Integer = 10
     Private m_NakNext As Boolean
     Private m_ErrorNext As String
+    Private m_ErrorJob As String
     Private m_LastId As Char
     Private m_LastJob As String
     Private m_LastAnswer As String
@@ -92,8 +93,8 @@ Public Class Instrument
 
     ''' <summary>
     ''' "load CH KG" puts KG on channel CH (1-based), "load KG" spreads KG over the channels of the
-    ''' selected platform; "nak" refuses the next frame once, "error NN" answers the next one with
-    ''' error code NN.
+    ''' selected platform; "nak" refuses the next frame once, "error NN [JOB]" answers the next frame
+    ''' (the next JOB frame) with error code NN.
     ''' </summary>
     Public Function Command(ByVal Line As String) As String
         Dim Words As String() = Line.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
@@ -117,7 +118,8 @@ Public Class Instrument
                     Return "the next frame is refused with NAK"
                 Case "error"
                     m_ErrorNext = Words(1)
-                    Return "the next frame is answered with error " & Words(1)
+                    m_ErrorJob = If(Words.Length > 2, Words(2), Nothing)
+                    Return "the next " & If(m_ErrorJob, "") & " frame is answered with error " & Words(1)
             End Select
         End SyncLock
         Return "unknown: " & Line
@@ -261,7 +263,7 @@ Public Class Instrument
                 ErrorCode = "02"
                 Fields.Clear()
             End Try
-            If m_ErrorNext IsNot Nothing Then
+            If m_ErrorNext IsNot Nothing AndAlso (m_ErrorJob Is Nothing OrElse Job.StartsWith(m_ErrorJob)) Then
                 ErrorCode = m_ErrorNext
                 m_ErrorNext = Nothing
             End If
