@@ -164,8 +164,10 @@ Partial Class FMain
         Me.mnuSave.Text = "&Save"
         Me.mnuEditSep1.Index = 4
         Me.mnuEditSep1.Text = "-"
+        Me.mnuUndo.Enabled = False
         Me.mnuUndo.Index = 5
         Me.mnuUndo.Text = "&Undo"
+        Me.mnuRedo.Enabled = False
         Me.mnuRedo.Index = 6
         Me.mnuRedo.Text = "&Redo"
         Me.mnuEditSep2.Index = 7
