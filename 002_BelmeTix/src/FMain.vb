@@ -182,6 +182,7 @@ Public Class FMain
     Private mIsSynchronized As Boolean
     Private mEnableForm As Boolean = True
     Private mLogTrace As ULogTrace
+    Private mListSelection As Boolean
 
     Private mNoNewVersionWarningAborted As Boolean
     Private mNewVersionSearchSender As Object
@@ -490,6 +491,7 @@ Public Class FMain
 #Region "UData events"
 
     Private Sub UData1_SelectionChanged(ByVal SelectedObject As IBase, ByVal lvfocused As Boolean, ByVal moreelements As Boolean) Handles UData1.SelectionChanged
+        mListSelection = lvfocused
         If SelectedObject Is Nothing Then
             mnuNew.Enabled = False
             mnuEditItem.Enabled = False
@@ -560,6 +562,20 @@ Public Class FMain
 #End Region
 
 #Region "Menu"
+
+    ''' <summary>
+    ''' UData's commands act on the list's selection while the list has the focus. A menu that takes
+    ''' the focus (as Mono's does) would turn them to the tree's object, so they run once the menu
+    ''' has closed, with the focus back on the list that was last chosen from.
+    ''' </summary>
+    Private Sub OnSelection(ByVal command As MethodInvoker)
+        Me.BeginInvoke(New MethodInvoker(Sub()
+                                             If mListSelection AndAlso Not UData1.LVData.Focused Then
+                                                 UData1.LVData.Focus()
+                                             End If
+                                             command()
+                                         End Sub))
+    End Sub
 
     Private Sub mnuConfiguration_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuConfiguration.Click
         Dim cfg As Configuration = Configuration.DeSerializeConfiguration()
@@ -639,11 +655,11 @@ Public Class FMain
     End Sub
 
     Private Sub mnuEditItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuEditItem.Click
-        UData1.EditItem()
+        OnSelection(AddressOf UData1.EditItem)
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDelete.Click
-        UData1.DeleteItem()
+        OnSelection(AddressOf UData1.DeleteItem)
     End Sub
 
     Private Sub mnuSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSave.Click
@@ -660,15 +676,15 @@ Public Class FMain
     End Sub
 
     Private Sub mnuCut_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCut.Click
-        UData1.Cut()
+        OnSelection(AddressOf UData1.Cut)
     End Sub
 
     Private Sub mnuCopy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCopy.Click
-        UData1.Copy()
+        OnSelection(AddressOf UData1.Copy)
     End Sub
 
     Private Sub mnuPaste_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuPaste.Click
-        UData1.Paste()
+        OnSelection(AddressOf UData1.Paste)
     End Sub
 
     Private Sub mnuFind_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFind.Click
