@@ -221,14 +221,14 @@ Public Class Scale
         While Not ok AndAlso max > 0
             res = ""
             m_serial.Write(req)
-            Dim tmr As Double = Timer
+            Dim tmr As Double = DateAndTime.Timer
             ' Each received chunk restarts the idle timer. Abs makes Timer's reset at midnight
             ' end the wait rather than extend it.
-            While Math.Abs(Timer - tmr) < te
+            While Math.Abs(DateAndTime.Timer - tmr) < te
                 Dim dt = m_serial.Read
                 res += dt
                 If dt <> "" Then
-                    tmr = Timer
+                    tmr = DateAndTime.Timer
                 End If
             End While
             If res <> "" Then
@@ -402,8 +402,8 @@ Public Class Scale
                     If cmd_br.LastException.Number <> 0 Then
                         ' forzo errore comunicazione
                         Dim t0 As Double
-                        t0 = Timer
-                        While Math.Abs(Timer - t0) < 3
+                        t0 = DateAndTime.Timer
+                        While Math.Abs(DateAndTime.Timer - t0) < 3
                         End While
                         res = False
                     Else

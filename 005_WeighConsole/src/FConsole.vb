@@ -600,7 +600,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
         End If
     End Sub
     Private Sub cmdGetVer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGetVer.Click
-        Dim Scale As New Dallaza.Instruments.Scale
+        Dim Scale As New WeighConsole.Scale
         manageW.StopWeiReq()
         Dim resp As String = Scale.GetVer(m_Serial)
         manageW.StartWeiReq()
@@ -819,7 +819,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
     ''' turn False when the timer elapses, which ends the wait.
     ''' </summary>
     Private Sub MakeZero()
-        Dim scale As New Dallaza.Instruments.Scale
+        Dim scale As New WeighConsole.Scale
         Dim timer As New System.Timers.Timer(1500)
         manageW.StopWeiReq()
         LabelW.Text = "Zero"
@@ -848,7 +848,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
         ZeroFunction()
     End Sub
     Private Sub MakeTare()
-        Dim scale As New Dallaza.Instruments.Scale
+        Dim scale As New WeighConsole.Scale
         Dim timer As New System.Timers.Timer(1500)
         manageW.StopWeiReq()
         LabelW.Text = "Tare"

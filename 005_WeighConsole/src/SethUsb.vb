@@ -495,12 +495,12 @@ Public Class SethUsb
             End If
             ' Timer counts seconds since midnight. When it wraps, Math.Abs turns the difference
             ' into a large value, so the wait ends at once rather than never.
-            startime = Timer
+            startime = DateAndTime.Timer
             data_ready = False
             Do While (Not data_ready)
                 tmp = mSerialport.Read()
                 If tmp <> "" Then
-                    startime = Timer
+                    startime = DateAndTime.Timer
                     ' Anything after the first ETX in a chunk is dropped, so bytes after the tail
                     ' in the same read are lost.
                     Dim index As Integer = tmp.IndexOf(ETX_CHAR)
@@ -517,7 +517,7 @@ Public Class SethUsb
                     End If
                 End If
                 If Not data_ready Then
-                    If Math.Abs(Timer - startime) > mRxTimeout Then
+                    If Math.Abs(DateAndTime.Timer - startime) > mRxTimeout Then
                         data_ready = True
                     End If
                 End If
