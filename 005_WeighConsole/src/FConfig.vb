@@ -235,7 +235,7 @@ Public Class FConfig
         Dim LangFile As String
         For Each LangFile In LangFiles
             Dim bLangFile() As String
-            bLangFile = LangFile.Split("\")
+            bLangFile = LangFile.Split("\"c, "/"c)
             Dim language As String = bLangFile(bLangFile.Length - 1)
 
             If InStr(language, ".ini") > 0 Then

@@ -935,6 +935,11 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
     ''' nothing.
     ''' </summary>
     Private Sub manageW_GotPID(ByVal resp As String) Handles manageW.GotPID
+        ' Raised on the timer's thread: the keystrokes and the error signal run on the UI thread.
+        If InvokeRequired Then
+            Invoke(New Action(Of String)(AddressOf manageW_GotPID), resp)
+            Return
+        End If
         If resp <> "" Then
             Select Case SerialConf.Footer
                 Case "CR"

@@ -2,11 +2,13 @@
 ' reach it through Rs232's socket medium (Port.xml: Com_Socket, 127.0.0.1 and the port given on
 ' the command line). It keeps its own state and answers from it the ASCII command lines of
 ' 007_DallazaInstruments (one line each, ending in CRLF):
-'   VER, RELF, SN, READ, TARE, ZERO, PID, BAUD4, EEPRES, EERECS, EEFORMAT, EERREC,nnn
+'   VER, RELF, SN, READ, TARE, ZERO, PID, BAUD4, EEPRES, EERECS, EEFORMAT, EERREC,nnn, BRIDGE[n]
 ' and ERRnn for what it refuses: ERR01 an unknown command, ERR03 a refused one (unstable weight,
 ' zero out of range, weighing of nothing), ERR31 a record that is not there, ERR39 an empty list.
-' Its weight is set while it runs from its console ("w 12.5", "u" unstable, "s" stable, "total"
-' closes the list, "q" quits) or from a file it watches (text "12.5" or "12.5 u").
+' Its weight is set while it runs from its console ("w 12.5", "u" unstable, "s" stable, "p" its
+' print key: a weighing into the list, "total" closes a group, "list" asks the program to read the
+' list: the next READ answers WEIGHLIST, "q" quits) or from a file it watches ("12.5" or "12.5 u").
+' BRIDGEn bridges the line to a SETH USB module (SethModule.vb) with a folder as its disk.
 Imports System.Globalization
 Imports System.IO
 Imports System.Net
@@ -66,22 +68,54 @@ Public Class Instrument
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The bridge ports (BRIDGE answers their number): 1 printer, 2 AUX, 3 USB key, 4 SD card. A
+    ''' SETH module with the disk folder answers on each of them.
+    ''' </summary>
+    Public Const BridgePorts As Integer = 4
+    Public Shared BridgeIdleSeconds As Double = 10
+    Private ReadOnly mSeth As SethModule
+
+    ''' <summary>disk: the folder that the SETH USB module on the bridge ports has as its disk.</summary>
+    Public Sub New(Optional ByVal disk As String = "usbdisk")
+        mSeth = New SethModule(disk)
+    End Sub
+
+    ''' <summary>
+    ''' Command lines end in LF. After an OK to BRIDGEn the line goes to the SETH module until it
+    ''' has been idle for BridgeIdleSeconds.
+    ''' </summary>
     Private Sub Serve(ByVal client As TcpClient)
         Try
             Using client
                 Dim stream As NetworkStream = client.GetStream()
                 Dim line As New StringBuilder
-                Dim b As Integer = stream.ReadByte()
-                Do While b >= 0
-                    If b = 10 Then
-                        Dim reply As String = Answer(line.ToString().TrimEnd(ChrW(13)))
-                        Dim bytes As Byte() = Encoding.GetEncoding(28591).GetBytes(reply)
-                        stream.Write(bytes, 0, bytes.Length)
+                Dim bridgedSince As DateTime = DateTime.MinValue
+                Do
+                    If Not stream.DataAvailable Then
+                        If client.Client.Poll(0, SelectMode.SelectRead) AndAlso client.Available = 0 Then Exit Do
+                        If bridgedSince <> DateTime.MinValue AndAlso (DateTime.Now - bridgedSince).TotalSeconds > BridgeIdleSeconds Then bridgedSince = DateTime.MinValue
+                        Threading.Thread.Sleep(2)
+                        Continue Do
+                    End If
+                    Dim b As Integer = stream.ReadByte()
+                    If b < 0 Then Exit Do
+                    Dim reply As Byte() = Nothing
+                    If bridgedSince <> DateTime.MinValue Then
+                        bridgedSince = DateTime.Now
+                        SyncLock mLock
+                            reply = mSeth.Receive(CByte(b))
+                        End SyncLock
+                    ElseIf b = 10 Then
+                        Dim text As String = line.ToString().TrimEnd(ChrW(13))
+                        Dim r As String = Answer(text)
+                        If r = "OK" & vbCrLf AndAlso text.StartsWith("BRIDGE") Then bridgedSince = DateTime.Now
+                        reply = Encoding.GetEncoding(28591).GetBytes(r)
                         line.Clear()
                     Else
                         line.Append(ChrW(b))
                     End If
-                    b = stream.ReadByte()
+                    If reply IsNot Nothing Then stream.Write(reply, 0, reply.Length)
                 Loop
             End Using
         Catch ex As IOException
@@ -98,7 +132,14 @@ Public Class Instrument
                 Case "VER" : Return "VER," & Firmware & vbCrLf
                 Case "RELF" : Return "RELF," & Release & vbCrLf
                 Case "SN" : Return "SN: " & SerialNumber & vbCrLf
-                Case "READ" : Return "READ" & StabilityCode() & ",1," & Field(Gross - mTare) & Unit & vbCrLf
+                Case "READ"
+                    If mListRequest Then
+                        mListRequest = False
+                        Return "WEIGHLIST" & vbCrLf
+                    End If
+                    Return "READ" & StabilityCode() & ",1," & Field(Gross - mTare) & Unit & vbCrLf
+                Case "BRIDGE" : Return "BRIDGE:" & BridgePorts & vbCrLf
+                Case "BRIDGE1", "BRIDGE2", "BRIDGE3", "BRIDGE4" : Return "OK" & vbCrLf
                 Case "TARE"
                     If Not mStable OrElse Gross < 0 Then Return "ERR03" & vbCrLf
                     mTare = Gross
@@ -129,8 +170,8 @@ Public Class Instrument
     End Function
 
     ''' <summary>
-    ''' A console or file command: "w 12.5" sets the load, "u"/"s" the stability, "total" adds a
-    ''' closing record with the sum of the list's nets. Returns what to show.
+    ''' A console or file command: "w 12.5" sets the load, "u"/"s" the stability, "total" makes the
+    ''' last weighing the closing record of its group, "p" weighs, "list" asks for the list. Returns what to show.
     ''' </summary>
     Public Function Command(ByVal line As String) As String
         Dim words As String() = line.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
@@ -144,18 +185,24 @@ Public Class Instrument
                     If words.Length > 2 Then mStable = Not words(2).StartsWith("u", StringComparison.OrdinalIgnoreCase)
                 Case "u" : mStable = False
                 Case "s" : mStable = True
+                Case "p", "print"
+                    If Weighing().StartsWith("ERR") Then Return "no weighing: unstable or nothing on the platform"
+                Case "list" : mListRequest = True
                 Case "total"
-                    Dim total As Decimal = mTotal
-                    mTotal = 0
-                    mList.Add(ListRecord(mList.Count + 1, True, 0, 0, total))
+                    ' The last weighing closes its group: the program adds up the group's nets.
+                    If mList.Count > 0 Then
+                        Dim last As String = mList(mList.Count - 1)
+                        last = last.Substring(0, last.IndexOf("CRC=")).Replace("SCALE 1" & vbCrLf, "SCALE 1*" & vbCrLf)
+                        mList(mList.Count - 1) = WithCrc(last)
+                    End If
                 Case Else
-                    Return "commands: w <weight> [u], u, s, total, q"
+                    Return "commands: w <weight> [u], u, s, p, total, list, q"
             End Select
             Return "gross " & Field(Gross).Trim & " " & Unit & ", tare " & Field(mTare).Trim & ", net " & Field(Gross - mTare).Trim & IIf(mStable, " (stable)", " (unstable)")
         End SyncLock
     End Function
 
-    Private mTotal As Decimal
+    Private mListRequest As Boolean
 
     Private ReadOnly Property Gross() As Decimal
         Get
@@ -178,7 +225,6 @@ Public Class Instrument
         If Not mStable OrElse Gross <= 0 Then Return "ERR03" & vbCrLf
         mPid += 1
         Dim net As Decimal = Gross - mTare
-        mTotal += net
         mList.Add(ListRecord(mList.Count + 1, False, Gross, mTare, net))
         Return "PID" & StabilityCode() & ",1," & Field(Gross) & Unit & ",  " & Field(mTare) & Unit & ",00000-" & mPid.ToString("000000") & vbCrLf
     End Function
@@ -200,27 +246,30 @@ Public Class Instrument
             sb.Append("TARE " & Field(tare).Trim & " " & Unit & vbCrLf)
         End If
         sb.Append("NET " & Field(net).Trim & " " & Unit & vbCrLf)
+        Return WithCrc(sb.ToString())
+    End Function
+
+    Private Shared Function WithCrc(ByVal record As String) As String
         Dim sum As Integer = 0
-        For Each c As Char In sb.ToString()
+        For Each c As Char In record
             sum = (sum + AscW(c)) Mod 256
         Next
-        sb.Append("CRC=" & sum.ToString("X2") & vbCrLf)
-        Return sb.ToString()
+        Return record & "CRC=" & sum.ToString("X2") & vbCrLf
     End Function
 End Class
 
 Public Module Program
     ''' <summary>
-    ''' Instrument.exe [port [weight file]]: port 4001 and weight.txt in the current folder unless
-    ''' given.
+    ''' Instrument.exe [port [weight file [disk folder]]]: port 4001, weight.txt and usbdisk in the
+    ''' current folder unless given.
     ''' </summary>
     Public Function Main(ByVal args As String()) As Integer
         Dim port As Integer = 4001
         If args.Length > 0 Then port = Integer.Parse(args(0))
         Dim weightFile As String = If(args.Length > 1, args(1), "weight.txt")
-        Dim inst As New Instrument
+        Dim inst As New Instrument(If(args.Length > 2, args(2), "usbdisk"))
         port = inst.Listen(port)
-        Console.WriteLine("Instrument stand-in on 127.0.0.1:" & port & ", weight file " & Path.GetFullPath(weightFile))
+        Console.WriteLine("Instrument stand-in on 127.0.0.1:" & port & ", weight file " & Path.GetFullPath(weightFile) & ", USB disk " & Path.GetFullPath(If(args.Length > 2, args(2), "usbdisk")))
         Dim watcher As New Threading.Thread(Sub() Watch(inst, weightFile)) With {.IsBackground = True}
         watcher.Start()
         Do

@@ -125,7 +125,7 @@ Public Class InstrumentsTests
         inst.Command("total")
         Dim recs = Run(New CommCommandEepromRecords(port))
         Assert.Equal(0, recs.LastException.Number)
-        Assert.Equal(3, recs.NumRecords)
+        Assert.Equal(2, recs.NumRecords)
 
         Dim rec = Run(New CommCommand(port, "", "EERREC,001" & vbCrLf, 1000, CommCommand.CommPriority.Low, "CRC=(?<crc>[0-9A-F]{2})\r\n"))
         Dim lines As String() = rec.Response.Replace(vbLf, "").Split(vbCr)
@@ -133,10 +133,10 @@ Public Class InstrumentsTests
         Dim crcAt As Integer = rec.Response.IndexOf("CRC=")
         Dim sum As Integer = rec.Response.Substring(0, crcAt).Sum(Function(c) AscW(c)) Mod 256
         Assert.Equal(sum, Convert.ToInt32(rec.Response.Substring(crcAt + 4, 2), 16))
-        Dim closing = Run(New CommCommand(port, "", "EERREC,003" & vbCrLf, 1000, CommCommand.CommPriority.Low, "CRC=..\r\n"))
+        Dim closing = Run(New CommCommand(port, "", "EERREC,002" & vbCrLf, 1000, CommCommand.CommPriority.Low, "CRC=..\r\n"))
         Assert.Contains("SCALE 1*" & vbCrLf, closing.Response)
-        Assert.Contains("NET -2.00 kg" & vbCrLf, closing.Response)
-        Assert.Equal(31, Run(New CommCommand(port, "", "EERREC,004" & vbCrLf, 1000, CommCommand.CommPriority.Low, "CRC=..\r\n")).LastException.Number)
+        Assert.Contains("NET -9.50 kg" & vbCrLf, closing.Response)
+        Assert.Equal(31, Run(New CommCommand(port, "", "EERREC,003" & vbCrLf, 1000, CommCommand.CommPriority.Low, "CRC=..\r\n")).LastException.Number)
 
         Assert.Equal(0, Run(New CommCommandEepromFormat(port)).LastException.Number)
         Assert.Equal(39, Run(New CommCommandEepromRecords(port)).LastException.Number)
