@@ -600,7 +600,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
         End If
     End Sub
     Private Sub cmdGetVer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGetVer.Click
-        Dim Scale As New Dallaza.Instruments.Scale
+        Dim Scale As New WeighConsole.Scale
         manageW.StopWeiReq()
         Dim resp As String = Scale.GetVer(m_Serial)
         manageW.StartWeiReq()
@@ -819,7 +819,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
     ''' turn False when the timer elapses, which ends the wait.
     ''' </summary>
     Private Sub MakeZero()
-        Dim scale As New Dallaza.Instruments.Scale
+        Dim scale As New WeighConsole.Scale
         Dim timer As New System.Timers.Timer(1500)
         manageW.StopWeiReq()
         LabelW.Text = "Zero"
@@ -848,7 +848,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
         ZeroFunction()
     End Sub
     Private Sub MakeTare()
-        Dim scale As New Dallaza.Instruments.Scale
+        Dim scale As New WeighConsole.Scale
         Dim timer As New System.Timers.Timer(1500)
         manageW.StopWeiReq()
         LabelW.Text = "Tare"
@@ -935,6 +935,11 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
     ''' nothing.
     ''' </summary>
     Private Sub manageW_GotPID(ByVal resp As String) Handles manageW.GotPID
+        ' Raised on the timer's thread: the keystrokes and the error signal run on the UI thread.
+        If InvokeRequired Then
+            Invoke(New Action(Of String)(AddressOf manageW_GotPID), resp)
+            Return
+        End If
         If resp <> "" Then
             Select Case SerialConf.Footer
                 Case "CR"

@@ -45,8 +45,9 @@ Partial Public Class Instrument
     ''' </summary>
     Public Property FormatPassword As Integer
 
-    Public Sub New()
-        Me.New(Path.Combine(Path.GetDirectoryName(GetType(Instrument).Assembly.Location), DataFile))
+    ''' <summary>disk: the folder that the SETH USB module on the bridge ports has as its disk.</summary>
+    Public Sub New(Optional ByVal disk As String = "usbdisk")
+        Me.New(disk, Path.Combine(Path.GetDirectoryName(GetType(Instrument).Assembly.Location), DataFile))
     End Sub
 
     ''' <summary>
@@ -54,7 +55,8 @@ Partial Public Class Instrument
     ''' sections VERSION (OIML), ARCHIVE (ARCS), SETUP (attribute size: the flash bytes) and RAM
     ''' (INTERVAL from and to: addresses after the flash).
     ''' </summary>
-    Public Sub New(ByVal file As String)
+    Public Sub New(ByVal disk As String, ByVal file As String)
+        mSeth = New SethModule(disk)
         Dim doc As New XmlDocument
         doc.Load(file)
         Dim size As Integer = 0
