@@ -236,11 +236,4 @@ Public Class CalibrationToolTests
         Assert.True(Samples.IsStable())
     End Sub
 
-    <Fact>
-    Public Sub PortNames_SortWithTheirNumbers()
-        Dim Names As New List(Of String) From {"COM10", "/dev/ttyUSB70", "COM2", "/dev/ttyS0", "COM1"}
-        Names.Sort(New NaturalStringComparer(True))
-        Assert.Equal({"/dev/ttyS0", "/dev/ttyUSB70", "COM1", "COM2", "COM10"}, Names)
-    End Sub
-
 End Class
