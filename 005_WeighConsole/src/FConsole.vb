@@ -625,6 +625,9 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
     End Sub
 
     Private Sub FConsole_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+        ' The tray icon leaves with the window: under Mono a tray icon still shown at exit keeps
+        ' the process from ending.
+        ntfTray.Visible = False
         If HotKeyLstn IsNot Nothing Then
             HotKeyLstn.Dispose()
         End If

@@ -75,6 +75,18 @@ Public Class WeighConsoleTests
         Assert.False(sc.Stable)
     End Sub
 
+    <Fact>
+    Public Sub GlobalHotKeyListener_RegistersTheKeyAndRaisesHotKeyMatchOnItsMessage()
+        Dim hk As New GlobalHotKeyListener(GlobalHotKeyListener.HotKeyModifierFlags.MOD_CONTROL, Keys.F9)
+        Dim matched As Integer = 0
+        AddHandler hk.HotKeyMatch, Sub() matched += 1
+        Dim wndProc As MethodInfo = GetType(GlobalHotKeyListener).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
+        wndProc.Invoke(hk, {Message.Create(hk.Handle, GlobalHotKeyListener.WM_HOTKEY, IntPtr.Zero, IntPtr.Zero)})
+        wndProc.Invoke(hk, {Message.Create(hk.Handle, &H100, IntPtr.Zero, IntPtr.Zero)})
+        Assert.Equal(1, matched)
+        hk.Dispose()
+    End Sub
+
     <Theory>
     <InlineData("", False, "12.50")>
     <InlineData("", True, "12.50 kg")>
