@@ -270,4 +270,44 @@ Public Class WeighConsoleTests
         Assert.Equal(2030, Directory.GetLastWriteTime(Path.Combine(disk, "NEW")).Year)
         Directory.Delete(disk, True)
     End Sub
+
+    ''' <summary>
+    ''' The USB drive window on a module already bridged (-B -C): it lists the disk, and a file
+    ''' dropped on the list is copied to the disk under its 8.3 name.
+    ''' </summary>
+    <Fact>
+    Public Sub FUSBKey_ListsTheDiskAndCopiesADroppedFile()
+        Dim disk As String = NewDisk()
+        Dim inst As New Instrument(disk)
+        Dim port As SerialPort = Connect(inst)
+        Assert.Equal(0, Run(New CommCommandToBridegmode(port, 1)).LastException.Number)
+        Assert.True(Run(New CommCommandSwitchSeth(port)).CommandState)
+        Dim dict As New Dallaza.Dictionary.Dictionary(Path.Combine(Application.StartupPath, "none.ini"), "English")
+        Dim form As New FUSBKey(dict, port, True, False, 0, True, -1, False)
+        form.Show()
+        Dim list As ListView = Control(Of ListView)(form, "lsvFile")
+        Dim names = Function() list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
+        Dim t0 As DateTime = DateTime.Now
+        Do Until names().Contains("README.TXT")
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+            Assert.True((DateTime.Now - t0).TotalSeconds < 30, "no listing")
+        Loop
+        Assert.Equal({"DATA", "ALONGN~1.TXT", "README.TXT"}, names())
+
+        Dim dropped As String = Path.Combine(Path.GetTempPath(), "Dropped weighs " & Path.GetFileName(disk) & ".csv")
+        File.WriteAllText(dropped, "1;1;20.00;kg")
+        Dim drop As MethodInfo = GetType(FUSBKey).GetMethod("lsvFile_DragDrop", BindingFlags.Instance Or BindingFlags.NonPublic)
+        drop.Invoke(form, {list, New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Do Until names().Contains("DROPPE~1.CSV")
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+            Assert.True((DateTime.Now - t0).TotalSeconds < 60, "dropped file not listed")
+        Loop
+        Assert.Equal("1;1;20.00;kg", File.ReadAllText(Path.Combine(disk, "DROPPE~1.CSV")))
+        form.Close()
+        port.Close()
+        File.Delete(dropped)
+        Directory.Delete(disk, True)
+    End Sub
 End Class
