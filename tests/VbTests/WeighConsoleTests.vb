@@ -184,6 +184,8 @@ Public Class WeighConsoleTests
         form.Close()
         wm.Dispose()
         port.Close()
+        File.Delete(csv)
+        File.Delete(xls)
     End Sub
 
     ''' <summary>The SETH USB module behind the instrument's bridge, as FUSBKey reaches it.</summary>
