@@ -75,6 +75,18 @@ Public Class WeighConsoleTests
         Assert.False(sc.Stable)
     End Sub
 
+    <Fact>
+    Public Sub GlobalHotKeyListener_RegistersTheKeyAndRaisesHotKeyMatchOnItsMessage()
+        Dim hk As New GlobalHotKeyListener(GlobalHotKeyListener.HotKeyModifierFlags.MOD_CONTROL, Keys.F9)
+        Dim matched As Integer = 0
+        AddHandler hk.HotKeyMatch, Sub() matched += 1
+        Dim wndProc As MethodInfo = GetType(GlobalHotKeyListener).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
+        wndProc.Invoke(hk, {Message.Create(hk.Handle, GlobalHotKeyListener.WM_HOTKEY, IntPtr.Zero, IntPtr.Zero)})
+        wndProc.Invoke(hk, {Message.Create(hk.Handle, &H100, IntPtr.Zero, IntPtr.Zero)})
+        Assert.Equal(1, matched)
+        hk.Dispose()
+    End Sub
+
     <Theory>
     <InlineData("", False, "12.50")>
     <InlineData("", True, "12.50 kg")>
@@ -172,6 +184,8 @@ Public Class WeighConsoleTests
         form.Close()
         wm.Dispose()
         port.Close()
+        File.Delete(csv)
+        File.Delete(xls)
     End Sub
 
     ''' <summary>The SETH USB module behind the instrument's bridge, as FUSBKey reaches it.</summary>
@@ -256,6 +270,46 @@ Public Class WeighConsoleTests
         Assert.Equal(SethUsb.SETHUSB_RESULT.RES_OK, usb.SetTime(New DateTime(2030, 1, 2, 3, 4, 5)))
         Assert.Equal(SethUsb.SETHUSB_RESULT.RES_OK, usb.CreateDirectory("NEW"))
         Assert.Equal(2030, Directory.GetLastWriteTime(Path.Combine(disk, "NEW")).Year)
+        Directory.Delete(disk, True)
+    End Sub
+
+    ''' <summary>
+    ''' The USB drive window on a module already bridged (-B -C): it lists the disk, and a file
+    ''' dropped on the list is copied to the disk under its 8.3 name.
+    ''' </summary>
+    <Fact>
+    Public Sub FUSBKey_ListsTheDiskAndCopiesADroppedFile()
+        Dim disk As String = NewDisk()
+        Dim inst As New Instrument(disk)
+        Dim port As SerialPort = Connect(inst)
+        Assert.Equal(0, Run(New CommCommandToBridegmode(port, 1)).LastException.Number)
+        Assert.True(Run(New CommCommandSwitchSeth(port)).CommandState)
+        Dim dict As New Dallaza.Dictionary.Dictionary(Path.Combine(Application.StartupPath, "none.ini"), "English")
+        Dim form As New FUSBKey(dict, port, True, False, 0, True, -1, False)
+        form.Show()
+        Dim list As ListView = Control(Of ListView)(form, "lsvFile")
+        Dim names = Function() list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
+        Dim t0 As DateTime = DateTime.Now
+        Do Until names().Contains("README.TXT")
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+            Assert.True((DateTime.Now - t0).TotalSeconds < 30, "no listing")
+        Loop
+        Assert.Equal({"DATA", "ALONGN~1.TXT", "README.TXT"}, names())
+
+        Dim dropped As String = Path.Combine(Path.GetTempPath(), "Dropped weighs " & Path.GetFileName(disk) & ".csv")
+        File.WriteAllText(dropped, "1;1;20.00;kg")
+        Dim drop As MethodInfo = GetType(FUSBKey).GetMethod("lsvFile_DragDrop", BindingFlags.Instance Or BindingFlags.NonPublic)
+        drop.Invoke(form, {list, New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Do Until names().Contains("DROPPE~1.CSV")
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+            Assert.True((DateTime.Now - t0).TotalSeconds < 60, "dropped file not listed")
+        Loop
+        Assert.Equal("1;1;20.00;kg", File.ReadAllText(Path.Combine(disk, "DROPPE~1.CSV")))
+        form.Close()
+        port.Close()
+        File.Delete(dropped)
         Directory.Delete(disk, True)
     End Sub
 End Class
