@@ -89,7 +89,7 @@ Public Class ByteAsciiEncoding
             End If
         End If
 
-        ret = CInt("&H" + toconv)
+        ret = CLng("&H" + toconv)
 
         ret = ret + add
 
@@ -129,7 +129,7 @@ Public Class ByteAsciiEncoding
     ''' and an all-zero pattern returns 0.
     ''' </summary>
     Public Shared Function BytesToFloatNumber(ByVal ByteAsciiString As String) As Double
-        Dim valsingle As Integer = CInt(ByteAsciiEncoding.BytesToNumber(ByteAsciiString, "0"))
+        Dim valsingle As Integer = CInt(ByteAsciiEncoding.BytesToNumber(ByteAsciiString, "0", True))
         Dim ret As Double = 0
 
         If valsingle = 0 Then
@@ -161,6 +161,7 @@ Public Class ByteAsciiEncoding
 
         Dim sign = valdouble And Long.MinValue
         Dim exponent = valdouble And &H7FF0000000000000L
+        exponent = exponent \ &H10000000000000L
         exponent -= 1023
         Dim mantis As Double = valdouble And &HFFFFFFFFFFFFFL
         mantis *= 2 ^ -52
