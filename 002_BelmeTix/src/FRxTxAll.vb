@@ -228,7 +228,8 @@ Public Class FRxTxAll
                     Else
                         MessageBox.Show(FMain.Dictionary.GetText("TXT_TXALL_SUCCESSFULLY", DTXT_TXALL_SUCCESSFULLY), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
-                    If (MessageBox.Show(FMain.Dictionary.GetText("TXT_ASK_EXIT_SETUP", DTXT_ASK_EXIT_SETUP), Dallaza.Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes) Then
+                    ' Only the formats of a scale with Motorola support are written in setup mode.
+                    If (mPv.Scale.MotorolaSupport AndAlso MessageBox.Show(FMain.Dictionary.GetText("TXT_ASK_EXIT_SETUP", DTXT_ASK_EXIT_SETUP), Dallaza.Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes) Then
                         ExitSetup()
                     End If
                 Case TXALL_RESULT.TXALL_RESULT_NO_FORMAT
