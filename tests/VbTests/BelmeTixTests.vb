@@ -70,7 +70,7 @@ End Class
 ''' <summary>
 ''' DataManager with the System.Data.OleDb stand-in, on a database made from 002's schema
 ''' (SQL/BelmeTix.sql) and named in Configuration.xml beside the program, running the Jet SQL that
-''' the model classes write.
+''' the model classes write; and the transfer dialog, whose formats keep their rows there.
 ''' </summary>
 Public Class BelmeTixDatabaseTests
     Implements IDisposable
@@ -121,6 +121,37 @@ Public Class BelmeTixDatabaseTests
         Assert.Null(dm.ExecuteQuery("SELECT * FROM NOROWS"))
         Assert.NotEqual("", DataManager.DBErrorMessage)
         dm.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The transfer dialog's timer reads the selected format from the instrument once (a format
+    ''' never written is its end row, 300), then enables OK, which a click here presses.
+    ''' </summary>
+    <Fact>
+    Public Sub FRxTxAll_TimerReceivesTheSelectedFormatThenEnablesOk()
+        FMain.CommunicationPort = InstrumentsTests.Connect(New StandIn.Instrument)
+        Try
+            Dim pvs As New PrintVectors
+            pvs.Add(New PrintVector With {.ID = 1, .Scale = New Scale, .Name = "Ticket", .Number = 5})
+            Dim f As New FRxTxAll("", "Print format", "", "Receiving print format {0}...", "", False)
+            Dim click As New Timer With {.Interval = 100, .Enabled = True}
+            Dim deadline As Date = Now.AddSeconds(30)
+            AddHandler click.Tick, Sub()
+                                       Dim ok As Button = CType(f.AcceptButton, Button)
+                                       If ok.Enabled AndAlso pvs.ReceivedItem(1) IsNot Nothing Then
+                                           ok.PerformClick()
+                                       ElseIf Now > deadline Then
+                                           f.Close()
+                                       End If
+                                   End Sub
+            Assert.True(f.ReceiveSelected(pvs))
+            click.Dispose()
+            Assert.Equal(5, pvs.ReceivedItem(1).Number)
+            Assert.Equal(300, pvs.ReceivedItem(1).PrintRows(0).Value)
+            Assert.Null(pvs.ReceivedItem(2))
+        Finally
+            FMain.CommunicationPort = Nothing
+        End Try
     End Sub
 
 End Class
