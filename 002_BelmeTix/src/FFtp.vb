@@ -151,7 +151,15 @@ Partial Public Class FFtp
       Dim sValues As String() = Value.Replace(ChrW(13), "").Replace(ChrW(10), "").Split(" "c)
       Dim oValue As String
       Dim oException As Exception
+      Dim fields As String() = Value.Split(New Char() {" "c, ChrW(13), ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
 
+      If fields.Length >= 9 AndAlso fields(0).Length = 10 Then
+        ' A Unix server's line: permissions, links, owner, group, size, month, day, time or year, name.
+        Size = Integer.Parse(fields(4))
+        Name = fields(fields.Length - 1)
+        Date.TryParse(fields(5) & " " & fields(6) & If(fields(7).Contains(":"), "", " " & fields(7)), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, LastUpdateDate)
+        Exit Sub
+      End If
       For Each oValue In sValues
         If oValue.Length = 8 AndAlso oValue.IndexOf("-") > -1 Then
           Try

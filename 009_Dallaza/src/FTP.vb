@@ -222,8 +222,8 @@ Public Class FTP
             memDir = Me.GetInfo(intDataPort) 'DataTransfer
             strFN = System.Text.Encoding.ASCII.GetString(memDir.ToArray, 0, memDir.Length)
 
-            'ASK SERVER WHETHER INITIATING FILE TRANSFER!
-            strTmp = Me.GetResponse()
+            'ASK SERVER WHETHER INITIATING FILE TRANSFER! (A fast server's 226 may have come with its 1xx.)
+            If Not strTmp.Contains(vbLf & "226 ") Then strTmp = Me.GetResponse()
             If strTmp.Substring(0, 4) <> "150 " Then
                 RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
             End If
@@ -391,7 +391,7 @@ Public Class FTP
         Try
             Me.FtpCommand("TYPE I")
             intDPort = Me.cmdPasv2Port()
-            Me.FtpCommand("RETR " & strFile)
+            Dim strReply As String = Me.FtpCommand("RETR " & strFile)
             memFile = Me.OtherPortGet(intDPort, intSize)
             'Write datastream to disk
             Dim bteIn() As Byte 'Byte used to receive the data stream
@@ -401,7 +401,7 @@ Public Class FTP
             Dim fsOut As System.IO.FileStream = System.IO.File.OpenWrite(strDest)
             fsOut.Write(bteIn, 0, bteIn.Length)
             fsOut.Close()
-            If Me.GetResponse().Substring(0, 4) <> "226 " Then
+            If Not strReply.Contains(vbLf & "226 ") AndAlso Me.GetResponse().Substring(0, 4) <> "226 " Then
                 RaiseEvent ErrorOccured(EC.DownUpLoadFailure, "Transfer failure!")
             End If
         Catch ex As Exception

@@ -1,0 +1,171 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+Imports Microsoft.Win32
+Imports Xunit
+
+''' <summary>
+''' BelmeTix's jobs beside the instrument: the application update (003's UpdateManager), the driver
+''' archive's version, the FTP client (009's FTP) against Debian's pyftpdlib server started on a
+''' loopback port, and FError's report.
+''' </summary>
+Public Class BelmeTixMoreTests
+
+    Private Const INTERNET_SETTINGS As String = "Software\Microsoft\Windows\CurrentVersion\Internet Settings"
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    ''' <summary>
+    ''' A loopback HTTP proxy that answers every request with body(request line), one per connection.
+    ''' </summary>
+    Private Shared Function StartProxy(ByVal port As Integer, ByVal body As Func(Of String, String)) As TcpListener
+        Dim listener As New TcpListener(IPAddress.Loopback, port)
+        listener.Start()
+        Dim t As New Thread(Sub()
+                                Try
+                                    Do
+                                        Using client As TcpClient = listener.AcceptTcpClient()
+                                            Dim stream As NetworkStream = client.GetStream()
+                                            Dim reader As New StreamReader(stream)
+                                            Dim request As String = reader.ReadLine()
+                                            Do While reader.ReadLine() <> ""
+                                            Loop
+                                            Dim content As Byte() = Text.Encoding.UTF8.GetBytes(body(request))
+                                            Dim head As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Length: " & content.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                                            stream.Write(head, 0, head.Length)
+                                            stream.Write(content, 0, content.Length)
+                                        End Using
+                                    Loop
+                                Catch ex As Exception
+                                End Try
+                            End Sub)
+        t.IsBackground = True
+        t.Start()
+        Return listener
+    End Function
+
+    ''' <summary>
+    ''' UpdateManager reaches its fixed server through the proxy of the user's Internet settings, which
+    ''' getProxy reads; the test points that setting at its own loopback proxy, which serves the
+    ''' update folder's listing.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateManager_ChoosesTheNewestUpdateOfTheListing()
+        Dim port As Integer = FreePort()
+        Dim requests As New List(Of String)
+        Dim listing As String = "<a href=""/Updater/Tool/Update_2.9.zip"">Update_2.9.zip</a> <a href=""/Updater/Tool/Update_2.10.zip"">" &
+            "Update_2.10.zip</a> <a href=""/Updater/Other/Update_7.0.zip"">Update_7.0.zip</a> <a href=""/Updater/Tool/Setup_3.0.zip"">Setup_3.0.zip</a>"
+        Dim proxy As TcpListener = StartProxy(port, Function(request)
+                                                        SyncLock requests
+                                                            requests.Add(request)
+                                                        End SyncLock
+                                                        Return If(request.Contains("/Updater/Tool/"), listing, "<html></html>")
+                                                    End Function)
+        Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey(INTERNET_SETTINGS)
+        Dim oldEnable As Object = key.GetValue("ProxyEnable")
+        Dim oldServer As Object = key.GetValue("ProxyServer")
+        Try
+            key.SetValue("ProxyEnable", 1)
+            key.SetValue("ProxyServer", "127.0.0.1:" & port)
+            Updater.UpdateManager.ApplicationName = "Tool"
+            Assert.Equal("2.10", Updater.UpdateManager.getLastPublishVersion().ToString())
+            Assert.Contains("GET " & Updater.UpdateManager.ApplicationFolder_Cloud & " ", requests(requests.Count - 1))
+            Updater.UpdateManager.ApplicationVersion = "2.9"
+            Assert.True(Updater.UpdateManager.CheckNewVersion())
+            Updater.UpdateManager.ApplicationVersion = "2.10"
+            Assert.False(Updater.UpdateManager.CheckNewVersion())
+            ' With no server there is no new version.
+            proxy.Stop()
+            Updater.UpdateManager.ApplicationVersion = "1.0"
+            Assert.False(Updater.UpdateManager.CheckNewVersion())
+        Finally
+            If oldEnable Is Nothing Then key.DeleteValue("ProxyEnable", False) Else key.SetValue("ProxyEnable", oldEnable)
+            If oldServer Is Nothing Then key.DeleteValue("ProxyServer", False) Else key.SetValue("ProxyServer", oldServer)
+            key.Close()
+            proxy.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A driver archive name_vX.Y.Z.zip holds its Version.xml, whose three numbers the import compares
+    ''' with the name's before CopyDriverFiles lays the driver over Setups.
+    ''' </summary>
+    <Fact>
+    Public Sub DriverZip_VersionXmlIsReadAndTheDriverCopiedOverSetups()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "drv" & Guid.NewGuid().ToString("N"))
+        Dim zipFile As String = Path.Combine(dir, "STANDIN_v1.2.10.zip")
+        Directory.CreateDirectory(dir)
+        Try
+            Using zip As New Ionic.Zip.ZipFile()
+                zip.AddEntry("Version.xml", "<XMLVersionFile><Version>1.2.10</Version><DateRevision>12/15/26</DateRevision></XMLVersionFile>")
+                zip.AddEntry("Sub/NEW.XML", "<x/>")
+                zip.Save(zipFile)
+            End Using
+            Dim extracted As String = Path.Combine(dir, "SetupsUpdate")
+            Using zip As New Ionic.Zip.ZipFile(zipFile)
+                zip.ExtractAll(extracted)
+            End Using
+            Dim xfv As BelmeTix.XMLVersionFile = BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(extracted, "Version.xml"))
+            Assert.True(xfv.ExistRevision)
+            Assert.Equal({1, 2, 10}, {xfv.MajorVersion, xfv.MinorVersion, xfv.SubVersion})
+            Assert.False(BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(dir, "none.xml")).ExistRevision)
+            Dim setups As String = Path.Combine(dir, "Setups")
+            Assert.True(BelmeTix.FMain.CopyDriverFiles(extracted, setups))
+            Assert.Equal("1.2.10", BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(setups, "Version.xml")).Version)
+            Assert.True(File.Exists(Path.Combine(setups, "Sub", "NEW.XML")))
+            Assert.False(BelmeTix.FMain.CopyDriverFiles(Path.Combine(dir, "none"), setups))
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' FFtp's client: anonymous login, the webupdate folder's listing and a download, against
+    ''' Debian's pyftpdlib server on a loopback port.
+    ''' </summary>
+    <Fact>
+    Public Sub Ftp_ListsAndDownloadsTheWebupdateFolder()
+        Dim root As String = Path.Combine(Path.GetTempPath(), "ftp" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(root, "webupdate"))
+        Dim content As Byte() = New Byte(100000) {}
+        Dim rnd As New Random(15)
+        rnd.NextBytes(content)
+        File.WriteAllBytes(Path.Combine(root, "webupdate", "MODEL.diz"), content)
+        File.WriteAllText(Path.Combine(root, "webupdate", "MODEL010203EN.XML"), "<x/>")
+        Dim port As Integer = FreePort()
+        Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p " & port & " -d """ & root & """") With {
+            .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+        Try
+            Dim ftp As Dallaza.FTP = Nothing
+            For i As Integer = 1 To 50
+                ftp = New Dallaza.FTP(IPAddress.Loopback, port)
+                If ftp.Connected Then Exit For
+                Thread.Sleep(100)
+            Next
+            Assert.True(ftp.Connected)
+            ftp.IdVerify("anonymous", "")
+            Assert.StartsWith("250", ftp.FtpCommand("CWD webupdate"))
+            Dim listing As String = ftp.DirList("..")
+            Assert.Contains("MODEL.diz", listing)
+            Assert.Contains("MODEL010203EN.XML", listing)
+            Dim target As String = Path.Combine(root, "MODEL.diz")
+            ftp.FtpGetFile("MODEL.diz", target, content.Length)
+            Assert.Equal(content, File.ReadAllBytes(target))
+            ' The connection still answers after the transfer.
+            Assert.Contains("MODEL.diz", ftp.DirList(".."))
+            ftp.Close()
+        Finally
+            server.Kill()
+            server.WaitForExit()
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
+End Class
