@@ -233,7 +233,7 @@ Public Class Attachment
         ' Description and type come from the path and overwrite any values set earlier. For
         ' example, "C:\docs\report.v2.pdf" gives "report.v2.pdf" and "pdf". A path with no dot
         ' gives an empty type.
-        Dim p() As String = mFilePath.Split("\"c)
+        Dim p() As String = mFilePath.Split("\"c, "/"c)
         mDescription = p(p.Length - 1)
         p = mFilePath.Split("."c)
         mType = CStr(IIf(p.Length > 1, p(p.Length - 1), ""))
@@ -368,8 +368,8 @@ Public Class Attachment
                 ' This write time is the baseline for detecting changes.
                 Dim FmoDate As Date = fi.LastWriteTime
 
-                ' Now, launch the application associated with EXT
-                Dim pr As System.Diagnostics.Process = System.Diagnostics.Process.Start(fp)
+                ' Now, launch the application associated with EXT (Mono's shell execute runs no document)
+                Dim pr As System.Diagnostics.Process = System.Diagnostics.Process.Start(FMain.FindFileAssociation(mType), """" & fp & """")
                 ' Process.Start returns Nothing when no new process was started. In that case
                 ' there is no wait and no save prompt, and the temp copy stays on disk.
                 If Not pr Is Nothing Then
