@@ -311,14 +311,15 @@ Partial Public Class UData
     End Function
 
     Public Sub DeleteItem()
-
+        ' Read before the question: on Mono the focus does not come back to the list when it closes.
+        Dim lv_focused As Boolean = LVData.Focused
         If MessageBox.Show(Me, FMain.Dictionary.GetText("TXT_ASK_DELETE_ITEMS", DTXT_ASK_DELETE_ITEMS), _
                           FMain.Dictionary.GetText("TXT_DELITEM", DTXT_DELITEM), MessageBoxButtons.YesNo, _
                            MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
             Try
                 ' With the list focused, every selected list item is deleted. Otherwise only the
                 ' current object is deleted.
-                If LVData.Focused Then
+                If lv_focused Then
                     If LVData.SelectedItems.Count > 0 Then
                         SetSelectedObjects()
                     Else
