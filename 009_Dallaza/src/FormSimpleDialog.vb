@@ -42,16 +42,19 @@ Public Class FormSimpleDialog
         Me.grpSeparator.Size = New Size(349, 8)
         Me.grpSeparator.TabIndex = 0
         Me.grpSeparator.TabStop = False
+        Me.grpSeparator.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         Me.cmdOk.Location = New Point(201, 160)
         Me.cmdOk.Name = "cmdOk"
         Me.cmdOk.Size = New Size(75, 23)
         Me.cmdOk.TabIndex = 1
         Me.cmdOk.Text = "&Ok"
+        Me.cmdOk.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         Me.cmdCancel.Location = New Point(282, 160)
         Me.cmdCancel.Name = "cmdCancel"
         Me.cmdCancel.Size = New Size(75, 23)
         Me.cmdCancel.TabIndex = 2
         Me.cmdCancel.Text = "&Cancel"
+        Me.cmdCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         Me.ClientSize = New Size(365, 191)
         Me.Controls.Add(Me.grpSeparator)
         Me.Controls.Add(Me.cmdOk)
