@@ -952,7 +952,7 @@ Public Class FScale
   End Sub
 
   Private Sub cmdConsole_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdConsole.Click
-    Process.Start(Application.StartupPath & "\WeighConsole.exe")
+    Process.Start(IO.Path.Combine(Application.StartupPath, "WeighConsole.exe"))
   End Sub
 
 #End Region

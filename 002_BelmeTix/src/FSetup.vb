@@ -1892,8 +1892,8 @@ Public Class FSetup
                 ' Models marked Weight06 use CalibrationTool from calibII with no arguments and no
                 ' shared block; the setup is read again from the scale afterwards.
                 If weighter Then
-                    VarAsm.StartInfo.FileName = Application.StartupPath & "\calibII\CalibrationTool.exe"
-                    myWorkingDir = Application.StartupPath & "\calibII"
+                    VarAsm.StartInfo.FileName = IO.Path.Combine(Application.StartupPath, "calibII", "CalibrationTool.exe")
+                    myWorkingDir = IO.Path.Combine(Application.StartupPath, "calibII")
                 ElseIf evolution Then
                     VarAsm.StartInfo.Arguments = "-S SharedMem -D " & lp_pname
                 Else
