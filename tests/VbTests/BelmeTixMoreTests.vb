@@ -168,4 +168,54 @@ Public Class BelmeTixMoreTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' FError's report after an unhandled exception: LastException.xml and a zip beside the program of
+    ''' the database, Configuration.xml, Port.xml and LastException.xml. Its closing message box is
+    ''' closed by a timer.
+    ''' </summary>
+    <Fact>
+    Public Sub ErrorReport_ZipsTheDatabaseTheSettingsAndTheException()
+        Dim dir As String = Application.StartupPath
+        Dim made As New List(Of String)
+        For Each name As String In {"data.mdb", "Configuration.xml", "Port.xml"}
+            Dim f As String = Path.Combine(dir, name)
+            If Not File.Exists(f) Then
+                File.WriteAllText(f, If(name = "data.mdb", "db", "<" & Path.GetFileNameWithoutExtension(name) & "/>"))
+                made.Add(f)
+            End If
+        Next
+        Dim before As String() = Directory.GetFiles(dir, "Error*.zip")
+        Dim closer As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If TypeOf form IsNot BelmeTix.FError Then form.Close()
+                                    Next
+                                End Sub
+        Dim report As New BelmeTix.FError()
+        Try
+            closer.Start()
+            report.GetType().GetMethod("btnReport_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(report, {Nothing, EventArgs.Empty})
+            closer.Stop()
+            Dim zips As String() = Directory.GetFiles(dir, "Error*.zip").Except(before).ToArray()
+            Assert.Single(zips)
+            made.Add(zips(0))
+            made.Add(Path.Combine(dir, "LastException.xml"))
+            Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(zips(0))
+                Assert.Equal({"Configuration.xml", "LastException.xml", "Port.xml", "data.mdb"}, zip.EntryFileNames.OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
+                Using ms As New MemoryStream()
+                    zip("LastException.xml").Extract(ms)
+                    Dim xml As XDocument = XDocument.Parse(Text.Encoding.UTF8.GetString(ms.ToArray()))
+                    Assert.Equal(Application.StartupPath, xml.Root.Element("path").Value)
+                    Assert.NotNull(xml.Root.Element("stacktrace"))
+                End Using
+            End Using
+        Finally
+            closer.Dispose()
+            report.Dispose()
+            For Each f As String In made
+                File.Delete(f)
+            Next
+        End Try
+    End Sub
+
 End Class
