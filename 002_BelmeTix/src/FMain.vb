@@ -601,13 +601,15 @@ Public Class FMain
             PrepareDatabase(cfg.DatabasePath)
             DataManager.ReconnectDb()
         End If
+        ' The old body goes first: on Mono, disposing a WebBrowser stops the engine of every one
+        ' made before it, and only a new one starts it again.
         Dim old As UData = UData1
+        Me.Controls.Remove(old)
+        old.Dispose()
         UData1 = New UData
         UData1.Dock = DockStyle.Fill
         Me.Controls.Add(UData1)
         Me.Controls.SetChildIndex(UData1, 0)
-        Me.Controls.Remove(old)
-        old.Dispose()
         StartBody()
     End Sub
 
