@@ -16,6 +16,7 @@ Public Class BelmeTixJobsTests
     Private ReadOnly mExport As String = Path.Combine(Path.GetTempPath(), "belmetix_export_" & Guid.NewGuid().ToString("N") & ".mdb")
     Private ReadOnly mTemplate As String = Path.Combine(Application.StartupPath, "emptydb.md")
     Private ReadOnly mMain As FMain
+    Private mHost As Form
 
     Public Sub New()
         File.WriteAllBytes(mTemplate, New Byte() {})
@@ -36,6 +37,8 @@ Public Class BelmeTixJobsTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' No window is left open: on Mono, disposing a WebBrowser stops those still open.
+        If mHost IsNot Nothing Then mHost.Dispose()
         mMain.Dispose()
         If DataManager.DM IsNot Nothing Then DataManager.DM.Close()
         For Each f As String In {Path.Combine(Application.StartupPath, "Configuration.xml"), mTemplate, mDatabase, mExport}
@@ -48,10 +51,10 @@ Public Class BelmeTixJobsTests
     ''' then gets its father and texts, and reads the customers and the tree from the database.
     ''' </summary>
     Private Function StartBodyAndReadTree() As TreeNode
-        Dim host As New Form
+        mHost = New Form
         Dim body As New UData With {.Dock = DockStyle.Fill}
-        host.Controls.Add(body)
-        host.Show()
+        mHost.Controls.Add(body)
+        mHost.Show()
         body.MyFather = mMain
         body.Dictionary = FMain.Dictionary
         body.Initialize()
