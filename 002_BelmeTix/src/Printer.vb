@@ -1698,7 +1698,7 @@ Partial Public Class Printer
             filesrands = Directory.GetFiles(prands)
             If Not filesrands Is Nothing AndAlso filesrands.Length > 0 Then
                 For Each prfile As String In filesrands
-                    Dim strarr() As String = prfile.Split(New String() {"\"}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim strarr() As String = prfile.Split(New String() {"\", "/"}, StringSplitOptions.RemoveEmptyEntries)
                     Dim onlyname As String = strarr(strarr.Length - 1)
                     onlyname = onlyname.ToUpper(CultureInfo.InvariantCulture)
                     If onlyname.Length > 4 AndAlso onlyname.Substring((onlyname.Length - 4), 4) = ".INI" Then
