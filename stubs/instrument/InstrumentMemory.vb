@@ -8,7 +8,7 @@
 '   ARCS  RREC,a,nnnn  WREC,a,nnnn,value,cs  FREC,a,ffff,nnnn  RBLK,v,iiii  WBLK,v,iiii,ssss,VVVV
 '   FORMAT,n|ON|OFF  GETMOT[,oooo,cc]  SETMOT,aaaa,data|END  HEADEN[,e,c]  HEADER,n[,ff,text]
 ' ERR02 for data it has not (no such archive, record, format or address), ERR03 for what needs
-' setup mode outside it, ERR06 for a wrong checksum, ERR07 for a wrong password.
+' setup mode outside it (headings are taken outside it too), ERR06 for a wrong checksum, ERR07 for a wrong password.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
@@ -190,8 +190,9 @@ Partial Public Class Instrument
                 Dim value As Integer
                 If Not mRows.TryGetValue(key, value) Then value = 300 ' the end row: a format never written is empty
                 Return line & "," & value.ToString("X4")
+            Case "HEADEN", "HEADER" : Return Headings(line, parts) ' also outside setup mode, until the next turn-off
         End Select
-        Dim setupOnly As String() = {"CLEAR", "SAVESETUP", "VERS", "SETS", "AREA", "G2", "S2", "S8", "UNLOCK", "FORMAT", "GETMOT", "SETMOT", "HEADEN", "HEADER"}
+        Dim setupOnly As String() = {"CLEAR", "SAVESETUP", "VERS", "SETS", "AREA", "G2", "S2", "S8", "UNLOCK", "FORMAT", "GETMOT", "SETMOT"}
         If Array.IndexOf(setupOnly, cmd) < 0 Then Return "ERR01"
         If Not mInSetup Then Return "ERR03"
         Select Case cmd
@@ -230,8 +231,7 @@ Partial Public Class Instrument
                 mFormat = n
                 mPending = Nothing
                 Return "OK"
-            Case "GETMOT", "SETMOT" : Return Mot(parts)
-            Case Else : Return Headings(line, parts)
+            Case Else : Return Mot(parts)
         End Select
     End Function
 

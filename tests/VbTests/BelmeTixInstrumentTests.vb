@@ -205,7 +205,6 @@ Public Class BelmeTixInstrumentTests
     Public Sub Headers_GetGivesBackSet()
         Dim inst As New Instrument
         Dim port As SerialPort = InstrumentsTests.Connect(inst)
-        Assert.Equal(3, Run(New CommCommandHeadersGetEnabling(port)).LastException.Number)
         Run(New CommCommandGotoSetup(port))
         Assert.Equal(0, Run(New CommCommandHeadersSetEnabling(port) With {.Enabling = 2, .Count = 3}).LastException.Number)
         Dim enabling = Run(New CommCommandHeadersGetEnabling(port))
