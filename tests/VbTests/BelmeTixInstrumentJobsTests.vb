@@ -26,7 +26,7 @@ Public Class BelmeTixInstrumentJobsTests
             dm.ExecuteCommand(statement)
         Next
         dm.ExecuteCommand("INSERT INTO CUSTOMERS (CST_NAME) VALUES ('Shop')")
-        dm.ExecuteCommand("INSERT INTO SCALES (ID_CST, SCL_SN, SCL_VERSION, SCL_INSLANGUAGE, SCL_INSLANGUAGEDESC) VALUES (1, 'Counter', '" & Relf & "', 1252, 'THERMAL')")
+        dm.ExecuteCommand("INSERT INTO SCALES (ID_CST, SCL_SN, SCL_VERSION, SCL_INSLANGUAGE, SCL_INSLANGUAGEDESC) VALUES (1, 'Counter', '" & Relf & "', 1252, 'STANDIN')")
         dm.Close()
         Dim cfg As New Dallaza.Configuration With {.DatabasePath = mDatabase}
         cfg.SerializeConfiguration()
@@ -97,7 +97,7 @@ Public Class BelmeTixInstrumentJobsTests
     End Sub
 
     Private Function TicketFormat() As PrintVector
-        Dim pv As New PrintVector With {.Scale = New Scale(1), .Name = "Ticket", .Number = 3, .Printer = "THERMAL"}
+        Dim pv As New PrintVector With {.Scale = New Scale(1), .Name = "Ticket", .Number = 3, .Printer = "STANDIN"}
         pv.SetRows("TOTAL@[13]" & vbLf)
         Return pv
     End Function
@@ -127,7 +127,7 @@ Public Class BelmeTixInstrumentJobsTests
         Dim show, noFormat As Boolean
         Assert.True(sent.Write(mPort, 3, False, False, show, 0))
         Dim received As New PrintVector With {.Scale = New Scale(1), .Name = "Ticket"}
-        Assert.True(received.Read(mPort, 3, "THERMAL", False, False, noFormat, show, 0))
+        Assert.True(received.Read(mPort, 3, "STANDIN", False, False, noFormat, show, 0))
         Assert.False(noFormat)
         Assert.Equal(sent.PrintRows.Cast(Of PrintRow).Select(Function(r) r.Value), received.PrintRows.Cast(Of PrintRow).Select(Function(r) r.Value))
     End Sub
@@ -142,7 +142,7 @@ Public Class BelmeTixInstrumentJobsTests
         sent(1).Text = "MARKET@[13]"
         sent(1).Font = "1"
         sent(2).Text = "MAIN ROAD 1"
-        Assert.True(sent.Write(mPort, "THERMAL"))
+        Assert.True(sent.Write(mPort, "STANDIN"))
         Dim got As New Header
         Assert.True(got.Read(mPort))
         Assert.Equal({2, Header.HeaderEnabling.EnableAllTotalization}, {got.Number, CInt(got.Enabled)})
