@@ -196,6 +196,52 @@ Public Class FRxTxAll
         End If
     End Sub
 
+    ''' <summary>
+    ''' Runs the transfer once the dialog shows: a receive fills the list and enables OK (saved
+    ''' and closed at once with SaveAndClose), a transmit shows its result and closes.
+    ''' </summary>
+    Private Sub tmrRxAll_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrRxAll.Tick
+        tmrRxAll.Enabled = False
+        If (mRx) Then
+            Dim onprog As PrintVector.OnProgressEventHandler = New PrintVector.OnProgressEventHandler(AddressOf OnProgress)
+            Dim chgvec As PrintVectors.ChangeVectorEventHandler = New PrintVectors.ChangeVectorEventHandler(AddressOf ChangeVector)
+            Dim rxvec As PrintVectors.ReceivedVectorEventHandler = New PrintVectors.ReceivedVectorEventHandler(AddressOf ReceivedVector)
+            If (mSelected) Then
+                mObjectCollection.ReceiveSelected(onprog, chgvec, rxvec)
+            Else
+                mObjectCollection.ReceiveAll(onprog, chgvec, rxvec, mPrinter, mRxIndexes, mRxDisplay)
+            End If
+            mWorking = False
+            cmdOk.Enabled = True
+            btnEdit.Enabled = (lstItems.Items.Count > 0)
+            btnDelete.Enabled = btnEdit.Enabled
+            If (mSaveAndClose) Then
+                cmdOk.PerformClick()
+            End If
+        Else
+            Dim result As TXALL_RESULT = TxAll()
+            mWorking = False
+            Select Case result
+                Case TXALL_RESULT.TXALL_RESULT_OK
+                    If (mStopWorking) Then
+                        MessageBox.Show(FMain.Dictionary.GetText("TXT_TXALL_STOPPED", DTXT_TXALL_STOPPED), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Else
+                        MessageBox.Show(FMain.Dictionary.GetText("TXT_TXALL_SUCCESSFULLY", DTXT_TXALL_SUCCESSFULLY), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    End If
+                    If (MessageBox.Show(FMain.Dictionary.GetText("TXT_ASK_EXIT_SETUP", DTXT_ASK_EXIT_SETUP), Dallaza.Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes) Then
+                        ExitSetup()
+                    End If
+                Case TXALL_RESULT.TXALL_RESULT_NO_FORMAT
+                    MessageBox.Show(String.Format(FMain.Dictionary.GetText("TXT_PRN_NO_FORMAT", DTXT_PRN_NO_FORMAT), mLastTxFormat), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Case TXALL_RESULT.TXALL_RESULT_NOT_ALLOWED
+                    MessageBox.Show(FMain.Dictionary.GetText("TXT_PRN_EXC_3", DTXT_PRN_EXC_3), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Case TXALL_RESULT.TXALL_RESULT_ERROR
+                    MessageBox.Show(FMain.Dictionary.GetText("TXT_TXALL_ERROR", DTXT_TXALL_ERROR), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Select
+            Me.Close()
+        End If
+    End Sub
+
     Public Sub ReceiveAll(ByVal objcollection As Object, ByVal rx_indexes As List(Of Integer))
         mObjectCollection = objcollection
         mRx = True
