@@ -502,7 +502,7 @@ Partial Public Class UData
 
         EndProgress()
     End Sub
-    Private Sub RTFData_KeyPress_1(sender As Object, e As KeyPressEventArgs)
+    Private Sub RTFData_KeyPress_1(sender As Object, e As KeyPressEventArgs) Handles RTFData.KeyPress
         RTFData.SelectionColor = COLOR_TEXT
         ' This timestamp holds back the preview timer while the user keeps typing.
         mLastKeyPressTime = DateAndTime.Timer

@@ -97,6 +97,14 @@ Partial Public Class UData
         If Not classAbilitated Then
           mSelectedObject = node.Tag
         End If
+        ' A right-click resets the selection to this one object, before the menu shows: on Mono
+        ' its command runs inside Show. Collection is 1-based, and later code reads item 1.
+        If mSelectedObjects Is Nothing Then
+          mSelectedObjects = New Collection
+        Else
+          mSelectedObjects.Clear()
+        End If
+        mSelectedObjects.Add(mSelectedObject)
         MNU = mSelectedObject.Menu(False)
         If MNU IsNot Nothing OrElse TypeOf mSelectedObject Is PrintVector OrElse TypeOf mSelectedObject Is PrintVectors Then
           ' Basic and DisplayFormat are tested before the generic branch, which takes every other
@@ -138,14 +146,6 @@ Partial Public Class UData
           mLVMenu = False
           MNU.Show(TVData, p)
         End If
-        ' A right-click resets the selection to this one object. Collection is 1-based, and later
-        ' code reads item 1.
-        If mSelectedObjects Is Nothing Then
-          mSelectedObjects = New Collection
-        Else
-          mSelectedObjects.Clear()
-        End If
-        mSelectedObjects.Add(mSelectedObject)
       End If
     End If
   End Sub
