@@ -1271,7 +1271,7 @@ Public Class PrintVector
                     Dim scmd As CommCommandGetMot
                     Do
                         switchingspeed = False
-                        scmd = New CommCommandGetMot(m_Serial, False, length Mod 16, length \ 16 * 16)
+                        scmd = New CommCommandGetMot(m_Serial, False, length Mod 16, (length \ 16) * 16)
                         scmd.StartAndWaitTimeOut()
                         mException = New PrintVectorException(scmd.LastException.Number, "GETMOT")
                         Select Case scmd.LastException.Number

@@ -98,7 +98,7 @@ Public Class BelmeTixInstrumentJobsTests
 
     Private Function TicketFormat() As PrintVector
         Dim pv As New PrintVector With {.Scale = New Scale(1), .Name = "Ticket", .Number = 3, .Printer = "STANDIN"}
-        pv.SetRows("TOTAL@[13]" & vbLf)
+        pv.SetRows("TOTAL 12.50@[13]" & vbLf)
         Return pv
     End Function
 
@@ -114,11 +114,12 @@ Public Class BelmeTixInstrumentJobsTests
         InstrumentsTests.Run(New CommCommandSetFormat(mPort, 3))
         Dim length As Integer = InstrumentsTests.Run(New CommCommandGetMot(mPort, True)).Length
         Dim stream As String = InstrumentsTests.Run(New CommCommandGetMot(mPort, False, length, 0)).Stream
-        Assert.Equal("54004F00540041004C000D000A002C01", stream)
+        Assert.Equal("54004F00540041004C00200031003200" & "2E00350030000D000A002C01", stream)
     End Sub
 
     ''' <summary>
-    ''' A print format transmitted and received back (FRxTxAll's jobs) has the rows sent.
+    ''' A print format transmitted and received back (FRxTxAll's jobs) has the rows sent, also those
+    ''' past the last full line of 16 bytes.
     ''' </summary>
     <Fact>
     Public Sub PrintFormat_TransmittedIsReceivedBack()
