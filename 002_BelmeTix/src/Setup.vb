@@ -277,7 +277,7 @@ Public Class Setup
             ' it holds name (8), release (2), subrelease (2) and bugrelease (2), so only name,
             ' release and subrelease are compared. A SetupScale shorter than 12 characters
             ' throws here, and Update needs at least 14.
-            Dim scale_code As String = m_Scale.Version.Obfuscated_Version.Substring(10, 8) + m_Scale.Version.Obfuscated_Version.Substring(4, 4)
+            Dim scale_code As String = m_Scale.Version.ay.Substring(10, 8) + m_Scale.Version.ay.Substring(4, 4)
             Dim setup_code As String = m_SetupScale.Substring(0, 12)
             If scale_code <> setup_code Then
                 ' Codes are shown as the first 10 characters, a dot, then the last 2.
@@ -1947,7 +1947,7 @@ handle_frame:
         End If
 
         'update setup code
-        Dim ss As String = m_Scale.Version.Obfuscated_Version.Substring(10, 8) + m_Scale.Version.Obfuscated_Version.Substring(4, 6)
+        Dim ss As String = m_Scale.Version.ay.Substring(10, 8) + m_Scale.Version.ay.Substring(4, 6)
         ' The stored code has 14 characters. Its first 12 are what EditItem compares with the
         ' current scale, so this setup no longer triggers the update prompt.
         SetupScale = ss
