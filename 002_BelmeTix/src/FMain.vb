@@ -369,11 +369,31 @@ Public Class FMain
 
     Private Sub FMain_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
         StartBody()
+        If mApplicationArguments IsNot Nothing AndAlso mApplicationArguments.Length > 0 AndAlso File.Exists(mApplicationArguments(0)) Then
+            SendSetupFile()
+            Return
+        End If
         Dim cfg As Configuration = Configuration.DeSerializeConfiguration()
         If cfg.AutoUpdate AndAlso Product.NetUpdate Then
             CheckApplicationUpdate(Nothing)
             CheckDriverUpdate(False, Nothing)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The command-line send mode, BelmeTix.exe SETUPFILE [SAVE]: the setup file that FSetup exports
+    ''' (.xml or .mot) is sent to the instrument on the port, and saved there with SAVE; the program
+    ''' then closes, and MMain returns 1 when the send failed.
+    ''' </summary>
+    Private Sub SendSetupFile()
+        mSendSetup = True
+        Dim sc As New Scale
+        If sc.Version.Read(CommunicationPort) Then
+            Dim f As New FSetup With {.XmlToImport = mApplicationArguments(0), .SendAfterLoad = True, .SaveAfterSend = Array.IndexOf(mApplicationArguments, "SAVE") > 0}
+            f.EDIT(sc, New Setup(sc))
+            mSetupSendSuccess = f.SendSuccess
+        End If
+        Me.Close()
     End Sub
 
     ''' <summary>
