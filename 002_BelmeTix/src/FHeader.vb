@@ -172,7 +172,7 @@ Public Class FHeader
         cboFont3.SelectedIndex = Integer.Parse(THeader(3).Font) - 1
         cboFont4.SelectedIndex = Integer.Parse(THeader(4).Font) - 1
 
-        EnableModifies((THeader.Name <> "") And (THeader.Notes <> ""))
+        EnableModifies((THeader.Name <> "") Or (THeader.Notes <> ""))
         ' Runs last, so Save is enabled only when LoadPrinters replaced the stored printer, and
         ' not by the control updates above.
         EnableSave(mFlag)
