@@ -12,20 +12,6 @@ Imports Xunit
 ''' </summary>
 Public Class WeighConsoleTests
 
-    Private Shared Function Connect(ByVal inst As Instrument) As SerialPort
-        Dim rs As New Rs232 With {.CommunicationMedia = Rs232.ComMedia.Com_Socket, .Port = 0,
-            .IPAddress = "127.0.0.1", .TCPPort = inst.Listen(0)}
-        Return New SerialPort(rs)
-    End Function
-
-    Private Shared Function Run(Of T As CommCommand)(ByVal cmd As T) As T
-        cmd.Start()
-        Do Until cmd.Done
-            Threading.Thread.Sleep(10)
-        Loop
-        Return cmd
-    End Function
-
     ''' <summary>The next reading that WeighManagement raises and that the test does not skip.</summary>
     Private Shared Function NextReading(ByVal readings As Concurrent.BlockingCollection(Of String), ByVal skip As String) As String
         Dim r As String = Nothing
@@ -38,7 +24,7 @@ Public Class WeighConsoleTests
     <Fact>
     Public Sub WeighManagement_RaisesTheLiveWeightTheListRequestAndDashWhenTheScaleIsGone()
         Dim inst As New Instrument
-        Dim port As SerialPort = Connect(inst)
+        Dim port As SerialPort = InstrumentsTests.Connect(inst)
         inst.Command("w 12.5")
         Dim readings As New Concurrent.BlockingCollection(Of String)
         Dim wm As New WeighManagement(port)
@@ -57,7 +43,7 @@ Public Class WeighConsoleTests
     <Fact>
     Public Sub Scale_ZeroAndTareChangeTheWeightThatIsRead()
         Dim inst As New Instrument
-        Dim port As SerialPort = Connect(inst)
+        Dim port As SerialPort = InstrumentsTests.Connect(inst)
         Dim sc As New Scale
         inst.Command("w 1.5")
         sc.MakeZero(port)
@@ -112,9 +98,9 @@ Public Class WeighConsoleTests
     <Fact>
     Public Sub WeighManagement_AlibiRequest_GivesTheFieldsOfThePidRecord()
         Dim inst As New Instrument
-        Dim port As SerialPort = Connect(inst)
+        Dim port As SerialPort = InstrumentsTests.Connect(inst)
         inst.Command("w 12.5")
-        Run(New CommCommandTare(port))
+        InstrumentsTests.Run(New CommCommandTare(port))
         inst.Command("w 15")
         Dim pids As New Concurrent.BlockingCollection(Of String)
         Dim wm As New WeighManagement(port)
@@ -146,7 +132,7 @@ Public Class WeighConsoleTests
     <Fact>
     Public Sub FWeighList_ReadsTheListWithTotalsAndSavesCsvAndXls()
         Dim inst As New Instrument
-        Dim port As SerialPort = Connect(inst)
+        Dim port As SerialPort = InstrumentsTests.Connect(inst)
         For Each c As String In {"w 20", "p", "w 30.5", "p", "total", "w 12.5", "p"}
             inst.Command(c)
         Next
@@ -190,9 +176,9 @@ Public Class WeighConsoleTests
 
     ''' <summary>The SETH USB module behind the instrument's bridge, as FUSBKey reaches it.</summary>
     Private Shared Function Bridge(ByVal inst As Instrument, ByVal disk As String) As SethUsb
-        Dim port As SerialPort = Connect(inst)
-        Assert.Equal(0, Run(New CommCommandToBridegmode(port, 1)).LastException.Number)
-        Assert.True(Run(New CommCommandSwitchSeth(port)).CommandState)
+        Dim port As SerialPort = InstrumentsTests.Connect(inst)
+        Assert.Equal(0, InstrumentsTests.Run(New CommCommandToBridegmode(port, 1)).LastException.Number)
+        Assert.True(InstrumentsTests.Run(New CommCommandSwitchSeth(port)).CommandState)
         Return New SethUsb(port)
     End Function
 
@@ -281,9 +267,9 @@ Public Class WeighConsoleTests
     Public Sub FUSBKey_ListsTheDiskAndCopiesADroppedFile()
         Dim disk As String = NewDisk()
         Dim inst As New Instrument(disk)
-        Dim port As SerialPort = Connect(inst)
-        Assert.Equal(0, Run(New CommCommandToBridegmode(port, 1)).LastException.Number)
-        Assert.True(Run(New CommCommandSwitchSeth(port)).CommandState)
+        Dim port As SerialPort = InstrumentsTests.Connect(inst)
+        Assert.Equal(0, InstrumentsTests.Run(New CommCommandToBridegmode(port, 1)).LastException.Number)
+        Assert.True(InstrumentsTests.Run(New CommCommandSwitchSeth(port)).CommandState)
         Dim dict As New Dallaza.Dictionary.Dictionary(Path.Combine(Application.StartupPath, "none.ini"), "English")
         Dim form As New FUSBKey(dict, port, True, False, 0, True, -1, False)
         form.Show()
