@@ -2056,8 +2056,8 @@ cont:
         sw.WriteLine("</Vectors>")
         sw.Close()
 
-        ' The report opens in whatever program the shell has registered for .xml files.
-        Process.Start(Application.StartupPath & "\PrintFormat.xml")
+        ' The report opens in the program associated with .xml files (Mono's shell execute runs no document).
+        Process.Start(FMain.FindFileAssociation("xml"), """" & Path.Combine(Application.StartupPath, "PrintFormat.xml") & """")
 
         Return r
     End Function

@@ -150,7 +150,7 @@ Public Class PrintTable
         writer.WriteLine("</Records>")
         writer.WriteLine("</Archive>")
         writer.Close()
-        Process.Start(Application.StartupPath & "\PrintArchive.xml")
+        Process.Start(FMain.FindFileAssociation("xml"), """" & Path.Combine(Application.StartupPath, "PrintArchive.xml") & """")
     End Sub
 
     ''' <summary>

@@ -181,7 +181,7 @@ Partial Public Class Instrument
             Case "RBLK", "WBLK"
                 Dim vector As Integer = Integer.Parse(parts(1))
                 Dim index As Integer = Integer.Parse(parts(2))
-                If vector < 0 OrElse vector > 100 OrElse index < 0 OrElse index > 511 Then Return "ERR02"
+                If vector < 0 OrElse (vector > 100 AndAlso vector <> 199) OrElse index < 0 OrElse index > 511 Then Return "ERR02" ' 199: a Basic app's rows (format 200, one lower)
                 Dim key As String = vector & "," & index
                 If cmd = "WBLK" Then
                     mRows(key) = Convert.ToInt32(parts(4), 16)
@@ -226,7 +226,7 @@ Partial Public Class Instrument
             Case "FORMAT"
                 If parts(1) = "ON" OrElse parts(1) = "OFF" Then Return "OK"
                 Dim n As Integer = Integer.Parse(parts(1))
-                If n < 1 OrElse n > 100 Then Return "ERR02"
+                If n < 1 OrElse (n > 100 AndAlso n <> 200) Then Return "ERR02" ' 200: a Basic app
                 If FormatPassword <> 0 AndAlso Not mUnlocked Then Return "ERR07"
                 mFormat = n
                 mPending = Nothing

@@ -134,6 +134,42 @@ Public Class BelmeTixInstrumentJobsTests
     End Sub
 
     ''' <summary>
+    ''' The preview of a format holding a print variable of the driver (PRINTMACROS), as UData's
+    ''' FilterMacro expands it, drawn by the printer definition with its font.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintFormat_WithAPrintVariableIsPreviewed()
+        Dim sc As New Scale(1)
+        sc.LoadMacros()
+        Dim found As Boolean
+        Dim text As String = "ARTICLE " & sc.MacroPreview(600, 2, vbCrLf, found) & vbCrLf
+        Assert.True(found)
+        Assert.Equal("ARTICLE APPLES" & vbCrLf, text)
+        Dim p As New Printer("STANDIN")
+        p.ParseBlocks(p.FilterCommands(text))
+        Using bmp As New Bitmap(p.PrintoutSize.Width, p.PrintoutSize.Height), g As Graphics = Graphics.FromImage(bmp)
+            p.Preview(g)
+            Assert.Contains(Enumerable.Range(0, bmp.Width * bmp.Height), Function(i) bmp.GetPixel(i Mod bmp.Width, i \ bmp.Width).R < 128)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A Basic app, vector BASIC_VECTOR, transmitted as FRxTxAll does and received back, has the
+    ''' text sent.
+    ''' </summary>
+    <Fact>
+    Public Sub BasicApp_TransmittedIsReceivedBack()
+        InstrumentsTests.Run(New CommCommandGotoSetup(mPort))
+        Dim sent As New Basic With {.Scale = New Scale(1), .Name = "App", .Number = PrintVector.BASIC_VECTOR, .Term = "LF", .Printer = "GENERIC STANDARD ASCII", .Raw = True}
+        sent.SetRows("PRINT ""HELLO""" & vbLf & "END")
+        Dim show, noFormat As Boolean
+        Assert.True(sent.Write(mPort, PrintVector.BASIC_VECTOR, False, False, show, 0))
+        Dim received As New Basic With {.Scale = New Scale(1), .Name = "App", .Printer = sent.Printer, .Raw = True}
+        Assert.True(received.Read(mPort, PrintVector.BASIC_VECTOR, sent.Printer, False, False, noFormat, show, 0))
+        Assert.Equal(sent.Data, received.Data)
+    End Sub
+
+    ''' <summary>
     ''' FHeader's send and get, outside setup mode as well: the enabling, the count and the four lines, control
     ''' characters written as @[n], come back as sent.
     ''' </summary>
