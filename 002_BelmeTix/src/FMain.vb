@@ -893,6 +893,9 @@ Public Class FMain
 
     Private Sub StartDownload(ByVal source As String, ByVal destination As String, ByVal is_driver As Boolean)
         If mDownloader IsNot Nothing AndAlso mDownloader.Downloading Then
+            ' This download starts once the one under way has ended, after that one's own handlers.
+            AddHandler mDownloader.DownloadCompleted, Sub(d) StartDownload(source, destination, is_driver)
+            AddHandler mDownloader.DownloadError, Sub(d, c) StartDownload(source, destination, is_driver)
             Exit Sub
         End If
         mDownloadFile = destination

@@ -96,6 +96,8 @@ Public Class FWait
 
     Private Sub CloseMeExe()
         Close()
+        ' Mono ignores the close of a form outside the active modal dialog (FConfiguration's import).
+        Dispose()
     End Sub
 
     ''' <summary>

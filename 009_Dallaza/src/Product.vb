@@ -235,7 +235,7 @@ Public Shared Sub LoadProduct()
             End If
             s = d.GetText("IMAGE", "")
             If s <> "" Then
-                Dim img As String = Application.StartupPath + "\Customization\" + s
+                Dim img As String = System.IO.Path.Combine(Application.StartupPath, "Customization", s)
                 If System.IO.File.Exists(img) Then
                     ' A Bitmap built from a file keeps that file locked while the Bitmap is
                     ' alive.
@@ -244,7 +244,7 @@ Public Shared Sub LoadProduct()
             End If
             s = d.GetText("BACKIMAGE", "")
             If s <> "" Then
-                Dim img As String = Application.StartupPath + "\Customization\" + s
+                Dim img As String = System.IO.Path.Combine(Application.StartupPath, "Customization", s)
                 If System.IO.File.Exists(img) Then
                     mProductBackImage = New Bitmap(img)
                 End If
@@ -280,7 +280,7 @@ Public Shared Sub LoadProduct()
             mFax = d.GetText("FAX", "")
             s = d.GetText("WCSKIN", "")
             If s <> "" Then
-                Dim img As String = Application.StartupPath + "\Customization\" + s
+                Dim img As String = System.IO.Path.Combine(Application.StartupPath, "Customization", s)
                 If System.IO.File.Exists(img) Then
                     Try
                         mWCSkin = New Bitmap(img)

@@ -32,8 +32,12 @@ Public Class DallazaTests
         Assert.False(Directory.Exists(folder))
         Directory.CreateDirectory(folder)
         Try
+            Using logo As New Bitmap(3, 2)
+                logo.Save(Path.Combine(folder, "logo.png"), Imaging.ImageFormat.Png)
+            End Using
             File.WriteAllText(Path.Combine(folder, "customization.ini"),
                 "[PRODUCT]" & vbCrLf & "NAME=Weigh Suite" & vbCrLf & "COMPANY=Acme" & vbCrLf &
+                "IMAGE=logo.png" & vbCrLf & "BACKIMAGE=logo.png" & vbCrLf & "WCSKIN=logo.png" & vbCrLf &
                 "WC_WEIGHT_LOC=120, 40" & vbCrLf & "WC_ZERO_LOC=3,-4" & vbCrLf & "WC_TARE_SIZE=80,x" & vbCrLf &
                 "NETUPDATE=False" & vbCrLf)
             ResetProduct()
@@ -46,6 +50,7 @@ Public Class DallazaTests
             Assert.Equal(New Point(-1, -1), Dallaza.Product.WCZeroKeyLocation)
             Assert.Equal(New Size(-1, -1), Dallaza.Product.WCTareKeySize)
             Assert.False(Dallaza.Product.NetUpdate)
+            Assert.Equal({New Size(3, 2), New Size(3, 2), New Size(3, 2)}, {Dallaza.Product.ProductImage.Size, Dallaza.Product.ProductBackImage.Size, Dallaza.Product.WCSkin.Size})
         Finally
             Directory.Delete(folder, True)
             ResetProduct()
