@@ -95,7 +95,8 @@ Public Class BelmeTixMoreTests
 
     ''' <summary>
     ''' A driver archive name_vX.Y.Z.zip holds its Version.xml, whose three numbers the import compares
-    ''' with the name's before CopyDriverFiles lays the driver over Setups.
+    ''' with the name's before CopyDriverFiles lays the driver over Setups, where Setup.XmlSetupFile then
+    ''' finds its .xml file for a scale of that version.
     ''' </summary>
     <Fact>
     Public Sub DriverZip_VersionXmlIsReadAndTheDriverCopiedOverSetups()
@@ -106,6 +107,7 @@ Public Class BelmeTixMoreTests
             Using zip As New Ionic.Zip.ZipFile()
                 zip.AddEntry("Version.xml", "<XMLVersionFile><Version>1.2.10</Version><DateRevision>12/15/26</DateRevision></XMLVersionFile>")
                 zip.AddEntry("Sub/NEW.XML", "<x/>")
+                zip.AddEntry("NEWDRV010203EN.xml", "<x/>")
                 zip.Save(zipFile)
             End Using
             Dim extracted As String = Path.Combine(dir, "SetupsUpdate")
@@ -116,13 +118,18 @@ Public Class BelmeTixMoreTests
             Assert.True(xfv.ExistRevision)
             Assert.Equal({1, 2, 10}, {xfv.MajorVersion, xfv.MinorVersion, xfv.SubVersion})
             Assert.False(BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(dir, "none.xml")).ExistRevision)
-            Dim setups As String = Path.Combine(dir, "Setups")
+            Dim setups As String = Path.Combine(Application.StartupPath, "Setups")
             Assert.True(BelmeTix.FMain.CopyDriverFiles(extracted, setups))
             Assert.Equal("1.2.10", BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(setups, "Version.xml")).Version)
             Assert.True(File.Exists(Path.Combine(setups, "Sub", "NEW.XML")))
             Assert.False(BelmeTix.FMain.CopyDriverFiles(Path.Combine(dir, "none"), setups))
+            Dim scale As New BelmeTix.Scale With {.Version = New BelmeTix.Version With {.ay = "0100010203NEWDRV  EN001100111111"}}
+            Assert.Equal(Application.StartupPath & "\Setups\NEWDRV010203EN.xml", New BelmeTix.Setup(scale).XmlSetupFile())
         Finally
             Directory.Delete(dir, True)
+            Directory.Delete(Path.Combine(Application.StartupPath, "Setups", "Sub"), True)
+            File.Delete(Path.Combine(Application.StartupPath, "Setups", "Version.xml"))
+            File.Delete(Path.Combine(Application.StartupPath, "Setups", "NEWDRV010203EN.xml"))
         End Try
     End Sub
 
