@@ -468,13 +468,13 @@ Public Class Setup
             inst_search_paths(XML_SEARCH_PATHS.INST_PATH_N) = path_inst_setup + m_Scale.LinkedInstrument(False).Trim + ".XML"
         End If
 
-        ' After the loop, i equals NUM_SEARCH when nothing was found, hence the range check
-        ' before indexing.
         ' Drivers that updates, imports and downloads write end in .xml: where no .XML name exists, its .xml form is read.
         For i = 0 To XML_SEARCH_PATHS.NUM_SEARCH - 1
             If search_paths(i) <> "" AndAlso Not IO.File.Exists(search_paths(i)) Then search_paths(i) = IO.Path.ChangeExtension(search_paths(i), ".xml")
             If inst_search_paths(i) <> "" AndAlso Not IO.File.Exists(inst_search_paths(i)) Then inst_search_paths(i) = IO.Path.ChangeExtension(inst_search_paths(i), ".xml")
         Next i
+        ' After the loop, i equals NUM_SEARCH when nothing was found, hence the range check
+        ' before indexing.
         For i = 0 To XML_SEARCH_PATHS.NUM_SEARCH - 1
             If IO.File.Exists(search_paths(i)) Then
                 Exit For
