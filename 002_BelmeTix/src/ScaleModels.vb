@@ -203,6 +203,8 @@ Public Class ScaleModels
             doc.Load(textreader)
         Catch ex As Exception
             Return False
+        Finally
+            textreader.Close()
         End Try
 
         Try

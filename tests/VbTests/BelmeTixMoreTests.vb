@@ -134,6 +134,26 @@ Public Class BelmeTixMoreTests
     End Sub
 
     ''' <summary>
+    ''' FScale's model list reads every driver file of Setups, Version.xml too, through
+    ''' ScaleModels.ReadVersionInfo; the installed version is still read afterwards.
+    ''' </summary>
+    <Fact>
+    Public Sub ScaleModels_ReadVersionInfoLeavesVersionXmlReadable()
+        Dim setups As String = Path.Combine(Application.StartupPath, "Setups")
+        File.WriteAllText(Path.Combine(setups, "Version.xml"), "<XMLVersionFile><Version>1.0.0</Version></XMLVersionFile>")
+        Try
+            Dim vers As String = "", mver As String = "", lang As String = "", update As Boolean
+            For Each f As String In Directory.GetFiles(setups, "*.xml")
+                BelmeTix.ScaleModels.ReadVersionInfo("STANDIN", f, Path.GetFileName(f), vers, mver, lang, update)
+            Next
+            Assert.Equal("STANDIN010203EN", vers)
+            Assert.Equal("1.0.0", BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(setups, "Version.xml")).Version)
+        Finally
+            File.Delete(Path.Combine(setups, "Version.xml"))
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' FFtp's client: anonymous login, the webupdate folder's listing and a download, against
     ''' Debian's pyftpdlib server on a loopback port.
     ''' </summary>
