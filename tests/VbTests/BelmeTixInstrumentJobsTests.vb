@@ -19,12 +19,7 @@ Public Class BelmeTixInstrumentJobsTests
     Private ReadOnly mPort As SerialPort
 
     Public Sub New()
-        File.WriteAllBytes(mDatabase, New Byte() {})
-        Dim dm As New DataManager(mDatabase)
-        Dim schema As String = String.Join(vbLf, File.ReadAllLines(Path.Combine(Application.StartupPath, "SQL", "BelmeTix.sql")).Where(Function(l) Not l.TrimStart().StartsWith("--")))
-        For Each statement As String In schema.Split(";"c).Where(Function(s) s.Trim() <> "")
-            dm.ExecuteCommand(statement)
-        Next
+        Dim dm As DataManager = BelmeTixDatabaseTests.CreateDatabase(mDatabase)
         dm.ExecuteCommand("INSERT INTO CUSTOMERS (CST_NAME) VALUES ('Shop')")
         dm.ExecuteCommand("INSERT INTO SCALES (ID_CST, SCL_SN, SCL_VERSION, SCL_INSLANGUAGE, SCL_INSLANGUAGEDESC) VALUES (1, 'Counter', '" & Relf & "', 1252, 'STANDIN')")
         dm.Close()

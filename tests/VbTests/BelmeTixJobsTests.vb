@@ -19,13 +19,7 @@ Public Class BelmeTixJobsTests
     Private mHost As Form
 
     Public Sub New()
-        File.WriteAllBytes(mTemplate, New Byte() {})
-        Dim dm As New DataManager(mTemplate)
-        Dim schema As String = String.Join(vbLf, File.ReadAllLines(Path.Combine(Application.StartupPath, "BelmeTix.sql")).Where(Function(l) Not l.TrimStart().StartsWith("--")))
-        For Each statement As String In schema.Split(";"c).Where(Function(s) s.Trim() <> "")
-            dm.ExecuteCommand(statement)
-        Next
-        dm.Close()
+        BelmeTixDatabaseTests.CreateDatabase(mTemplate).Close()
         File.Copy(mTemplate, mDatabase)
         Dim cfg As New Dallaza.Configuration With {.DatabasePath = mDatabase}
         cfg.SerializeConfiguration()

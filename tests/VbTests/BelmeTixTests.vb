@@ -77,15 +77,22 @@ Public Class BelmeTixDatabaseTests
 
     Private ReadOnly mDatabase As String = Path.Combine(Path.GetTempPath(), "belmetix_" & Guid.NewGuid().ToString("N") & ".mdb")
 
-    Public Sub New()
-        File.WriteAllBytes(mDatabase, New Byte() {})
-        Dim dm As New DataManager(mDatabase)
+    ''' <summary>
+    ''' A new database made from 002's schema, left open for the caller's rows.
+    ''' </summary>
+    Friend Shared Function CreateDatabase(ByVal database As String) As DataManager
+        File.WriteAllBytes(database, New Byte() {})
+        Dim dm As New DataManager(database)
         Dim schema As String = String.Join(vbLf, File.ReadAllLines(Path.Combine(Application.StartupPath, "BelmeTix.sql")).Where(Function(l) Not l.TrimStart().StartsWith("--")))
         For Each statement As String In schema.Split(";"c).Where(Function(s) s.Trim() <> "")
             dm.ExecuteCommand(statement)
             Assert.Equal("", DataManager.DBErrorMessage)
         Next
-        dm.Close()
+        Return dm
+    End Function
+
+    Public Sub New()
+        CreateDatabase(mDatabase).Close()
         Dim cfg As New Dallaza.Configuration With {.DatabasePath = mDatabase}
         cfg.SerializeConfiguration()
     End Sub
