@@ -180,7 +180,7 @@ Public Class ArchiveStructure
     End Sub
 
     ''' <summary>
-    ''' With no matching row every member keeps its default, including ID 0. Index is not loaded.
+    ''' With no matching row every member keeps its default, including ID 0. Index is loaded too.
     ''' </summary>
     Public Sub New(ByVal IDArchive As Integer)
         Dim a As OleDb.OleDbDataReader
@@ -193,6 +193,7 @@ Public Class ArchiveStructure
             m_NMaxRecords = CInt(a.Item("ARC_NREC"))
             m_RecordSize = CInt(a.Item("ARC_RECSIZE"))
             m_Decimals = CInt(a.Item("ARC_DEC"))
+            m_Index = CInt(a.Item("ARC_INDEX"))
             m_ID = CInt(a.Item("ID"))
         End If
         a.Close()
