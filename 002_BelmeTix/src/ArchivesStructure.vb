@@ -34,6 +34,7 @@ Public Class ArchivesStructure
     Private mLanguageID As String
 
     Private mNewStructure As Boolean
+    Private mChecksumOk As Boolean
     Public Property NewStructure() As Boolean Implements Dallaza.Instruments.IArchivesStructure.NewStructure
         Get
             Return Me.mNewStructure
@@ -160,8 +161,11 @@ Public Class ArchivesStructure
         Dim lan As String = ""
         Try
             Dim reader As New System.IO.StreamReader(FFile, True)
-            xmldoc.Load(reader)
-            reader.Close()
+            Try
+                xmldoc.Load(reader)
+            Finally
+                reader.Close()
+            End Try
 
             'get language from file
             Dim deflt As String = xmldoc.DocumentElement.Attributes.GetNamedItem("RELF").InnerText
@@ -227,12 +231,13 @@ Public Class ArchivesStructure
 
     ''' <summary>
     ''' Blocks until the command is done, polling every 100 ms. CompileArchives fills the collection
-    ''' meanwhile. Returns True only if at least one archive was added.
+    ''' meanwhile. Returns True only if the checksum matched and at least one archive was added.
     ''' </summary>
     Public Function Read(ByVal m_Serial As Dallaza.Communication.SerialPort, ByVal langid As String, Optional ByVal newstructure As Boolean = False, Optional ByVal doevents As Boolean = False) As Boolean Implements Dallaza.Instruments.IArchivesStructure.Read
 
         Me.mLanguageID = langid
         Me.mNewStructure = newstructure
+        Me.mChecksumOk = True
         cTemp = New Dallaza.Instruments.CommCommandReadArchivesStructure(m_Serial)
         cTemp.Start(10000)
 
@@ -242,7 +247,7 @@ Public Class ArchivesStructure
                 Application.DoEvents()
             End If
         End While
-        Return Count <> 0
+        Return Me.mChecksumOk AndAlso Count <> 0
 
     End Function
 
@@ -257,13 +262,19 @@ Public Class ArchivesStructure
 
     Public Overrides Function DeleteItem(ByVal IDChild As Integer, Optional ByVal raise_delete As Boolean = True) As Boolean
         If DataManager.getSingletonDataManager.ExecuteCommand("DELETE * From ARCHIVES WHERE ID = " & IDChild.ToString & " ") Then
-            InnerList.Remove(IDChild.ToString)
+            For i As Integer = InnerList.Count - 1 To 0 Step -1
+                If CType(InnerList(i), ArchiveStructure).ID = IDChild Then
+                    InnerList.RemoveAt(i)
+                End If
+            Next
             UpdateCustomerDate()
             ' OnAfterDelete is raised only when the delete succeeded and raise_delete is True.
             If raise_delete Then
                 OnAfterDelete()
             End If
+            Return True
         End If
+        Return False
     End Function
 
     Public Sub compileXMLStruct(ByVal xmlFileName As String)
@@ -315,21 +326,19 @@ Public Class ArchivesStructure
         Next
         mychecksum = mychecksum Mod 256
 
-        ' Runs before the checksum test, so with a wrong checksum the stored archives and the
-        ' scale's databases are already deleted.
-        If Not Me.mNewStructure Then
-            Me.DeleteAll()
-            Dim scale As New Scale(Me.m_IDScale, Nothing)
-            scale.Databases.DeleteAll()
-        End If
-
-
         If mychecksum = he.HexToByte(ChecksumSt) Then
+            ' Runs only after the checksum test, so the stored archives and the scale's
+            ' databases are deleted only when the checksum matches.
+            If Not Me.mNewStructure Then
+                Me.DeleteAll()
+                Dim scale As New Scale(Me.m_IDScale, Nothing)
+                scale.Databases.DeleteAll()
+            End If
+
             Dim FFile As String = Application.StartupPath & "\Structure.xml"
             If System.IO.File.Exists(FFile) Then
                 System.IO.File.Delete(FFile)
             End If
-            Dim writer As New System.IO.StreamWriter(FFile, False, enc2)
 
             ' Only a bare "<ARCS>" tag gets the RELF attribute that CompileStructure reads the
             ' language from.
@@ -348,6 +357,7 @@ Public Class ArchivesStructure
             xmldoc.XmlResolver = Nothing
             Dim a As String = enc2.GetString(text1)
             Dim b As String = enc2.GetString(text1)
+            Dim writer As New System.IO.StreamWriter(FFile, False, enc2)
             Try
                 ' On a parse error the message is shown, and the file is still closed and
                 ' compiled.
@@ -365,6 +375,7 @@ Public Class ArchivesStructure
             writer = Nothing
 
         Else
+            Me.mChecksumOk = False
             MessageBox.Show(FMain.Dictionary.GetText("TXT_WRONG_CHECKSUM", DTXT_WRONG_CHECKSUM))
         End If
     End Sub
