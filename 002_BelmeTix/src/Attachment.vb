@@ -235,7 +235,7 @@ Public Class Attachment
         ' gives an empty type.
         Dim p() As String = mFilePath.Split("\"c, "/"c)
         mDescription = p(p.Length - 1)
-        p = mFilePath.Split("."c)
+        p = mDescription.Split("."c)
         mType = CStr(IIf(p.Length > 1, p(p.Length - 1), ""))
 
         ' The description column allows 50 characters. The prompt repeats until the name fits, and
@@ -328,7 +328,7 @@ Public Class Attachment
         End Try
 
         ' The customer date is only updated when the default data manager was used.
-        If dm Is Nothing Then
+        If dm Is Nothing AndAlso Not mScale Is Nothing AndAlso mScale.ID = sclid Then
             mScale.UpdateCustomerDate()
         End If
 
@@ -390,7 +390,7 @@ Public Class Attachment
                         ' FilePath now points at the temp copy, which is deleted a few lines
                         ' below.
                         mFilePath = fp
-                        Save()
+                        If Not Save() Then Throw New Exception("Cannot Save Data!")
                     End If
                     ' Toggling TopMost brings the main form back to the front after the external
                     ' program closes.
