@@ -169,6 +169,7 @@ Public Class Attachments
             If raise_delete Then
                 Me.OnAfterDelete()
             End If
+            Return True
         End If
     End Function
 
