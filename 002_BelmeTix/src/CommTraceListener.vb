@@ -38,20 +38,29 @@ Public Class CommTraceListener
 
         If Not LogTrace Is Nothing Then
             If LogTrace.Visible Then
-                Me.m_MessageQueue.Enqueue(msg)
-                ' A worker starts only when the queue goes from empty to one message. It drains
-                ' the queue and exits, and the next message starts a new worker.
-                If m_MessageQueue.Count = 1 Then
-                    m_Thread = New Threading.Thread(AddressOf DeQueuerThread)
-                    m_Thread.Start()
-                End If
+                SyncLock m_MessageQueue
+                    Me.m_MessageQueue.Enqueue(msg)
+                    ' A worker starts only when no worker is running. It drains
+                    ' the queue and exits, and the next message starts a new worker.
+                    If m_Thread Is Nothing Then
+                        m_Thread = New Threading.Thread(AddressOf DeQueuerThread)
+                        m_Thread.Start()
+                    End If
+                End SyncLock
             End If
         End If
     End Sub
 
     Private Sub DeQueuerThread()
-        While m_MessageQueue.Count > 0
-            Dim msg As TraceMessage = DirectCast(m_MessageQueue.Dequeue(), TraceMessage)
+        While True
+            Dim msg As TraceMessage
+            SyncLock m_MessageQueue
+                If m_MessageQueue.Count = 0 Then
+                    m_Thread = Nothing
+                    Exit Sub
+                End If
+                msg = DirectCast(m_MessageQueue.Dequeue(), TraceMessage)
+            End SyncLock
 
             If Not LogTrace Is Nothing Then
                 ' Only Message is appended to the window. Detail is not shown.
