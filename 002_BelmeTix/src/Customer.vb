@@ -384,9 +384,7 @@ Public Class Customer
         If (m_ID <> 0) Then
 
             Dim d As DateTime = setdata
-            Dim creationDate As String = d.Month.ToString.PadLeft(2, "0"c) & "/" & _
-                            d.Day.ToString.PadLeft(2, "0"c) & "/" & _
-                            d.Year.ToString & " " & d.ToShortTimeString
+            Dim creationDate As String = d.ToString("MM/dd/yyyy HH:mm", New System.Globalization.CultureInfo("en-US"))
 
             Dim dmanager As DataManager = DataManager.getSingletonDataManager()
             Dim sq As String = "UPDATE CUSTOMERS SET CST_CREATION_DATE = #" & creationDate & "#, CST_UPDATE_DATE = #" & creationDate & "# WHERE ID = " + m_ID.ToString() + " "
@@ -817,12 +815,15 @@ Public Class Customer
                         ' e.g. 3.2.15 becomes "3.02.15" and 12.1.4 becomes "12.01.04". The two
                         ' values are compared as strings.
                         Dim ccv As String = IIf(cv.Major < 10, Format(cv.Major, "0"), Format(cv.Major, "00")) & "." & Format(cv.Minor, "00") & "." & Format(cv.Build, "00")
-                        If sv > ccv Then
+                        If PadVersionMajor(sv) > PadVersionMajor(ccv) Then
                             If MessageBox.Show(String.Format(FMain.Dictionary.GetText("TXT_IMPORTDB_NEWER", DTXT_IMPORTDB_NEWER), Product.ProductName), Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
+                                cu.Close()
                                 Return False
                             End If
                         End If
 
+                    Else
+                        r.Close()
                     End If
                 End If
 
@@ -912,28 +913,34 @@ Public Class Customer
                         Me.Phone = actual_customer_i.Phone
                         Me.Notes = actual_customer_i.Notes
                         Me.UpdateDate = actual_customer_i.UpdateDate
-                        ' With update_dates False the imported update date is written instead of
-                        ' now, and SetUpdateDate is skipped.
-                        Me.Save(Nothing, False)
+                        Dim ff As FWait = Nothing
+                        Try
+                            ' With update_dates False the imported update date is written instead of
+                            ' now, and SetUpdateDate is skipped.
+                            Me.Save(Nothing, False)
 
-                        Dim schs As Scales = actual_customer_i.Scales(cu)
-                        Dim count As Integer = schs.Items.Count
-                        Dim nf As Integer = 1
+                            Dim schs As Scales = actual_customer_i.Scales(cu)
+                            Dim count As Integer = schs.Items.Count
+                            Dim nf As Integer = 1
 
-                        Dim ff As FWait
-
-                        ff = New FWait(FMain.Dictionary.GetText("TXT_WAIT_CUSTOMERS_IMPORT", DTXT_WAIT_CUSTOMERS_IMPORT), count)
-                        ff.Show()
-                        Application.DoEvents()
-                        For Each sc As Scale In schs
-                            ' Nothing goes in the second argument and cu in the third, the reverse
-                            ' of the export calls.
-                            sc.CopyScale(Me.ID, Nothing, cu, "", "")
-                            ff.UpdateProgressBar(nf, -1)
-                            nf += 1
-                        Next
-                        imp = True
-                        ff.Close()
+                            ff = New FWait(FMain.Dictionary.GetText("TXT_WAIT_CUSTOMERS_IMPORT", DTXT_WAIT_CUSTOMERS_IMPORT), count)
+                            ff.Show()
+                            Application.DoEvents()
+                            For Each sc As Scale In schs
+                                ' Nothing goes in the second argument and cu in the third, the reverse
+                                ' of the export calls.
+                                sc.CopyScale(Me.ID, Nothing, cu, "", "")
+                                ff.UpdateProgressBar(nf, -1)
+                                nf += 1
+                            Next
+                            imp = True
+                            ff.Close()
+                        Catch ex As System.Exception
+                            If ff IsNot Nothing Then
+                                ff.Close()
+                            End If
+                            MessageBox.Show(FMain.Dictionary.GetText("TXT_IMPORTCUSTOMER_ERROR", DTXT_IMPORTCUSTOMER_ERROR), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        End Try
                     End If
                     If (imp) Then
                         OnRefresh()
@@ -970,6 +977,11 @@ Public Class Customer
         End If
     End Function
 
+    Friend Shared Function PadVersionMajor(ByVal v As String) As String
+        If v.IndexOf("."c) = 1 Then Return "0" & v
+        Return v
+    End Function
+
     Public Overrides ReadOnly Property IDChild() As Integer
         Get
             Return m_ID
@@ -990,7 +1002,9 @@ Public Class Customer
             m_Scales.RemoveItem(IDChild)
             SetUpdateDate()
             If raise_delete Then OnAfterDelete()
+            Return True
         End If
+        Return False
     End Function
 
 
@@ -1152,11 +1166,14 @@ Public Class Customer
                         r.Close()
                         Dim cv As New System.Version(Application.ProductVersion)
                         Dim ccv As String = IIf(cv.Major < 10, Format(cv.Major, "0"), Format(cv.Major.ToString, "00")) & "." & Format(cv.Minor, "00") & "." & Format(cv.Build, "00")
-                        If sv > ccv Then
+                        If PadVersionMajor(sv) > PadVersionMajor(ccv) Then
                             If MessageBox.Show(String.Format(FMain.Dictionary.GetText("TXT_IMPORTDB_NEWER", DTXT_IMPORTDB_NEWER), Product.ProductName), Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
+                                cu.Close()
                                 Return False
                             End If
                         End If
+                    Else
+                        r.Close()
                     End If
                 End If
 
@@ -1231,7 +1248,7 @@ Public Class Customer
                                 End If
                             End If
 
-                        Else
+                        ElseIf count = 1 Then
                             sc1 = schs.Item(0)
                         End If
 
@@ -1243,9 +1260,13 @@ Public Class Customer
                             sc1.FormFWait = ff
                             ff.Show()
                             Application.DoEvents()
-                            itm = sc1.CopyScale(Me.ID, Nothing, cu, "", "")
-                            ff.UpdateProgressBar(ff.Elements, -1)
-                            imp = True
+                            Try
+                                itm = sc1.CopyScale(Me.ID, Nothing, cu, "", "")
+                                ff.UpdateProgressBar(ff.Elements, -1)
+                                imp = True
+                            Catch ex As System.Exception
+                                MessageBox.Show(FMain.Dictionary.GetText("TXT_IMPORTSCALE_ERROR", DTXT_IMPORTSCALE_ERROR), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            End Try
                             ff.Close()
                         End If
                     End If
