@@ -235,15 +235,17 @@ Public Class Customers
                         ' and minor and build get two digits each. For example, 4.2.7 becomes
                         ' "4.02.07".
                         Dim sAppVer As String = CStr(IIf(appVers.Major < 10, Format(appVers.Major, "0"), Format(appVers.Major.ToString, "00"))) & "." & Format(appVers.Minor, "00") & "." & Format(appVers.Build, "00")
-                        ' This is a string comparison, character by character, not a numeric one.
-                        ' The order only holds while both sides use the same zero-padded layout,
-                        ' for example "4.02.07" > "4.02.06". Answering No leaves the file
-                        ' untouched and aborts.
-                        If stversion > sAppVer Then
+                        ' This is a string comparison, character by character, not a numeric one,
+                        ' with a one-digit major padded to two, so "10.00.00" > "9.05.00" holds.
+                        ' Answering No leaves the file untouched and aborts.
+                        If Customer.PadVersionMajor(stversion) > Customer.PadVersionMajor(sAppVer) Then
                             If MessageBox.Show(String.Format(FMain.Dictionary.GetText("TXT_IMPORTDB_NEWER", DTXT_IMPORTDB_NEWER), Product.ProductName), Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then
+                                mdb.Close()
                                 Return False
                             End If
                         End If
+                    Else
+                        reader.Close()
                     End If
                 End If
                 Dim myupgrade As Upgrades
@@ -307,6 +309,7 @@ Public Class Customers
                         ' set to 0 so Save stores a new record and assigns a fresh ID. The source
                         ' ID is then put back because the scales are read from the import file
                         ' under that ID.
+                        Try
                         For Each c As Customer In sel
                             Dim id As Integer = c.ID
                             c.ID = 0
@@ -336,6 +339,9 @@ Public Class Customers
                             HasToRefresh = True
                             actual += 1
                         Next
+                        Catch ex As Exception
+                            MessageBox.Show(FMain.Dictionary.GetText("TXT_IMPORTCUSTOMERS_ERROR", DTXT_IMPORTCUSTOMERS_ERROR), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        End Try
                         fw.Close()
 
                     End If
