@@ -214,8 +214,8 @@ Public Class DFW
             Dim tmp As New StringBuilder("")
             If m_SetupString.Length > 0 Then
                 Dim tmplen As Integer = Value.Length
-                ' Text of fewer than 24 characters is padded with code 0A, the space. The block
-                ' written is 24 codes followed by "00", 50 characters in all.
+                ' Text of fewer than 24 characters is padded with code 0A, the space. Only the
+                ' first 24 codes, 48 characters, are written; longer text is cut.
                 For cntr As Integer = 0 To tmplen - 1
                     tmp.Append(ToAscHex(AscToDfw(Value(cntr)), ENDIAN.BIGENDIAN))
                 Next
@@ -223,8 +223,8 @@ Public Class DFW
                     tmp.Append("0A")
                 Next
                 tmp.Append("00")
-                m_SetupString = m_SetupString.Substring(0, 1274 + (Index - 1) * 50) & tmp.ToString & _
-                    m_SetupString.Substring(1274 + (Index - 1) * 50 + 50)
+                m_SetupString = m_SetupString.Substring(0, 1274 + (Index - 1) * 50) & tmp.ToString.Substring(0, 48) & _
+                    m_SetupString.Substring(1274 + (Index - 1) * 50 + 48)
             End If
             ' Runs on every write so the stored header count follows the current texts.
             RefreshHeadersNumber()
@@ -268,7 +268,8 @@ Public Class DFW
             Dim tmpval As Integer
             If m_SetupString.Length > 0 Then
                 ' The height is stored in the two characters just before each header's text.
-                tmpval = CInt(Val(m_SetupString.Substring(1272 + (Index - 1) * 50, 2)))
+                tmpval = ToBin(m_SetupString.Substring(1272 + (Index - 1) * 50, 2))
+                If tmpval = 255 Then tmpval = -1
                 Try
                     Return tmpval
                 Catch ex As Exception

@@ -48,6 +48,19 @@ Public Class BelmeTixTests
         Assert.Equal(-2.5, ByteAsciiEncoding.BytesToDoubleNumber(ByteAsciiEncoding.FloatDoubleToBytes("-2.5", 8)))
     End Sub
 
+    ''' <summary>
+    ''' A header's text is 48 characters after its 2-character height; writing it leaves the next
+    ''' header's height as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub DFW_HeaderTextKeepsTheNextHeadersHeight()
+        Dim d As New DFW(New String("0"c, 1500))
+        d.HeaderHeight(2) = 1
+        d(1) = "ABC"
+        Assert.Equal(1, d.HeaderHeight(2))
+        Assert.Equal(1500, d.SetupString.Length)
+    End Sub
+
     <Fact>
     Public Sub ByteAsciiEncoding_TextOneByteACharacter()
         Assert.Equal("414200", ByteAsciiEncoding.StringToBytes("AB", 3))
