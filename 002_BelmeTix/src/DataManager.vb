@@ -65,9 +65,12 @@ Public Class DataManager
     ''' unchanged, so this instance never becomes the shared one.
     ''' </summary>
     Public Sub New(ByVal dblocation As String)
+        MyBase.New()
+        InitializeComponent()
         Dim messages As New Configuration
         messages.DatabasePath = dblocation
         Dim connString As String = messages(True)
+        Me.ConnectionString = connString
         cnn = New OleDbConnection(connString)
         cnn.Open()
     End Sub 'New
@@ -241,17 +244,18 @@ Public Class DataManager
     ''' </summary>
     Public Sub Close()
         cnn.Close()
-        flag = False
+        If Me Is DM Then flag = False
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
             cnn.Close()
-            flag = False
+            If Me Is DM Then flag = False
         Catch ex As Exception
         Finally
-            ' flag is cleared even when closing the connection throws.
-            flag = False
+            ' flag is cleared for the shared instance even when closing the connection throws.
+            If Me Is DM Then flag = False
+            MyBase.Dispose(disposing)
         End Try
     End Sub
 
