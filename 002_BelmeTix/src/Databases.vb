@@ -212,7 +212,7 @@ Public Class Database : Inherits Base
     ''' </summary>
     Private Sub SendAll(Optional ByVal broadcast As Boolean = False)
         Dim tables As New ArrayList
-        For Each t As Table In Me.m_Tables
+        For Each t As Table In Me.Tables
             tables.Add(t)
         Next
         Dim ftables As New FTable(m_IDScale)
@@ -224,7 +224,7 @@ Public Class Database : Inherits Base
     ''' </summary>
     Public Sub ReceiveAll(Optional ByVal ask_clear As Boolean = True)
         Dim tables As New ArrayList
-        For Each t As Table In Me.m_Tables
+        For Each t As Table In Me.Tables
             tables.Add(t)
         Next
         Dim ftables As New FTable(m_IDScale)
@@ -436,6 +436,7 @@ Public Class Databases : Inherits BaseCollection
             Me.UpdateCustomerDate()
             ' raise_delete lets a caller suppress the AfterDelete notification.
             If raise_delete Then Me.OnAfterDelete()
+            Return True
         End If
     End Function
 
