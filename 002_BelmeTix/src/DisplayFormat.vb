@@ -24,6 +24,7 @@ Public Class DisplayFormat
         mPrinterObj = pv.PrinterObj
         mRaw = False
         mTerm = pv.Term
+        mOptions = pv.Options
     End Sub
 
     Public Overrides ReadOnly Property ListItem(Optional ByVal objroot As Object = Nothing) As System.Windows.Forms.ListViewItem
