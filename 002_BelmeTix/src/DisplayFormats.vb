@@ -265,7 +265,8 @@ Public Class DisplayFormats
 
     Public Overrides Sub AddReceived(ByVal progress_evhandler As PrintVectors.OnProgressEventHandler)
         If mReceivedFormats IsNot Nothing AndAlso mReceivedFormats.Count > 0 Then
-            AddHandler MyBase.OnProgress, progress_evhandler
+            Dim progress_handler As DisplayFormats.OnProgressEventHandler = AddressOf progress_evhandler.Invoke
+            AddHandler Me.OnProgress, progress_handler
             nFMain.Enabled = False
             ' mReceivedFormats is read as 1-based.
             For cnt As Integer = 1 To mReceivedFormats.Count
@@ -319,6 +320,7 @@ Public Class DisplayFormats
                 ' Integer percentage. Example: item 3 of 8 reports "37%".
                 RaiseEvent OnProgress((cnt * 100 \ mReceivedFormats.Count).ToString & "%")
             Next
+            RemoveHandler Me.OnProgress, progress_handler
             nFMain.Enabled = True
             OnAfterMultiAdd(mReceivedFormats)
             OnRefresh()
