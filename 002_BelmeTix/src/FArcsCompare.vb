@@ -191,6 +191,7 @@ Public Class FArcsCompare
 
         Call e.Graphics.FillRectangle(brush, rec)
         e.Graphics.DrawString(name, e.Font, brText, rec)
+        brText.Dispose()
 
         Call e.DrawFocusRectangle()
     End Sub
