@@ -66,6 +66,8 @@ Public Class FBalloon
         ' Filling after stroking hides the inner half of the pen.
         grap.DrawPath(pen, gPath)
         grap.FillPath(Brushes.LemonChiffon, gPath)
+        pen.Dispose()
+        gPath.Dispose()
     End Sub
 
     Private Sub FBalloon_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -85,7 +87,7 @@ Public Class FBalloon
         btnOk.Left = (Me.Width - Me.btnOk.Width) \ 2
         ' This is the row of the arrow tip, so subtracting it from yloc puts the tip on that row.
         Dim hei As Integer = btnOk.Location.Y + btnOk.Height + ARCSIZE + ARROW_LENGTH
-        Dim LoB As Point = New Point(mLocX + ARROW_RIGHT - Me.Width, mlocY - hei)
+        Dim LoB As Point = New Point(mLocX - (lblCom.Left + lblCom.Width - ARROW_RIGHT), mlocY - hei)
         Me.Location = LoB
         Me.lblCom.BackColor = Color.LemonChiffon
         Me.btnOk.BackColor = Color.LemonChiffon
