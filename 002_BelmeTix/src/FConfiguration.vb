@@ -382,10 +382,12 @@ Public Class FConfiguration
         Dim i As Integer
         lblSearching.Visible = True
         lblSearching.Text &= "."
-        If CInt(Graphics.FromHwnd(lblSearching.Handle).MeasureString(lblSearching.Text, lblSearching.Font).Width) >= lblSearching.Width Then
-            i = lblSearching.Text.IndexOf("."c)
-            lblSearching.Text = lblSearching.Text.Substring(0, i)
-        End If
+        Using g As Graphics = Graphics.FromHwnd(lblSearching.Handle)
+            If CInt(g.MeasureString(lblSearching.Text, lblSearching.Font).Width) >= lblSearching.Width Then
+                i = lblSearching.Text.IndexOf("."c)
+                lblSearching.Text = lblSearching.Text.Substring(0, i)
+            End If
+        End Using
 
     End Sub
 
@@ -465,18 +467,23 @@ Public Class FConfiguration
                 If SC Then
 
                     Z = New ZipFile(FileName)
-                    mFWait = New FWait(m_Dictionary.GetText("TXT_DRIVER_EXTRACTING", DTXT_DRIVER_EXTRACTING), Z.Entries.Count)
-                    mFWait.UpdateProgressBar(0, -1)
-                    mFWait.Show()
+                    Try
+                        mFWait = New FWait(m_Dictionary.GetText("TXT_DRIVER_EXTRACTING", DTXT_DRIVER_EXTRACTING), Z.Entries.Count)
+                        mFWait.UpdateProgressBar(0, -1)
+                        mFWait.Show()
 
-                    AddHandler Z.ExtractProgress, AddressOf DriverExtractProgress
+                        AddHandler Z.ExtractProgress, AddressOf DriverExtractProgress
 
-                    Z.ExtractAll(Elements)
-                    Z.Dispose()
-                    Z = Nothing
+                        Z.ExtractAll(Elements)
+                    Finally
+                        Z.Dispose()
+                        Z = Nothing
 
-                    mFWait.Terminate()
-                    mFWait = Nothing
+                        If mFWait IsNot Nothing Then
+                            mFWait.Terminate()
+                            mFWait = Nothing
+                        End If
+                    End Try
 
                     If File.Exists(Elements & "\Version.xml") Then
                         XFVT = XMLVersionFile.DeserializeXMLFileVersion(Elements & "\Version.xml")
@@ -502,7 +509,7 @@ Public Class FConfiguration
                                             Catch : End Try
                                         End If
                                         MessageBox.Show(m_Dictionary.GetText("TXT_DRIVER_UPDATE_SUCCESS", DTXT_DRIVER_UPDATE_SUCCESS), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
-                                        mFmain.SetDriverVersion()
+                                        If mFmain IsNot Nothing Then mFmain.SetDriverVersion()
                                     End If
                                 Catch ex As Exception
                                     MessageBox.Show(ex.Message, Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
