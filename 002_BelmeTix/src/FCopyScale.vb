@@ -65,7 +65,7 @@ Public Class FCopyScale
         Me.ShowDialog()
         Dim custid As Integer = -1
 
-        If mExitWithEnter Then
+        If mExitWithEnter AndAlso cboCustomers.SelectedItem IsNot Nothing Then
             custid = CType(cboCustomers.SelectedItem, Customer).ID
         End If
 
