@@ -41,6 +41,8 @@ Partial Public Class FFtp
         strPath = Application.StartupPath & "\Setups"
       ElseIf oFileFTP.Name.ToUpper(Globalization.CultureInfo.InvariantCulture).EndsWith("DIZ") Then
         strPath = oConfig.DizFileFolder
+      Else
+        strPath = Application.StartupPath
       End If
       If Not File.Exists(strPath & "\" & oFileFTP.Name) Then
         oItem = lvwFiles.Items.Add(oFileFTP.Name)
@@ -112,6 +114,8 @@ Partial Public Class FFtp
           strPath = Application.StartupPath & "\Setups"
         ElseIf oItem.Text.ToUpper(Globalization.CultureInfo.InvariantCulture).EndsWith("DIZ") Then
           strPath = config.DizFileFolder
+        Else
+          strPath = Application.StartupPath
         End If
         oFTP.FtpGetFile(oItem.SubItems(0).Text, strPath & "\" & oItem.SubItems(0).Text, CInt(oItem.SubItems(3).Text))
         oItem.Remove()
@@ -164,11 +168,9 @@ Partial Public Class FFtp
         If oValue.Length = 8 AndAlso oValue.IndexOf("-") > -1 Then
           Try
             oValue = oValue.Trim.ToString
-            LastUpdateDate = New Date(Integer.Parse(oValue.Substring(6, 2)), Integer.Parse(oValue.Substring(0, 2)), Integer.Parse(oValue.Substring(3, 2)))
-            If CLng(oValue.Substring(6, 2)) < 65 Then
-              LastUpdateDate = LastUpdateDate.AddYears(2000)
-            Else
-              LastUpdateDate = LastUpdateDate.AddYears(1900)
+            LastUpdateDate = New Date(2000 + Integer.Parse(oValue.Substring(6, 2)), Integer.Parse(oValue.Substring(0, 2)), Integer.Parse(oValue.Substring(3, 2)))
+            If CLng(oValue.Substring(6, 2)) >= 65 Then
+              LastUpdateDate = LastUpdateDate.AddYears(-100)
             End If
           Catch ex As Exception
             oException = ex
