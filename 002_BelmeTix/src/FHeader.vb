@@ -441,8 +441,8 @@ Public Class FHeader
         End If
         If Not (mPorta.WasOpen) Then mPorta.FoundSerialPort.Close()
         MMain.CommunicationFlag = False
-        ' RECEIVED is set whether or not the read succeeded, so the timer sequence goes on to save
-        ' either way.
+        ' RECEIVED is set whether or not the read succeeded, so the timer sequence goes on to save,
+        ' or straight to closing when Save stays disabled.
         mRxStatus = RXSTATUS.RECEIVED
     End Sub
 
@@ -546,7 +546,7 @@ Public Class FHeader
                     cmdGet.PerformClick()
                 Case RXSTATUS.RECEIVED
                     mRxStatus = RXSTATUS.SAVING
-                    cmdOk.PerformClick()
+                    If cmdOk.Enabled Then cmdOk.PerformClick() Else mRxStatus = RXSTATUS.SAVED
                 Case RXSTATUS.SAVED
                     mRxStatus = RXSTATUS.CLOSING
                     cmdCancel.PerformClick()
