@@ -36,10 +36,13 @@ Public Class FMessageBox
         Me.lblMessage.Text = Me.mMessage
         'Convert the icon to bitmap
         Dim bmp As New Bitmap(Me.picIcon.Width, Me.picIcon.Height)
-        Dim g As Graphics = Graphics.FromImage(bmp)
-        ' The icon must not be Nothing. It is drawn from the top-left corner of a bitmap the size
-        ' of picIcon, so anything beyond that area is cut off.
-        g.DrawImage(Me.mIcon.ToBitmap, New Point(0, 0))
+        Using g As Graphics = Graphics.FromImage(bmp)
+            ' The icon must not be Nothing. It is drawn from the top-left corner of a bitmap the size
+            ' of picIcon, so anything beyond that area is cut off.
+            Using iconBmp As Bitmap = Me.mIcon.ToBitmap
+                g.DrawImage(iconBmp, New Point(0, 0))
+            End Using
+        End Using
         Me.picIcon.Image = bmp
         ' An empty text hides that button. The others keep their designer positions.
         If Me.mButton1Text <> "" Then
