@@ -48,7 +48,7 @@ Public Class FPrintSelection
             cboLanguage.Items.Add(language)
         Next
         cboLanguage.SelectedIndex = 0
-        cboLanguage.Enabled = False
+        cboLanguage.Enabled = (cboPrinter.Text.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "GENERIC")
         cboTerminator.Items.Clear()
         ' These texts are what Terminator() returns; the last one is localized, so callers see the
         ' translated "none" text.
