@@ -217,7 +217,10 @@ Public Class FRecord
                         btn.Image = cmdHelp.Image
                         ' The help button sits 15 px past the first tab caption, e.g. a caption 60
                         ' px wide puts it at the group's left + 75.
-                        Dim sz As SizeF = Graphics.FromHwnd(Handle).MeasureString(cGroup.TabControl1.TabPages(0).Text, cGroup.TabControl1.Font)
+                        Dim sz As SizeF
+                        Using g As Graphics = Graphics.FromHwnd(Handle)
+                            sz = g.MeasureString(cGroup.TabControl1.TabPages(0).Text, cGroup.TabControl1.Font)
+                        End Using
                         btn.Left = cGroup.Left + CInt(sz.Width) + 15
 
                         btn.Top = cGroup.Top + 1
@@ -358,6 +361,7 @@ Public Class FRecord
         Dim co As Integer
 
         Dim mf As UField
+        Dim orig() As String = m_Record.Value.Split(";")
         s = ""
         ' Both buttons close the form, so FormClosing relies on this flag; a failed check below
         ' clears it to keep the dialog open.
@@ -368,9 +372,10 @@ Public Class FRecord
 
             If TypeOf ct Is UField Then
                 mf = CType(ct, UField)
-                ' Adds an empty value for each column skipped since the last control, so columns
-                ' hidden in the form are written back empty.
+                ' Adds the stored value for each column skipped since the last control, so columns
+                ' hidden in the form keep their values.
                 While co < CInt(mf.Tag)
+                    If co <= orig.Length Then s = s & orig(co - 1)
                     s = s & ";"
                     co = co + 1
                 End While
@@ -392,6 +397,7 @@ Public Class FRecord
                     Dim ss As String
                     gp = CType(ct, UFieldsGroup)
                     While co < CInt(gp.Tag)
+                        If co <= orig.Length Then s = s & orig(co - 1)
                         s = s & ";"
                         co = co + 1
                     End While
@@ -415,8 +421,9 @@ Public Class FRecord
         Next
 
 
-        ' Pads the text so it has a separator for every remaining field.
-        While co < m_Record.Fields.Count
+        ' Adds the stored value of every remaining field, each with its separator.
+        While co <= m_Record.Fields.Count
+            If co <= orig.Length Then s = s & orig(co - 1)
             s = s & ";"
             co = co + 1
         End While
