@@ -158,6 +158,7 @@ Public Class FRxTxAll
         Else
             btnEdit.Visible = False
             btnDelete.Visible = False
+            btnDelete.Enabled = False
             If (Not SortCollection()) Then
                 Me.Close()
                 Exit Sub
@@ -403,7 +404,9 @@ Public Class FRxTxAll
                             If (Not t Is Nothing) Then
                                 ' Edits made in the list are copied back before AddReceived saves
                                 ' them.
-                                t.Number = CInt(lstItems.Items(i - 1).SubItems(0).Text)
+                                If (lstItems.Items(i - 1).SubItems(0).Text <> "") Then
+                                    t.Number = CInt(lstItems.Items(i - 1).SubItems(0).Text)
+                                End If
                                 t.name = lstItems.Items(i - 1).SubItems(1).Text
                                 t.notes = lstItems.Items(i - 1).SubItems(2).Text
                                 t.printer = mPrinter
@@ -482,7 +485,9 @@ Public Class FRxTxAll
                     Dim onprog As PrintVector.OnProgressEventHandler = New PrintVector.OnProgressEventHandler(AddressOf OnProgress)
                     AddHandler mPv.OnProgress, onprog
                     mLastTxFormat = vectorno
-                    If (Not (mPv.Write(p, vectorno, copies, False, ex, old_baud))) Then
+                    Dim written As Boolean = mPv.Write(p, vectorno, copies, False, ex, old_baud)
+                    RemoveHandler mPv.OnProgress, onprog
+                    If (Not (written)) Then
                         If (ex) Then
                             ' Exception number 2 maps to NO_FORMAT and 3 maps to NOT_ALLOWED. A
                             ' failure without an exception maps to TXALL_NO_MESSAGE.
@@ -644,15 +649,21 @@ Public Class FRxTxAll
     Private Sub EditItem()
         If (lstItems.SelectedItems.Count > 0) Then
             Dim fdr As FItem
-            Dim i As Integer = CInt(lstItems.SelectedItems(0).Text)
+            Dim i As Integer = 0
+            Dim has_index As Boolean = (lstItems.SelectedItems(0).Text <> "")
+            If (has_index) Then
+                i = CInt(lstItems.SelectedItems(0).Text)
+            End If
             Dim name As String = lstItems.SelectedItems(0).SubItems(1).Text
             Dim notes As String = lstItems.SelectedItems(0).SubItems(2).Text
-            fdr = New FItem(mSingleItem, colIndex.Text, colName.Text, colNotes.Text, i, name, notes, True)
+            fdr = New FItem(mSingleItem, colIndex.Text, colName.Text, colNotes.Text, i, name, notes, has_index)
             If (fdr.Execute()) Then
                 i = fdr.Index
                 name = fdr.NameValue
                 notes = fdr.Notes
-                lstItems.SelectedItems(0).Text = i.ToString
+                If (has_index) Then
+                    lstItems.SelectedItems(0).Text = i.ToString
+                End If
                 lstItems.SelectedItems(0).SubItems(1).Text = name
                 lstItems.SelectedItems(0).SubItems(2).Text = notes
             End If
