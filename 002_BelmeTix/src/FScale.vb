@@ -688,6 +688,7 @@ Public Class FScale
     Dim bOkStruc As Boolean
     Dim bOkSetup As Boolean
     Dim bEnabled As Boolean = cmdCancel.Enabled
+    Dim bOkEnabled As Boolean = cmdOk.Enabled
     EnableButton(False)
 
     MMain.CommunicationFlag = True
@@ -704,7 +705,12 @@ Public Class FScale
       ' An existing scale may only be updated from an instrument of the same firmware model.
       If mOriginalModel <> "" AndAlso mOriginalModel <> oVersion.Firmware_Name Then
         MessageBox.Show(FMain.Dictionary.GetText("TXT_DIFFERENT_MODELS", DTXT_DIFFERENT_MODELS), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        If bCreated OrElse Not bIsOpen Then
+          oSP.Close()
+        End If
         EnableButton(True)
+        cmdOk.Enabled = bOkEnabled
+        cmdCancel.Enabled = bEnabled
         MMain.CommunicationFlag = False
         SetCursor(Cursors.Default)
         Exit Sub
@@ -1028,6 +1034,8 @@ Public Class FScale
               Dim sc As New Scale(Tscale.ID, Nothing)
               If sc.LinkedPort Is Nothing Then
                 Tscale.LinkedPort = Nothing
+              ElseIf Tscale.LinkedPort Is Nothing Then
+                Tscale.LinkedPort = sc.LinkedPort
               Else
                 Tscale.LinkedPort.ReloadProperties(sc.LinkedPort.SerializeToXml, True)
               End If
@@ -1082,6 +1090,7 @@ Public Class FScale
 
     If Not bOkVersion Then
       MessageBox.Show(FMain.Dictionary.GetText("TXT_PRN_CONFAILED", DTXT_PRN_CONFAILED), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+      oSP.Close()
       Exit Sub
     End If
     FwName = Tscale.Version.Version
@@ -1089,10 +1098,14 @@ Public Class FScale
     ' language difference only asks for confirmation.
     If FwName.Substring(0, 18) <> Version.Version.Substring(0, 18) Then
       MessageBox.Show(FMain.Dictionary.GetText("TXT_PRN_NOVER_MATCH", DTXT_PRN_NOVER_MATCH), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+      oSP.Close()
       Exit Sub
     End If
     If Tscale.Version.Language <> Version.Language Then
-      If MessageBox.Show(FMain.Dictionary.GetText("TXT_DIFFERENT_LANGUAGES", DTXT_DIFFERENT_LANGUAGES), Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then Exit Sub
+      If MessageBox.Show(FMain.Dictionary.GetText("TXT_DIFFERENT_LANGUAGES", DTXT_DIFFERENT_LANGUAGES), Product.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
+        oSP.Close()
+        Exit Sub
+      End If
     End If
 
     If MessageBox.Show(Me, FMain.Dictionary.GetText("TXT_ASK_OVERWRITE", DTXT_ASK_OVERWRITE), FMain.Dictionary.GetText("TXT_READ_STRUCTUR", DTXT_READ_STRUCTUR), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
@@ -1111,6 +1124,7 @@ Public Class FScale
       End If
       MMain.CommunicationFlag = False
     End If
+    oSP.Close()
 
   End Sub
 
@@ -1209,7 +1223,7 @@ Public Class FScale
                   For Each lng As String In rlang
                     Dim li As Dallaza.Dictionary.Dictionary.SLanguage = Dallaza.Dictionary.Dictionary.LanguageInfoFromID(filelang, lng)
                     ReDim Preserve rlangtext(nl)
-                    rlangtext(nl) = li.LanguageName
+                    rlangtext(nl) = If(li Is Nothing, lng, li.LanguageName)
                     nl += 1
                   Next
                 End If
@@ -1624,7 +1638,7 @@ Public Class FScale
             Dim fl As String = Application.StartupPath & "\Language\Languages.ini"
             If IO.File.Exists(fl) Then
               Dim li As Dallaza.Dictionary.Dictionary.SLanguage = Dallaza.Dictionary.Dictionary.LanguageInfoFromID(fl, lang)
-              cboOffLanguage.Items.Add(li.LanguageName)
+              cboOffLanguage.Items.Add(If(li Is Nothing, lang, li.LanguageName))
             Else
               cboOffLanguage.Items.Add(lang)
             End If
@@ -1642,7 +1656,7 @@ Public Class FScale
                 For Each lng As String In lang_s
                   Dim li As Dallaza.Dictionary.Dictionary.SLanguage = Dallaza.Dictionary.Dictionary.LanguageInfoFromID(filelang, lng)
                   ReDim Preserve lang_t(nlt)
-                  lang_t(nlt) = li.LanguageName
+                  lang_t(nlt) = If(li Is Nothing, lng, li.LanguageName)
                   nlt += 1
                   arrtext.Add(lng)
                 Next
