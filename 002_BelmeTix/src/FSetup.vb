@@ -1459,6 +1459,7 @@ Public Class FSetup
 
                 TSetup.Notes = nota & TSetup.Notes
                 txtNotes.Text = TSetup.Notes
+                mForceRead = False
             Else
                 ' The "modified" line is added at most once per opening, and only if the value
                 ' differs from the value after load.
@@ -1918,9 +1919,15 @@ Public Class FSetup
                 ' before and was not created here.
                 m_SerialPort.Close()
                 VarAsm.StartInfo.WorkingDirectory = myWorkingDir
-                VarAsm.Start()
+                Dim started As Boolean = True
+                Try
+                    VarAsm.Start()
+                Catch exc As Exception
+                    started = False
+                    MessageBox.Show(FMain.Dictionary.GetText("TXT_NO_APPLICATION", DTXT_NO_APPLICATION), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End Try
                 ' The form is disabled while it waits, so DoEvents only keeps it painting.
-                While VarAsm.HasExited = False
+                While started AndAlso VarAsm.HasExited = False
                     Application.DoEvents()
                 End While
                 If port_created OrElse port_open = False Then
@@ -2282,7 +2289,7 @@ Public Class FSetup
             If ed_path <> "" Then
                 Dim prog As New System.Diagnostics.Process
                 prog.StartInfo.FileName = ed_path
-                prog.StartInfo.Arguments = (TSetup.XmlSetupFile)
+                prog.StartInfo.Arguments = Chr(34) & TSetup.XmlSetupFile & Chr(34)
                 prog.Start()
             Else
                 MessageBox.Show("No editor application found", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
