@@ -164,7 +164,7 @@ Partial Class FVersion
         '
         'FVersion
         '
-        Me.AcceptButton = Me.cmdCancel
+        Me.AcceptButton = Me.cmdOk
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(635, 437)
         Me.Controls.Add(Me.lblSupport)
