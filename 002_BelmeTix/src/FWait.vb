@@ -50,7 +50,7 @@ Public Class FWait
         If diff = 0 Then Return
 
         ' Forward moves animate in at most 10 steps of 50 ms. A gap of 40 moves 4 per step.
-        Dim [step] As Integer = CInt(diff / 10)
+        Dim [step] As Integer = CInt(Math.Ceiling(diff / 10))
         If [step] = 0 Then [step] = 1
 
         Dim i As Integer = 0
