@@ -93,9 +93,8 @@ Public Class FXMLs
         LoadKnownSections()
         LoadKnownElements()
         LoadRelf()
-        LoadXMLs()
-
         LoadEncodings()
+        LoadXMLs()
     End Sub
 
     Private Sub LoadKnownSections()
@@ -239,6 +238,10 @@ Public Class FXMLs
             xmlver = GetXmlVer(xml)
             item.SubItems.Add(xmlver)
             item.SubItems.Add(version)
+        Else
+            item.Text = fname
+            item.SubItems.Add("")
+            item.SubItems.Add("")
         End If
 
         ' An empty version means no VERS node, an empty ver attribute or a load failure; all three
@@ -356,6 +359,7 @@ Public Class FXMLs
             Try
                 Me.mXmlDoc.Load(stream_reader)
             Catch ex As Exception
+                stream_reader.Close()
                 Return
             End Try
 
@@ -399,8 +403,10 @@ Public Class FXMLs
 
         If Me.mXmlVers.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "VERS" Then
             For Each sec In mXmlVers.ChildNodes
-                item = New System.Windows.Forms.ListViewItem
-                Me.lstSections.Items.Add(sec.Attributes("name").Value)
+                If Not TypeOf sec Is Xml.XmlComment Then
+                    item = New System.Windows.Forms.ListViewItem
+                    Me.lstSections.Items.Add(sec.Attributes("name").Value)
+                End If
             Next
         End If
 
@@ -412,9 +418,9 @@ Public Class FXMLs
     End Sub
 
     Private Sub lstXMLs_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstXMLs.SelectedIndexChanged
-        ' LoadXMLs can select a row before LoadEncodings has filled the combo. Resetting to "Do
-        ' not change" raises cboEncoding_SelectedIndexChanged, which sets the modified flag; the
-        ' flag is cleared again below.
+        ' The check guards against a row being selected before LoadEncodings has filled the
+        ' combo. Resetting to "Do not change" raises cboEncoding_SelectedIndexChanged, which sets
+        ' the modified flag; the flag is cleared again below.
         If Me.cboEncoding.Items.Count > 0 Then
             Me.cboEncoding.SelectedIndex = 0
         End If
@@ -469,9 +475,9 @@ Public Class FXMLs
                                     If el.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture).StartsWith("ARC") Then
                                         For Each sub_el In el.ChildNodes
                                             If sub_el.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "NAME" Then
-                                                ' Any child node passes this test, text included, so
-                                                ' the else branch runs only for an empty NAME.
-                                                If TypeOf sub_el.ChildNodes(0) Is Xml.XmlNode Then
+                                                ' Only an element child passes this test, so plain
+                                                ' text or an empty NAME takes the else branch.
+                                                If TypeOf sub_el.ChildNodes(0) Is Xml.XmlElement Then
                                                     Dim arc_name As String = el.Name
                                                     Dim lang_element As Xml.XmlNode
                                                     Dim value As String = ""
@@ -563,7 +569,7 @@ Public Class FXMLs
                                 descr = ""
                                 ' A DESCRIPTION whose first child has children holds LANGUAGE
                                 ' elements; otherwise its whole text is one description.
-                                If mac.FirstChild.HasChildNodes Then
+                                If mac.FirstChild IsNot Nothing AndAlso mac.FirstChild.HasChildNodes Then
                                     For Each lang_element In mac.ChildNodes
                                         If lang_element.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "LANGUAGE" Then
                                             Dim lang_id, lang_name As String
@@ -837,11 +843,11 @@ Public Class FXMLs
                                 ' last child, which is expected to be ARCS. Every child whose name
                                 ' starts with ARC counts, and ANUM itself does not. ANUM must be
                                 ' positive and equal to that count. Example: ANUM 3 with three
-                                ' ARC... children passes. A non-numeric ANUM makes Integer.Parse
-                                ' throw out of this function.
+                                ' ARC... children passes. A non-numeric ANUM counts as a missing
+                                ' value.
                                 For Each archive_element In env_archive.LastChild.ChildNodes
                                     If archive_element.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "ANUM" Then
-                                        anum_value = Integer.Parse(archive_element.InnerXml)
+                                        Integer.TryParse(archive_element.InnerXml, anum_value)
                                     ElseIf archive_element.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture).StartsWith("ARC") Then
                                         act_evi_archivies += 1
                                     End If
@@ -932,7 +938,7 @@ Public Class FXMLs
                 xml_loc = txtXMLsLocation.Text & "\" & Me.lstXMLs.SelectedItems(0).Text
                 p = New Process
                 p.StartInfo.FileName = mShellEditor
-                p.StartInfo.Arguments = xml_loc
+                p.StartInfo.Arguments = """" & xml_loc & """"
                 p.Start()
 
                 While Not p.HasExited
@@ -993,7 +999,7 @@ Public Class FXMLs
         Dim env As System.Xml.XmlNode
         Dim el As System.Xml.XmlNode
         For Each env In Me.mXmlVers
-            If env.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
+            If Not TypeOf env Is Xml.XmlComment AndAlso env.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
                 Dim sec_infos As System.Xml.XmlNode
                 Dim found_sec_list As Boolean
                 sec_infos = Nothing
@@ -1036,7 +1042,7 @@ Public Class FXMLs
     Private Sub AppendElement(ByVal section As String, ByVal element As String, ByVal value As String)
         Dim env As System.Xml.XmlNode
         For Each env In Me.mXmlVers
-            If env.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
+            If Not TypeOf env Is Xml.XmlComment AndAlso env.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
                 Dim new_place As System.Xml.XmlNode
                 If section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "ARCHIVE" Then
                     Dim el As System.Xml.XmlNode = Nothing
@@ -1076,7 +1082,7 @@ Public Class FXMLs
     Private Sub RemoveElement(ByVal section As String, ByVal element As String)
         Dim env As System.Xml.XmlNode
         For Each env In Me.mXmlVers
-            If env.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
+            If Not TypeOf env Is Xml.XmlComment AndAlso env.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
                 Dim root_elem As System.Xml.XmlNode = Nothing
                 If section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "ARCHIVE" Then
                     Dim el As System.Xml.XmlNode
@@ -1137,9 +1143,9 @@ Public Class FXMLs
                     ver = "1.01"
                 End If
             End If
-            ' Cancelling InputBox returns an empty string. SetXmlVer then empties an existing
-            ' XMLVER and adds none.
+            ' Cancelling InputBox returns an empty string, which leaves the file unsaved.
             ver = InputBox("XML version", "SAVE", ver)
+            If ver = "" Then Return
             SetXmlVer(mXmlDoc, ver)
 
             Dim sm As String = ""
@@ -1360,7 +1366,7 @@ Public Class FXMLs
                 temp_array(count_array) = sec
 
                 ' With duplicate names, the last match becomes the reference.
-                If sec.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = ref_section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
+                If Not TypeOf sec Is Xml.XmlComment AndAlso sec.Attributes("name").Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = ref_section.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
                     found_section = count_array
                 End If
 
@@ -1697,6 +1703,7 @@ Public Class FXMLs
             If xml_archive = "1" Then
                 'Reading archive structure
                 cTemp = New Dallaza.Instruments.CommCommandReadArchivesStructure(comm_port)
+                mXmlArcsValid = False
                 ' Done is polled every 100 ms on the UI thread, so the form does not respond
                 ' meanwhile. The CompileArchives handler fills mXmlArcsDocument and mXmlArcsValid.
                 cTemp.Start(2000)
@@ -1710,7 +1717,7 @@ Public Class FXMLs
                         Dim arc_lang_name As String
                         Dim temp_xml_arcs As System.Xml.XmlDocument
 
-                        arc_lang_name = scale_language.LanguageName
+                        arc_lang_name = If(scale_language Is Nothing, "", scale_language.LanguageName)
 
                         temp_xml_arcs = New System.Xml.XmlDocument
                         Dim element_arcs As System.Xml.XmlNode
@@ -1726,6 +1733,16 @@ Public Class FXMLs
 
                     Else
                         MessageBox.Show("Archive structure error", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        If FMain.CommunicationPort Is Nothing Then
+                            comm_port.Close()
+                        Else
+                            If is_open = False Then
+                                comm_port.Close()
+                            End If
+                        End If
+                        CommunicationFlag = False
+                        Me.SetCursor(Cursors.Default)
+                        Return
                     End If
                 Else
                     MessageBox.Show("Receive archive structure error", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -1892,8 +1909,8 @@ Public Class FXMLs
                 ' one language or "ABC123XX" for several.
                 vers_info = aft.Substring(0, aft.Length - 4)
                 Dim found_non_num As Boolean = False
-                ' The name must contain at least one digit for this loop to end.
-                While Not IsNumeric(vers_info.Substring(vers_info.Length - 1, 1))
+                ' A name without any digit is trimmed to an empty string.
+                While vers_info <> "" AndAlso Not IsNumeric(vers_info.Substring(vers_info.Length - 1, 1))
                     vers_info = vers_info.Substring(0, vers_info.Length - 1)
                 End While
                 If Not old_languages Is Nothing Then
@@ -2302,7 +2319,8 @@ Public Class FXMLs
         checksum_str = e.Match.Groups("Checksum").Value
 
         Dim hencode As New Dallaza.HexEncoding
-        Dim this_language_encoder As System.Text.Encoding = System.Text.Encoding.GetEncoding(Dallaza.Dictionary.Dictionary.LanguageInfoFromID(Application.StartupPath & "\Language\Languages.ini", mScaleLanguageID).LanguageWindCode)
+        Dim scale_lang As Dallaza.Dictionary.Dictionary.SLanguage = Dallaza.Dictionary.Dictionary.LanguageInfoFromID(Application.StartupPath & "\Language\Languages.ini", mScaleLanguageID)
+        Dim this_language_encoder As System.Text.Encoding = System.Text.Encoding.GetEncoding(If(scale_lang Is Nothing, 1252, scale_lang.LanguageWindCode))
         Dim unicode_encoder As New System.Text.UnicodeEncoding
         Dim i As Integer
 
