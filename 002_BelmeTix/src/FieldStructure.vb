@@ -133,9 +133,9 @@ Public Class FieldsStructure
         ' The reader is closed only after all rows have been added.
         DBtmp.Close()
     End Sub
-    Private Function SeekItem(ByVal IndexToSeek As Integer) As PrintRow
-        For Each i As PrintRow In Me
-            If i.Index = IndexToSeek Then Return i
+    Private Function SeekItem(ByVal IndexToSeek As Integer) As FieldStructure
+        For Each i As FieldStructure In Me
+            If i.ID = IndexToSeek Then Return i
         Next
         Return Nothing
     End Function
@@ -145,7 +145,9 @@ Public Class FieldsStructure
         If DataManager.getSingletonDataManager.ExecuteCommand("DELETE * From FIELDS WHERE ID = " & IDChild.ToString & " ") Then
             Me.InnerList.Remove(SeekItem(IDChild))
             If raise_delete Then OnAfterDelete()
+            Return True
         End If
+        Return False
     End Function
     ''' <summary>
     ''' Copies help text from the arcstr field with the same name, compared trimmed and upper-cased
