@@ -655,6 +655,7 @@ Public Class Headers
         
         m_Scale = Scale
         Dim dr As System.Data.OleDb.OleDbDataReader = mydm.ExecuteQuery("SELECT * From HEADERS WHERE ID_SCL  = " & Scale.ID & " Order by HED_NAME")
+        Try
         While dr.Read()
             Dim h As New Header
             h.ID = CInt(dr("ID").ToString)
@@ -678,7 +679,9 @@ Public Class Headers
             h.Printer = tprn
             Add(h)
         End While
+        Finally
         dr.Close()
+        End Try
 
     End Sub
     Public Overrides ReadOnly Property IDChild As Integer
@@ -697,7 +700,9 @@ Public Class Headers
             If raise_delete Then
                 OnAfterDelete()
             End If
+            Return True
         End If
+        Return False
     End Function
     Public ReadOnly Property Scale As Scale
         Get
