@@ -86,6 +86,14 @@ Module MMain
         For Each folder In IO.Directory.GetDirectories(Application.StartupPath)
             RenameFiles(folder, renamedArm, exceptArm)
         Next
+        If except OrElse exceptArm Then
+            If Not IsUserAdministrator() Then
+                If MsgBox(DTXT_EXE_AS_ADMIN, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation) = MsgBoxResult.No Then Return 1
+            ElseIf MsgBox("Some updated files could not be replaced. Close all instances of the application and start it again." & vbNewLine &
+                          "Continue to run the application with the previous files?", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation) = MsgBoxResult.No Then
+                Return 1
+            End If
+        End If
         Return RunApp(CmdArgs)
     End Function
     Private Sub RenameFiles(folder As String, ByRef renamed As Boolean, ByRef except As Boolean)
