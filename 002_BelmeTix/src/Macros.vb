@@ -82,7 +82,9 @@ Public Class Macros
 	''' An ID not in the list gives Nothing, which Remove ignores.
 	''' </summary>
 	Public Function RemoveItem(IDChild As Integer) As Boolean
-	InnerList.Remove(SeekItem(IDChild))
+	Dim m As Macro = SeekItem(IDChild)
+	InnerList.Remove(m)
+	Return m IsNot Nothing
 	End Function
 	
 	
