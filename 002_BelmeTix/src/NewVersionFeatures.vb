@@ -45,21 +45,22 @@ Public Class NewVersionFeatures
             url = url & "/"
         End If
         url = url & mFeatureFile
+        Dim response As WebResponse = Nothing
+        Dim ffeature As FileStream = Nothing
+        Dim tmpfile As String = Nothing
         Try
             request = HttpWebRequest.Create(url)
             request.Timeout = 2000
             If Not default_proxy Then
                 request.Proxy = New WebProxy
             End If
-            Dim response As WebResponse = request.GetResponse()
-            If response.ContentLength > 0 Then
+            response = request.GetResponse()
+            If response.ContentLength <> 0 Then
                 If Not Directory.Exists(mLocalPath) Then
                     Directory.CreateDirectory(mLocalPath)
                 End If
-                For Each fn In Directory.GetFiles(mLocalPath)
-                    IO.File.Delete(fn)
-                Next
-                Dim ffeature As New FileStream(mLocalPath & "\" & mFeatureFile, FileMode.Create)
+                tmpfile = Path.GetTempFileName()
+                ffeature = New FileStream(tmpfile, FileMode.Create)
                 Dim buffer(1023) As Byte
                 Dim numread As Integer
                 Do
@@ -67,11 +68,19 @@ Public Class NewVersionFeatures
                     ffeature.Write(buffer, 0, numread)
                 Loop While numread > 0
                 ffeature.Close()
+                For Each fn In Directory.GetFiles(mLocalPath)
+                    IO.File.Delete(fn)
+                Next
+                IO.File.Move(tmpfile, mLocalPath & "\" & mFeatureFile)
                 downloaded = True
             End If
             response.Close()
         Catch ex As Exception
 
+        Finally
+            If ffeature IsNot Nothing Then ffeature.Close()
+            If response IsNot Nothing Then response.Close()
+            If Not downloaded AndAlso tmpfile IsNot Nothing AndAlso IO.File.Exists(tmpfile) Then IO.File.Delete(tmpfile)
         End Try
         Return downloaded
     End Function
@@ -93,9 +102,15 @@ Public Class NewVersionFeatures
             Dim response As WebResponse = request.GetResponse()
             If response.ContentLength > 0 Then
                 Dim buffer(1023) As Byte
-                Dim numread As Integer = response.GetResponseStream.Read(buffer, 0, buffer.Length)
+                Dim data As New MemoryStream()
+                Dim chunk As Integer
+                Do
+                    chunk = response.GetResponseStream.Read(buffer, 0, buffer.Length)
+                    data.Write(buffer, 0, chunk)
+                Loop While chunk > 0
+                Dim numread As Integer = CInt(data.Length)
                 If numread > 0 Then
-                    Dim requirements_str As String = System.Text.Encoding.GetEncoding(1252).GetString(buffer, 0, numread)
+                    Dim requirements_str As String = System.Text.Encoding.GetEncoding(1252).GetString(data.ToArray(), 0, numread)
                     If requirements_str <> "" Then
                         Dim lines() As String = requirements_str.Split(New Char() {vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
                         If lines.Length > 0 Then
