@@ -470,7 +470,7 @@ Public Class PrintVector
 
         Dim wbw As New BinaryWriter(fstream)
 
-
+        Try
         If Not m_PrintRows Is Nothing Then
 
             Dim rowData As String
@@ -495,6 +495,9 @@ Public Class PrintVector
             wbw.Close()
             Export = False
         End If
+        Finally
+            wbw.Close()
+        End Try
     End Function
     Public Function Preview(ByVal Path_File As String) As Boolean
         If UCase(Right(Path_File, 3)) <> "TXT" Then Path_File &= ".TXT"
@@ -1323,7 +1326,11 @@ Public Class PrintVector
                             If mData IsNot Nothing Then
                                 Dim bytedata(mData.Length - 1) As Byte
                                 For i3 As Integer = 0 To mData.Length - 1
-                                    bytedata(i3) = CType(AscW(mData.Substring(i3, 1)), Byte)
+                                    Try
+                                        bytedata(i3) = CType(AscW(mData.Substring(i3, 1)), Byte)
+                                    Catch ex As Exception
+                                        bytedata(i3) = 0
+                                    End Try
                                 Next
                                 Dim tempprinter As Printer
                                 If Not mPrinterObj Is Nothing Then
@@ -1336,6 +1343,12 @@ Public Class PrintVector
                             End If
                         End If
                         Return True
+                    Else
+                        If restorebaudrate AndAlso m_Serial.Port232.BaudRate <> selected_baudrate Then
+                            m_Serial.SetBaudRate(selected_baudrate)
+                        End If
+
+                        Return False
                     End If
                 End If
             Else
@@ -1429,9 +1442,13 @@ Public Class PrintVector
             Dim valueoffset As Integer = Param.Value
             Param.Value = VectorChekSum And 255
             Param.Index += 1
-            Param.Write(m_Serial, printnumber, Me.Scale().ParameterPrintBlocksStart())
+            Dim cksent As Boolean = Param.Write(m_Serial, printnumber, Me.Scale().ParameterPrintBlocksStart())
             Param.Index = offset
             Param.Value = valueoffset
+            If Not cksent Then
+                mException = New PrintVectorException(Param.LastException.Number, "ID=" & Str(offset + 1))
+                Return False
+            End If
         End If
         Return True
     End Function
@@ -1766,6 +1783,7 @@ Public Class PrintVector
                 End If
             Else
                 Dim position As Integer = 0
+                Dim byteaddr As Integer = 0
 
                 Dim tempstring As String
                 Dim step1 As Integer
@@ -1787,7 +1805,7 @@ Public Class PrintVector
                             Return False
                         End If
                         ' Raw data goes out 16 characters at a time. Each encoded byte is followed
-                        ' by a zero byte, and the address is twice the character position, so "AB"
+                        ' by a zero byte, and the address is twice the encoded bytes sent so far, so "AB"
                         ' at the start becomes "41004200" at address 0.
                         If (mData.Length - position) <= 16 Then
                             tempstring = mData.Substring(position)
@@ -1804,9 +1822,10 @@ Public Class PrintVector
                             Dim intdata As Byte = ansiBytes(c)
                             mdata20 &= Hex(intdata).PadLeft(2, "0"c) & ("00")
                         Next
-                        If Not SendLine(m_Serial, mdata20, position * 2, restorebaudrate, selected_baud) Then
+                        If Not SendLine(m_Serial, mdata20, byteaddr * 2, restorebaudrate, selected_baud) Then
                             Return False
                         End If
+                        byteaddr += ansiBytes.Length
                         position += step1
                         RaiseEvent OnProgress(position * 100 \ mData.Length() & "%")
                     End While
@@ -1815,10 +1834,10 @@ Public Class PrintVector
 
                 End Try
                 RaiseEvent OnProgress("100%")
-                ' After raw data the end value 300 is written as "2C01" at twice the data length.
+                ' After raw data the end value 300 is written as "2C01" at twice the encoded data length.
                 ' This is the same end row that a row-based format carries.
                 mdata20 = "2C01"
-                If Not SendLine(m_Serial, mdata20, mData.Length * 2, restorebaudrate, selected_baud) Then
+                If Not SendLine(m_Serial, mdata20, byteaddr * 2, restorebaudrate, selected_baud) Then
                     Return False
                 End If
 
@@ -1886,7 +1905,7 @@ Public Class PrintVector
         End Try
         ' The writer uses UTF-16, matching the encoding named in the XML declaration.
         sw = New StreamWriter(fp.FullName, False, uEncoding)
-
+        Try
         sw.WriteLine("<?xml version='1.0' encoding='utf-16'?>")
         ' A stylesheet under Customization takes precedence over the default one next to the XML.
         If File.Exists(Application.StartupPath & "\Customization\PrintFormat.xsl") Then
@@ -2048,13 +2067,15 @@ cont:
         sw.WriteLine("</Rows>")
         sw.WriteLine("<Preview>")
         For Each t As String In print_preview.Split(sp, StringSplitOptions.None)
-            sw.WriteLine("<Row><Value>" & t.Replace("&", "e").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;").Replace(" ", "&#xa0;") & "</Value></Row>")
+            sw.WriteLine("<Row><Value>" & t.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;").Replace(" ", "&#xa0;") & "</Value></Row>")
         Next
         sw.WriteLine("</Preview>")
 
         sw.WriteLine("</Vector>")
         sw.WriteLine("</Vectors>")
-        sw.Close()
+        Finally
+            sw.Close()
+        End Try
 
         ' The report opens in the program associated with .xml files (Mono's shell execute runs no document).
         Process.Start(FMain.FindFileAssociation("xml"), """" & Path.Combine(Application.StartupPath, "PrintFormat.xml") & """")
@@ -2275,7 +2296,7 @@ cont:
         For i = 0 To term.Length - 1
             Dim cc As String = term.Substring(i, 1)
             If cc = vbCr Then
-                If i < term.Length - 2 Then
+                If i < term.Length - 1 Then
                     If term.Substring(i + 1, 1) = vbLf Then
                         crlf = True
                         i += 1
