@@ -369,6 +369,7 @@ Public Class PrintVectors
                 Thread.Sleep(300)
                 If mPv.Read(p.FoundSerialPort, index + 1, printername, skippcvector, False, not_exist, generic_error, baud) Then
                     mReceivedFormats.Add(mPv)
+                    RemoveHandler mPv.OnProgress, progress_evhandler
                     ' index only moves on here or in the failure branch below. Once it is
                     ' incremented it equals the number just read, and the next pass requests index
                     ' + 1.
@@ -416,6 +417,8 @@ Public Class PrintVectors
                 End If
                 skippcvector = False
             Loop
+            RemoveHandler ChangeVector, chgvec
+            RemoveHandler ReceivedVector, rxvec
 
         Else
             MessageBox.Show(FMain.Dictionary.GetText("TXT_RX_ERROR", DTXT_RX_ERROR), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -474,6 +477,7 @@ Public Class PrintVectors
                 Dim generic_error As Boolean = False
                 If mPv.Read(p.FoundSerialPort, index, "", skippcvector, False, not_exist, generic_error, baud) Then
                     mReceivedFormats.Add(mPv)
+                    RemoveHandler mPv.OnProgress, progress_evhandler
                     cnt += 1
                     RaiseEvent ReceivedVector(index, m_Scale)
                     If Not mPv.Raw AndAlso mPv.PrintRows.Count > 0 AndAlso (mPv.PrintRows(mPv.PrintRows.Count - 1).Value <> 300) Then 'controllo se non sono arrivato al fondo
@@ -501,6 +505,8 @@ Public Class PrintVectors
                 End If
                 skippcvector = False
             Next
+            RemoveHandler ChangeVector, chgvec
+            RemoveHandler ReceivedVector, rxvec
         Else
             MessageBox.Show(FMain.Dictionary.GetText("TXT_RX_ERROR", DTXT_RX_ERROR), Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
@@ -596,6 +602,7 @@ Public Class PrintVectors
                 RaiseEvent OnProgress((j * 100) \ mReceivedFormats.Count & "%")
             Next
             MMain.nFMain.Enabled = True
+            RemoveHandler OnProgress, progress_evhandler
             OnAfterMultiAdd(mReceivedFormats)
             OnRefresh()
         End If
@@ -617,11 +624,12 @@ Public Class PrintVectors
                         Next
                     End If
                 Catch ex As Exception
-
+                    MessageBox.Show(ex.Message, Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
                 RaiseEvent OnProgress((j * 100) \ mReceivedFormats.Count & "%")
             Next
             MMain.nFMain.Enabled = True
+            RemoveHandler OnProgress, progress_evhandler
         End If
     End Sub
     '-----------------------------------------------------------------------------
@@ -744,6 +752,7 @@ Public Class PrintVectors
             If raise_delete Then
                 OnAfterDelete()
             End If
+            Return True
         End If
     End Function
     '-----------------------------------------------------------------------------
