@@ -505,6 +505,9 @@ Partial Public Class Printer
                     success = False
                 End If
             End If
+            If success = False Then
+                val = 0.0
+            End If
             If success = True AndAlso unit = "mm" Then
                 val /= 25.4
             End If
@@ -543,6 +546,9 @@ Partial Public Class Printer
                 If success = True AndAlso val.ToString() <> value Then
                     success = False
                 End If
+            End If
+            If success = False Then
+                val = 0.0
             End If
             If success = True AndAlso unit = "inch" Then
                 val *= 25.4
@@ -1045,6 +1051,8 @@ Partial Public Class Printer
                     numblocks += 1
                     i += 1
                 End If
+            Else
+                i += 1
             End If
         End While
         Return blocks
@@ -1227,6 +1235,7 @@ Partial Public Class Printer
     ''' </summary>
     Friend Sub InsertTerminators(ByVal num As Integer)
         mStartline = True
+        If mPresentFonts Is Nothing Then Exit Sub
         Dim i As Integer
         For i = 0 To num - 1
             If mPresentLine Is Nothing Then
@@ -1315,7 +1324,7 @@ Partial Public Class Printer
         ' Fonts are reloaded on every call. Fonts that fail to load are left out, so Font(n)
         ' counts loaded fonts, not positions in FONTS.
         mPfonts = Nothing
-        If mPfonts Is Nothing Then
+        If mPfonts Is Nothing AndAlso Not selectedfonts Is Nothing Then
             For i = 0 To selectedfonts.Length - 1
                 Dim ffont As String = mFontsFolder + "\" + selectedfonts(i) + ".xml"
                 Dim pprfont As New PrinterFont(ffont)
@@ -1367,8 +1376,8 @@ Partial Public Class Printer
                     If enabled = True Then
                         InsertTerminators(1)
                     End If
-                Else
-                    Dim pprchar As PrinterFont.Character = loadedfonts(mPresentFontIndex).GetChar(charcode)
+                ElseIf Not mPresentFonts Is Nothing Then
+                    Dim pprchar As PrinterFont.Character = mPresentFonts(mPresentFontIndex).GetChar(charcode)
                     mStartline = False
                     ' Checked before the glyph is added, so a glyph that overflows starts the new
                     ' line.
@@ -1396,7 +1405,7 @@ Partial Public Class Printer
             ReDim Preserve mPrintoutLines(mNumLines)
             Dim newprintline As New SPrintLine()
             newprintline.line = mPresentLine
-            newprintline.font = loadedfonts(mPresentFontIndex)
+            newprintline.font = mPresentFonts(mPresentFontIndex)
             mPrintoutLines(mNumLines) = newprintline
             mNumLines += 1
         End If
@@ -1439,7 +1448,9 @@ Partial Public Class Printer
                 ' Label sizes scale with the band. For example, an offset of 30 gives 7 pt numbers
                 ' and a 12.5 pt "mm".
                 Dim metricsfont As New Font("Courier New", CSng(offset) * 7.0F / 30.0F)
-                grph.DrawString("mm", New Font("Courier New", CSng(offset) * 5.0F / 12.0F), Brushes.Black, 0.0F, 0.0F)
+                Using mmfont As New Font("Courier New", CSng(offset) * 5.0F / 12.0F)
+                    grph.DrawString("mm", mmfont, Brushes.Black, 0.0F, 0.0F)
+                End Using
                 Dim cnt1 As Integer = offset
                 Dim cnt2 As Integer = 0
                 While cnt1 < mWidth + offset
@@ -1471,6 +1482,7 @@ Partial Public Class Printer
                     cnt1 += CInt(dpmm)
                     cnt2 += 1
                 End While
+                metricsfont.Dispose()
             Else
                 grph.FillRectangle(Brushes.White, 0, 0, mWidth, mHeight)
             End If
@@ -1580,6 +1592,7 @@ Partial Public Class Printer
             strproptions += "<COL>" + mPresentColumns.ToString() + "</COL>"
             Dim termcad As String = ""
             Dim j As Integer
+            If Not mNewLineChars Is Nothing Then
             For j = 0 To mNewLineChars.Length - 1
                 If mNewLineChars(j).selectable = True AndAlso mNewLineChars(j).enabled = True Then
                     Dim realcad As String = ""
@@ -1596,6 +1609,7 @@ Partial Public Class Printer
                     End If
                 End If
             Next
+            End If
             If termcad <> "" Then
                 strproptions += "<TERM>" + termcad + "</TERM>"
             End If

@@ -257,7 +257,7 @@ Partial Public Class Printer
             If match.Success Then
                 Dim snewline As String = match.Groups("newline_index").Value
                 Dim senable As String = match.Groups("enable").Value
-                If Integer.Parse(snewline) > 0 AndAlso Integer.Parse(snewline) <= mPrinter.mNewLineChars.Length AndAlso mPrinter.mNewLineChars(Integer.Parse(snewline) - 1).selectable = True Then
+                If Integer.Parse(snewline) > 0 AndAlso mPrinter.mNewLineChars IsNot Nothing AndAlso Integer.Parse(snewline) <= mPrinter.mNewLineChars.Length AndAlso mPrinter.mNewLineChars(Integer.Parse(snewline) - 1).selectable = True Then
                     mPrinter.mNewLineChars(Integer.Parse(snewline) - 1).enabled = senable = "1"
                     parsed = True
                 End If
