@@ -98,8 +98,8 @@ Public Class PrinterFont
         fWidth = ""
         fHeight = ""
         fChars = Nothing
-        ' Only the children of the document's first child node are read.
-        For Each xmlChild In xmlDoc.ChildNodes(0)
+        ' Only the children of the document's root element are read.
+        For Each xmlChild In xmlDoc.DocumentElement
             Select Case xmlChild.Name.ToUpper(Globalization.CultureInfo.InvariantCulture) 'get the font name
                 Case "NAME"
                     fName = xmlChild.InnerText
@@ -159,6 +159,7 @@ Public Class PrinterFont
     Public Function GetChar(ByVal code As Integer) As Character
         Dim car As Character
         car.code = -2
+        If mCharacters Is Nothing Then Return car
         For i As Integer = 0 To mCharacters.Length - 1
             If (mCharacters(i).code = code) Then
                 car = mCharacters(i)
@@ -183,7 +184,7 @@ Public Class PrinterFont
         Dim CharIndex As Integer
         ' Negative codes other than -1 skip the lookup and fall through to the dot or box
         ' drawing.
-        If car.code >= 0 Then
+        If car.code >= 0 AndAlso mCharacters IsNot Nothing Then
             For CharIndex = 0 To mCharacters.Length - 1
                 If (mCharacters(CharIndex).code = car.code) Then
                     charFound = True
