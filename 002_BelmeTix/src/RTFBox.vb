@@ -115,7 +115,13 @@ Public Class RTFBox
         Dim layoutRect As New RectangleF(0, 0, layout.Width, Me.Font.GetHeight(drawingArea))
         ' return Region array
         Dim measureRegion As System.Drawing.Region() = drawingArea.MeasureCharacterRanges(str, Me.Font, layoutRect, stringFormat)
-        Return measureRegion(0).GetBounds(drawingArea).Width
+        Dim width As Single = measureRegion(0).GetBounds(drawingArea).Width
+        For Each rgn As System.Drawing.Region In measureRegion
+            rgn.Dispose()
+        Next
+        drawingArea.Dispose()
+        stringFormat.Dispose()
+        Return width
     End Function
 
     Private Function RTFStartPosition() As Integer
@@ -139,6 +145,7 @@ Public Class RTFBox
             Dim mPos As Single
             mPos = RTFStartPosition() + mLine * GetStringWidth("1")
             If mPos > 0 Then newGraph.DrawLine(Pens.Black, mPos, 0, mPos, Me.Height)
+            newGraph.Dispose()
         End If
     End Sub
 
