@@ -537,7 +537,7 @@ Public Class Record
                 'caso di campo multiplo
                 If myFS.Number > 1 AndAlso sValues.Length >= myFS.FieldSize Then
                     For XX = 0 To myFS.Number - 1
-                        s &= sValues.Substring(XX * myFS.FieldSize, myFS.FieldSize)
+                        s &= sValues.Substring(XX * myFS.FieldSize, Math.Min(myFS.FieldSize, sValues.Length - XX * myFS.FieldSize))
                         If sValues.Length <= (XX + 1) * myFS.FieldSize Then
                             Exit For
                         End If
