@@ -93,9 +93,9 @@ Public Class Records
             If Not myXValue(X) Then
                 Add(IDDatabase, IDArchive, X, Record.NullValue, 0, False)
                 If mFieldsstru Is Nothing Then
-                    mFieldsstru = Item(X).Fields
+                    mFieldsstru = Item(InnerList.Count - 1).Fields
                 Else
-                    Item(X).Fields = mFieldsstru
+                    Item(InnerList.Count - 1).Fields = mFieldsstru
                 End If
             End If
         Next
@@ -178,6 +178,7 @@ Public Class Records
             If raise_delete Then
                 OnAfterDelete()
             End If
+            Return True
         End If
     End Function
 
