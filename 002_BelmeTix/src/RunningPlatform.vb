@@ -34,14 +34,15 @@ Public Class RunningPlatform
       ' failed call also reports False.
       If (Environment.OSVersion.Version.Major = 5 AndAlso Environment.OSVersion.Version.Minor >= 1) OrElse Environment.OSVersion.Version.Major >= 6 Then
 
-         Dim p As Process = Process.GetCurrentProcess()
-         Dim retVal As Integer
+         Using p As Process = Process.GetCurrentProcess()
+            Dim retVal As Integer
 
-         If IsWow64Process(p.Handle, retVal) = 0 Then
-            Return False
-         End If
+            If IsWow64Process(p.Handle, retVal) = 0 Then
+               Return False
+            End If
 
-         Return If(retVal <> 0, True, False)
+            Return If(retVal <> 0, True, False)
+         End Using
       Else
          Return False
       End If
