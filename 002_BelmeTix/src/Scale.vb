@@ -1115,6 +1115,7 @@ Public Class Scale
                       & dest_dm.FormatSQL(ffields) & "'," _
                       & dest_dm.FormatSQL(fkview) & ")"
                     If dest_dm.ExecuteCommand(sql) = False Then
+                        reader.Close()
                         Throw New Exception("Error FIELDS table!" & vbCrLf _
                             & "(" & DataManager.DBErrorMessage & ")" & vbCrLf)
                     End If
@@ -1294,6 +1295,7 @@ Public Class Scale
                         reader.Item("ROW_INDEX").ToString & "','" & _
                         reader.Item("Espr1").ToString & "')"
                         If dest_dm.ExecuteCommand(sql) = False Then
+                            reader.Close()
                             Throw New Exception("Error ROWS table!" & vbCrLf _
                                     & "(" & DataManager.DBErrorMessage & ")" & vbCrLf)
                         End If
@@ -1360,6 +1362,7 @@ Public Class Scale
                 S_HED_NOTES & ",'" & _
                 dest_dm.FormatSQL(reader.Item("PRINTER").ToString) & "')"
                 If dest_dm.ExecuteCommand(sql) = False Then
+                    reader.Close()
                     Throw New Exception("Error HEADERS table!" & vbCrLf _
                          & "(" & DataManager.DBErrorMessage & ")" & vbCrLf)
                 End If
@@ -1403,6 +1406,7 @@ Public Class Scale
                    & reader.Item("Espr1").ToString & "','" & dest_dm.FormatSQL(reader.Item("STP_NAME").ToString) & "','" _
                    & dest_dm.FormatSQL(reader.Item("STP_VALUE").ToString) & "'," & S_STP_NOTES & ", '" & dest_dm.FormatSQL(STP_SCLVER) & "')"
                 If dest_dm.ExecuteCommand(sql) = False Then
+                    reader.Close()
                     Throw New Exception("Error SETUPS table!" & vbCrLf _
                         & "(" & DataManager.DBErrorMessage & ")" & vbCrLf)
                 End If
@@ -1465,6 +1469,7 @@ Public Class Scale
             Return ris
         End If
         Dim lan As Dallaza.Dictionary.Dictionary.SLanguage = Dallaza.Dictionary.Dictionary.LanguageInfoFromID(Application.StartupPath & "\Language\Languages.ini", lang)
+        If lan Is Nothing Then Return ris
         Return lan.LanguageWindCode
     End Function
 
@@ -1506,6 +1511,7 @@ Public Class Scale
             Return ris
         End If
         Dim lan As Dallaza.Dictionary.Dictionary.SLanguage = Dallaza.Dictionary.Dictionary.LanguageInfoFromID(Application.StartupPath & "\Language\Languages.ini", lang)
+        If lan Is Nothing Then Return ris
         Return lan.LanguageCode
     End Function
 
@@ -1587,7 +1593,7 @@ Public Class Scale
                                     ' When the first child has children of its own, DESCRIPTION
                                     ' holds a set of translations. Otherwise its whole text is
                                     ' used as is.
-                                    If e.FirstChild.HasChildNodes Then
+                                    If e.FirstChild Is Nothing = False AndAlso e.FirstChild.HasChildNodes Then
                                         For Each trad_node As Xml.XmlNode In e.ChildNodes
                                             If trad_node.Attributes("language").Value.ToUpper(Globalization.CultureInfo.InvariantCulture) = dcmUpper Then
                                                 description = trad_node.InnerText
@@ -1751,7 +1757,7 @@ Public Class Scale
                                                 End If
                                             Next
                                         End If
-                                    ElseIf m_PrintBlockDefaultStyle Is Nothing = False Then
+                                    ElseIf m_PrintBlockDefaultStyle Is Nothing = False AndAlso mac.HtmlParameterDescription.ToLower.StartsWith("<html>") Then
                                         ' Without a style attribute the STYLEDEF entry applies.
                                         ' The help must then start with "<html>", because the
                                         ' splice below replaces its first six characters.
@@ -1829,7 +1835,7 @@ Public Class Scale
                                             defaultStyleDef = m_PrintBlockDefaultStyle.Value
                                         End If
 
-                                        If defaultStyleDef <> "" Then
+                                        If defaultStyleDef <> "" AndAlso link.Value.ToLower.StartsWith("<html>") Then
                                             ' This is the same splice as for macros: the link
                                             ' value must start with "<html>", since its first six
                                             ' characters are replaced.
@@ -2280,9 +2286,8 @@ Public Class Scale
             Try
                 xmlfile.Load(xmlFileSetup)
             Catch
-                ' On a load failure this call returns Nothing, while later calls return the empty
-                ' list already cached.
-                Return Nothing
+                ' On a load failure the empty list is returned and stays cached.
+                Return m_DisplayFormat
             End Try
 
             Dim nodeSetup As System.Xml.XmlNode
@@ -2669,6 +2674,7 @@ Public Class Scale
         base_baudrate = portRs232.BaudRate
 
         If comport.Port > 0 Then RETRY = 3 : timeout = 1000
+        tries = RETRY
         ' A port already at 115200 gets one 2000 ms probe. If that fails, the port drops to the
         ' base rate and the retry loop runs.
         If comport.Port232.BaudRate = 115200 Then
