@@ -123,6 +123,9 @@ Public Class Scales
 	End Sub
 
     Public Function RemoveItem(ByVal IDChild As Integer) As Boolean
-        InnerList.Remove(SeekItem(IDChild))
+        Dim S As Scale = SeekItem(IDChild)
+        If S Is Nothing Then Return False
+        InnerList.Remove(S)
+        Return True
     End Function
 End Class
