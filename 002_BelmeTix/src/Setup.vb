@@ -1496,11 +1496,11 @@ handle_frame:
 
                 If SetupElement.Type.ToUpper(Globalization.CultureInfo.InvariantCulture) <> "CHAR" Then
                     Dim min As Integer
-                    Dim max As Integer
+                    Dim max As Long
                     ' CInt rounds non-integer limits and throws for non-numeric ones, which
                     ' ends the export.
                     min = CInt(SetupElement.Min)
-                    max = CInt(SetupElement.Max)
+                    max = CLng(SetupElement.Max)
 
                     Dim att_min As Xml.XmlAttribute
                     att_min = xmlDoc.CreateAttribute("min")

@@ -263,7 +263,7 @@ Public Class SetupElement
                         Case "NUM"
                             m_Number = Integer.Parse(lnode.InnerText)
                         Case "MAX"
-                            m_Max = Integer.Parse(lnode.InnerText)
+                            m_Max = Long.Parse(lnode.InnerText)
                         Case "MIN"
                             m_Min = Integer.Parse(lnode.InnerText)
                         Case "RW"
@@ -785,13 +785,13 @@ Public Class SetupElement
                                     ' with ".2" gives 314, shown as "3.14".
                                     Dim idivider = Math.Pow(10.0R, divs)
 
-                                    Dim vfloat As Integer = CInt((ByteAsciiEncoding.BytesToFloatNumber(buff) * idivider))
+                                    Dim vfloat As Integer = CInt((If(m_Type.ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "FLOAT", CDbl(ByteAsciiEncoding.BytesToFloatNumber(buff)), ByteAsciiEncoding.BytesToDoubleNumber(buff)) * idivider))
 
                                     m_Value = (vfloat \ CInt(Math.Pow(10.0R, divs))).ToString() + "."
 
                                     Dim irm As String = (vfloat Mod Math.Pow(10, divs)).ToString()
                                     Do While (irm.Length < divs)
-                                        irm = irm + "0"
+                                        irm = "0" + irm
                                     Loop
 
                                     m_Value += irm
@@ -1113,7 +1113,7 @@ Public Class SetupElement
     Public ReadOnly Property CanWrite() As Boolean
         Get
             ' RW is read as two flags: the first char is R, the second is W.
-            If IsNothing(m_RW) OrElse (Not (m_RW.Length > 0)) Then
+            If IsNothing(m_RW) OrElse (Not (m_RW.Length > 1)) Then
                 Return False
             End If
             Return (m_RW.Substring(1, 1).ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "W")
@@ -1239,6 +1239,7 @@ Public Class SetupElement
                                 Dim divs As Integer = CInt(m_Format.Substring(1))
 
                                 Dim idp As Integer = InStr(iv, ".")
+                                Dim fracs As Integer = 0
                                 If (idp > 0) Then
 
                                     If (iv.Length - idp) > divs Then
@@ -1246,12 +1247,14 @@ Public Class SetupElement
                                         iv = iv.Substring(0, icut)
                                     End If
 
+                                    fracs = iv.Length - idp
                                     iv = iv.Substring(0, idp - 1) + iv.Substring(idp)
 
                                 End If
 
-                                While (iv.Length < (divs + 1))
+                                While (fracs < divs)
                                     iv += "0"
+                                    fracs += 1
                                 End While
 
                             End If

@@ -68,6 +68,11 @@ Public Class BelmeTixInstrumentJobsTests
         Dim back As Setup = ReadSetup()
         Assert.Equal(su.Value, back.Value)
         Assert.Equal({"200.00", "MARKET", "ANNA"}, {"Capacity", "Shop name", "Operator"}.Select(Function(n) back.Elements.Cast(Of SetupElement).First(Function(e) e.Name = n).Value.TrimEnd(ChrW(0))).ToArray())
+        ' A value typed without decimals gets them all.
+        capacity.Value = "12"
+        Assert.True(su.SaveElement(True))
+        Assert.True(su.Write(mPort))
+        Assert.Equal("12.00", ReadSetup().Elements.Cast(Of SetupElement).First(Function(e) e.Name = "Capacity").Value)
     End Sub
 
     ''' <summary>
