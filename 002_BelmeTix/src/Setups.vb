@@ -127,7 +127,9 @@ Public Class Setups
             If raise_delete Then
                 OnAfterDelete()
             End If
+            Return True
         End If
+        Return False
     End Function
 
     Public ReadOnly Property Scale() As Scale
