@@ -49,7 +49,7 @@ Public Class SetupValue
     Public Property Text() As String
         Get
             ' A blank display text falls back to the core value.
-            If m_Text.Trim.Length > 0 Then
+            If m_Text IsNot Nothing AndAlso m_Text.Trim.Length > 0 Then
                 Return m_Text
             Else
                 Return m_Value
