@@ -271,8 +271,11 @@ Public Class Table
                 Dim tw As TextWriter
                 ' The XML is written as UTF-8, whereas the CSV export uses the scale's code page.
                 tw = New StreamWriter(filename, False, New UTF8Encoding)
-                .Save(tw)
-                tw.Close()
+                Try
+                    .Save(tw)
+                Finally
+                    tw.Close()
+                End Try
             End With
         Catch ex As Exception
             MessageBox.Show(ex.Message, Product.ProductName, _
@@ -836,10 +839,11 @@ Public Class Table
                         End If
                     End If
                     Continue Do
-' Stores the skipped record as NULL. retry is still False here, so the loop moves to the next
+' Stores the skipped record as NULL and clears retry, so the loop moves to the next
 ' index.
 endnextrec:         Records.Add(rec.IDDatabase, rec.IDArchive, rec.Index, "NULL", 0, True)
                     RaiseEvent OnProgress(indexrec, NMaxRecords - 1)
+                    retry = False
                 End If
             Loop While retry
         Next
@@ -1057,6 +1061,7 @@ endnextrec:         Records.Add(rec.IDDatabase, rec.IDArchive, rec.Index, "NULL"
     ' nella tabella tbl, si incrementa di 1 referencedfield(i) per ogni referenza all'archivio i-esimo.
     Private Shared Sub FillInReferenced(ByVal referencedfield() As Integer, ByVal tbl As Table, ByVal fkindex As Integer)
         For Each rec As Record In tbl.Items
+            If rec.Value = "NULL" Then Continue For
             Dim arrstr As String() = rec.Value.Split(";")
             If fkindex < arrstr.Length Then
                 Dim str1 As String = arrstr(fkindex)
