@@ -129,13 +129,20 @@ Public Class Tables
         If DataManager.getSingletonDataManager.ExecuteCommand("DELETE * From DATABASES WHERE ID = " & _
         IDChild.ToString & " ") Then
 
-            InnerList.Remove(CStr(IDChild))
+            For i As Integer = InnerList.Count - 1 To 0 Step -1
+                If CType(InnerList.Item(i), Table).IDArchive = IDChild Then
+                    InnerList.RemoveAt(i)
+                    Exit For
+                End If
+            Next
 
             ' The customer date is updated only after the delete command succeeds.
             UpdateCustomerDate()
 
             ' Passing False for raise_delete deletes without raising the after-delete event.
             If raise_delete Then OnAfterDelete()
+
+            Return True
 
         Else
 
