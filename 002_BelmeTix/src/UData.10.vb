@@ -611,8 +611,8 @@ Partial Public Class UData
                     End If
                 End If
             Next
-            ' The tab is shown only when more than one macro matched.
-            If count > 1 Then
+            ' The tab is shown only when at least one macro matched.
+            If count > 0 Then
                 mTabVisible(1) = True
             Else
                 mTabVisible(1) = False
