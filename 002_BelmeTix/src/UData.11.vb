@@ -35,12 +35,12 @@ Partial Public Class UData
         End If
         If IO.File.Exists(file_path) Then
             Dim xml_doc As New Xml.XmlDocument
+            lstBasic.BeginUpdate()
             Try
                 xml_doc.Load(file_path)
                 ' Cleared on every call, so a new search replaces the list rather than adding to
                 ' it.
                 lstBasic.Items.Clear()
-                lstBasic.BeginUpdate()
                 Dim arrBasic As New List(Of Basic.BASICHELP)
                 Dim manual As String = ""
                 Dim arrStyles As New List(Of Scale.HtmlStyle)
@@ -98,7 +98,7 @@ Partial Public Class UData
                                             ' An empty cursor attribute leaves -1. An unparsable
                                             ' one leaves 0 after TryParse, so it is set back to
                                             ' -1, the same value used when no cursor is given.
-                                            If xmTNode.Attributes("cursor").Value <> "" AndAlso (Not Integer.TryParse(xmTNode.Attributes("cursor").Value, bhCURSOR)) Then
+                                            If xmTNode.Attributes("cursor") IsNot Nothing AndAlso xmTNode.Attributes("cursor").Value <> "" AndAlso (Not Integer.TryParse(xmTNode.Attributes("cursor").Value, bhCURSOR)) Then
                                                 bhCURSOR = -1
                                             End If
                                         End If
@@ -109,7 +109,7 @@ Partial Public Class UData
                                     ElseIf xmTNode.Name.ToUpper(Globalization.CultureInfo.InvariantCulture) = "HELP" Then
                                         bhHELP = xmTNode.InnerXml
                                         If xmTNode.Attributes.Count > 0 Then
-                                            If xmTNode.Attributes("style").Value <> "" Then
+                                            If xmTNode.Attributes("style") IsNot Nothing AndAlso xmTNode.Attributes("style").Value <> "" Then
                                                 bhSTYLE = xmTNode.Attributes("style").Value
                                             End If
                                         End If
@@ -158,7 +158,7 @@ Partial Public Class UData
                                                 ' For "Use <b>PRINT</b>" searched with "print", the
                                                 ' match is at 7, "<" at 12 and ">" at 15, so PRINT
                                                 ' is wrapped in the lime span.
-                                                If tagClose < 0 OrElse tagClose > tagOpen Then
+                                                If tagClose < 0 OrElse (tagOpen >= 0 AndAlso tagClose > tagOpen) Then
                                                     'La palabra que se busca no esta dentro de un par <...>
                                                     sHTML &= sTextHtml.Substring(0, indexHTML) & _
                                                              "<span style=""background-color:lime"">" & _
@@ -218,6 +218,7 @@ Partial Public Class UData
             Catch ex As Exception
                 ' Any failure loading or reading the file hides the Basic tab, and so does a
                 ' missing file below.
+                lstBasic.EndUpdate()
                 mTabVisible(6) = False
             End Try
         Else
@@ -242,10 +243,10 @@ Partial Public Class UData
         End If
         If IO.File.Exists(file_path) Then
             Dim xml_doc As New Xml.XmlDocument
+            lstTokens.BeginUpdate()
             Try
                 xml_doc.Load(file_path)
                 lstTokens.Items.Clear()
-                lstTokens.BeginUpdate()
                 Dim arr As New List(Of Token.TOKENHELP)
                 Dim arrStyles As New List(Of Scale.HtmlStyle)
                 Dim style_def As Scale.HtmlStyle = Nothing
@@ -293,14 +294,14 @@ Partial Public Class UData
                                     ElseIf xmTNode.Name.ToUpper(Globalization.CultureInfo.InvariantCulture) = "INSERT" Then
                                         thINSERT = xmTNode.InnerText
                                         If xmTNode.Attributes.Count > 0 Then
-                                            If xmTNode.Attributes("cursor").Value <> "" AndAlso (Not Integer.TryParse(xmTNode.Attributes("cursor").Value, thCURSOR)) Then
+                                            If xmTNode.Attributes("cursor") IsNot Nothing AndAlso xmTNode.Attributes("cursor").Value <> "" AndAlso (Not Integer.TryParse(xmTNode.Attributes("cursor").Value, thCURSOR)) Then
                                                 thCURSOR = -1
                                             End If
                                         End If
                                     ElseIf xmTNode.Name.ToUpper(Globalization.CultureInfo.InvariantCulture) = "HELP" Then
                                         thHELP = xmTNode.InnerXml
                                         If xmTNode.Attributes.Count > 0 Then
-                                            If xmTNode.Attributes("style").Value <> "" Then
+                                            If xmTNode.Attributes("style") IsNot Nothing AndAlso xmTNode.Attributes("style").Value <> "" Then
                                                 thSTYLE = xmTNode.Attributes("style").Value
                                             End If
                                         End If
@@ -331,7 +332,7 @@ Partial Public Class UData
                                             If indexHTML >= 0 Then
                                                 Dim tagOpen As Integer = sTextHtml.IndexOf("<", indexHTML)
                                                 Dim tagClose As Integer = sTextHtml.IndexOf(">", indexHTML)
-                                                If tagClose < 0 OrElse tagClose > tagOpen Then
+                                                If tagClose < 0 OrElse (tagOpen >= 0 AndAlso tagClose > tagOpen) Then
                                                     'La palabra que se busca no esta dentro de un par <...>
                                                     sHTML &= sTextHtml.Substring(0, indexHTML) & _
                                                              "<span style=""background-color:lime"">" & _
@@ -377,6 +378,7 @@ Partial Public Class UData
                 lstTokens.Refresh()
             Catch ex As Exception
                 ' Any failure loading or reading the file hides the Tokens tab.
+                lstTokens.EndUpdate()
                 mTabVisible(7) = False
             End Try
         Else
@@ -486,7 +488,7 @@ Partial Public Class UData
                     If indexHTML >= 0 Then
                         Dim tagOpen As Integer = sTextHtml.IndexOf("<", indexHTML)
                         Dim tagClose As Integer = sTextHtml.IndexOf(">", indexHTML)
-                        If tagClose < 0 OrElse tagClose > tagOpen Then
+                        If tagClose < 0 OrElse (tagOpen >= 0 AndAlso tagClose > tagOpen) Then
                             'La palabra que se busca no esta dentro de un par <...>
                             sHTML &= sTextHtml.Substring(0, indexHTML) & _
                                         "<span style=""background-color:lime"">" & _
