@@ -676,6 +676,9 @@ Partial Public Class UData
     Public Sub SearchNode(ByVal search_text As String, ByVal match_case As Boolean, ByVal search_next As Boolean, Optional prompt As Boolean = False)
         Dim n1 As Integer
         Dim nodo As TreeNode
+        If TVData.SelectedNode Is Nothing Then
+            Exit Sub
+        End If
 
         ' The first search after the search dialog looks among the children of the selected node.
         ' Later searches look among its siblings, continuing after it.
