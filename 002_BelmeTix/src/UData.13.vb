@@ -806,9 +806,9 @@ Partial Public Class UData
                                 stt = BASICSTATE.KO
                             End If
                         Case BASICSTATE.REW
-                            ' At index 0 the rewind stops without testing that character; ST1 then
+                            ' At index 0 the rewind stops on an alphanumeric character; ST1 then
                             ' rejects it if it is not a letter.
-                            If (pos = 0) Then
+                            If (pos = 0) AndAlso ((c >= "A"c AndAlso c <= "Z"c) OrElse (c >= "0"c AndAlso c <= "9"c)) Then
                                 stt = BASICSTATE.ST1
                                 macstart = pos
                             ElseIf (c >= "A"c AndAlso c <= "Z"c) OrElse (c >= "0"c AndAlso c <= "9"c) Then
