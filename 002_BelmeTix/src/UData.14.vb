@@ -607,8 +607,8 @@ Partial Public Class UData
     Try
       ' The button's Tag holds what Process.Start opens.
       Process.Start(CType(sender, Button).Tag)
-    Catch
-
+    Catch ex As Exception
+      MessageBox.Show(ex.Message, Dallaza.Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Try
   End Sub
 
