@@ -608,12 +608,12 @@ Partial Public Class UData
                     ldr = DirectCast(mSelectedObject, Scale).LinkedPort
                 ElseIf Not TypeOf mSelectedObject Is Customer AndAlso Not TypeOf mSelectedObject Is Customers Then
                     iPar = TVData.SelectedNode.Parent
-                    ' The walk stops at the first ancestor whose Tag is Nothing or a Scale.
-                    Do While iPar.Tag IsNot Nothing AndAlso Not TypeOf iPar.Tag Is Scale
+                    ' The walk stops past the root or at the first ancestor whose Tag is Nothing or a Scale.
+                    Do While iPar IsNot Nothing AndAlso iPar.Tag IsNot Nothing AndAlso Not TypeOf iPar.Tag Is Scale
                         iPar = iPar.Parent
                     Loop
 
-                    If Not iPar.Tag Is Nothing AndAlso TypeOf iPar.Tag Is Scale Then 'Quindi ho trovato uno scale
+                    If iPar IsNot Nothing AndAlso Not iPar.Tag Is Nothing AndAlso TypeOf iPar.Tag Is Scale Then 'Quindi ho trovato uno scale
                         ldr = DirectCast(iPar.Tag, Scale).LinkedPort
                     End If
                 End If
