@@ -208,9 +208,10 @@ Partial Public Class UData
         mModelsInfo = New List(Of ModelInfo)
         For Each mod_data As ScaleModels.SModel In scMData.Models
           If System.IO.File.Exists(mod_data.Image) Then
-            Dim mod_image As Image = Image.FromFile(mod_data.Image)
-            ImgList.Images.Add(mod_image)
-            ImgBig.Images.Add(mod_image)
+            Using mod_image As Image = Image.FromFile(mod_data.Image)
+              ImgList.Images.Add(mod_image)
+              ImgBig.Images.Add(mod_image)
+            End Using
             Dim mod_info As New ModelInfo
             mod_info.ModelName = mod_data.Name
             mod_info.ModelImageIndex = ImgList.Images.Count - 1
@@ -325,6 +326,10 @@ Partial Public Class UData
       Loop
 
       g.Dispose()
+      brush.Dispose()
+      spFont.Dispose()
+      DefaultFont.Dispose()
+      If mRuler IsNot Nothing Then mRuler.Dispose()
       mRuler = bmp
       picRuler.Show()
       picRuler.Invalidate()
@@ -464,10 +469,11 @@ Partial Public Class UData
         ElseIf TypeOf TVData.SelectedNode.Tag Is PrintVector Then
           'visualizzo il comando ricevuto
           If mEditingPrintVector Is Nothing Then
-            TVData.SelectedNode.Tag = objPrintVector.ReceivedItem(I + 1)
+            If objPrintVector.ReceivedItem(I + 1) IsNot Nothing Then TVData.SelectedNode.Tag = objPrintVector.ReceivedItem(I + 1)
             TVData_AfterSelect(Nothing, Nothing)
           Else
             Dim ReceivedRTF As PrintVector = objPrintVector.ReceivedItem(I + 1)
+            If ReceivedRTF Is Nothing Then Continue For
             ' The received vector keeps the printer object of the one being edited.
             ReceivedRTF.PrinterObj = mEditingPrintVector.PrinterObj
             Dim RxData As String = ReceivedRTF.RtfData
