@@ -116,7 +116,7 @@ Partial Public Class UData
 		' A printer name that contains STANDARD_ASCII but is not exactly "GENERIC " plus
 		' STANDARD_ASCII is rewritten to that exact form and saved at once. This happens before
 		' the clone below, so the rewrite never counts as an unsaved edit.
-		If (mEditingPrintVector.Printer.ToUpper(InvariantCulture).Contains(Printer.STANDARD_ASCII.ToUpper(InvariantCulture))) AndAlso Not (mEditingPrintVector.Printer.ToUpper(InvariantCulture) = "GENERIC " + Printer.STANDARD_ASCII.ToUpper(InvariantCulture)) Then
+		If Not mEditingPrintVector.Printer Is Nothing AndAlso (mEditingPrintVector.Printer.ToUpper(InvariantCulture).Contains(Printer.STANDARD_ASCII.ToUpper(InvariantCulture))) AndAlso Not (mEditingPrintVector.Printer.ToUpper(InvariantCulture) = "GENERIC " + Printer.STANDARD_ASCII.ToUpper(InvariantCulture)) Then
 			mEditingPrintVector.Printer = "GENERIC " + Printer.STANDARD_ASCII.ToUpper(InvariantCulture)
 			mEditingPrintVector.Save(Nothing, True, True)
 		End If
