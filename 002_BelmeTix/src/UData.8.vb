@@ -234,7 +234,9 @@ Partial Public Class UData
 
         ' remark: since the object has been saved, the backup object (mOriginalPrintVector)
         ' must be updated too
-        mOriginalPrintVector = mEditingPrintVector.Clone
+        If mEditingPrintVector IsNot Nothing Then
+            mOriginalPrintVector = mEditingPrintVector.Clone
+        End If
 
 
         ' notify that the format has been saved
@@ -367,7 +369,7 @@ Partial Public Class UData
 
 
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
 
