@@ -442,6 +442,7 @@ Public Class UFieldSetup
                         Next
                     End If
                 End If
+                helpwin.Dispose()
                 Exit Sub
             End If
         End If
@@ -684,7 +685,10 @@ Public Class UFieldSetup
         Else
             Dim strDisplayedText As String = Label1.Text
             Dim gr As System.Drawing.Graphics = System.Drawing.Graphics.FromHwnd(Me.Handle)
-            Dim sz As SizeF = gr.MeasureString(strDisplayedText, Label1.Font, New PointF(0.0F, 0.0F), New StringFormat(StringFormatFlags.MeasureTrailingSpaces))
+            Dim sf As New StringFormat(StringFormatFlags.MeasureTrailingSpaces)
+            Dim sz As SizeF = gr.MeasureString(strDisplayedText, Label1.Font, New PointF(0.0F, 0.0F), sf)
+            sf.Dispose()
+            gr.Dispose()
             Dim textwidth As Integer = CInt(sz.Width)
             Dim availwidth As Integer = ctrl.Left - Label1.Left
             If text_width > 0 Then
@@ -750,9 +754,11 @@ Public Class UFieldSetup
                 ' the same form for this row.
                 Dim spropertiesform As New FSetupElementProperties(m_Element)
                 spropertiesform.ShowDialog()
+                spropertiesform.Dispose()
             ElseIf me2.Button = Windows.Forms.MouseButtons.Middle Then
                 Dim spropertiesform As New FSetupElementProperties(Me)
                 spropertiesform.ShowDialog()
+                spropertiesform.Dispose()
             End If
         End If
     End Sub
@@ -790,8 +796,8 @@ Public Class UFieldSetup
             picOiml.Visible = False
         End If
         m_OimlState = oiml
-        TextBox1.Enabled = Not oiml
-        ComboBox1.Enabled = Not oiml
+        TextBox1.Enabled = Not oiml AndAlso m_Element.CanWrite
+        ComboBox1.Enabled = Not oiml AndAlso m_Element.CanWrite
         ULogo1.Enabled = Not oiml
         UgLogo1.Enabled = Not oiml
 
