@@ -341,8 +341,11 @@ Public Class UFieldsGroup
             ' The handler is attached only around Save and removed afterwards, so repeated calls
             ' do not stack handlers.
             AddHandler m_Tables(m_Field.ForeignTable).OnProgress, AddressOf Me.SaveForeginTableProgress
-            m_Tables(m_Field.ForeignTable).Save()
-            RemoveHandler m_Tables(m_Field.ForeignTable).OnProgress, AddressOf Me.SaveForeginTableProgress
+            Try
+                m_Tables(m_Field.ForeignTable).Save()
+            Finally
+                RemoveHandler m_Tables(m_Field.ForeignTable).OnProgress, AddressOf Me.SaveForeginTableProgress
+            End Try
         End If
         RaiseEvent SaveProgress(-1)
 
