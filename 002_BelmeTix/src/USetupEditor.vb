@@ -89,18 +89,18 @@ Public Class USetupEditor
 
         Try
 
-            ' The index must exist in the list: 0 to 2 here, and 0 or 1 for the heights. An
-            ' out-of-range value throws, and the fields after it keep their old contents.
+            ' The index must exist in the list: 0 to 2 here. A height outside its list shows no
+            ' selection, and the setup string keeps its value.
             cmbHeader.SelectedIndex = m_Instrument.EnableHeaders
             txtHeader1.Text = m_Instrument(1)
             txtHeader2.Text = m_Instrument(2)
             txtHeader3.Text = m_Instrument(3)
             txtHeader4.Text = m_Instrument(4)
 
-            cboAlt1.SelectedIndex = m_Instrument.HeaderHeight(1)
-            cboAlt2.SelectedIndex = m_Instrument.HeaderHeight(2)
-            cboAlt3.SelectedIndex = m_Instrument.HeaderHeight(3)
-            cboAlt4.SelectedIndex = m_Instrument.HeaderHeight(4)
+            cboAlt1.SelectedIndex = If(m_Instrument.HeaderHeight(1) < cboAlt1.Items.Count, m_Instrument.HeaderHeight(1), -1)
+            cboAlt2.SelectedIndex = If(m_Instrument.HeaderHeight(2) < cboAlt2.Items.Count, m_Instrument.HeaderHeight(2), -1)
+            cboAlt3.SelectedIndex = If(m_Instrument.HeaderHeight(3) < cboAlt3.Items.Count, m_Instrument.HeaderHeight(3), -1)
+            cboAlt4.SelectedIndex = If(m_Instrument.HeaderHeight(4) < cboAlt4.Items.Count, m_Instrument.HeaderHeight(4), -1)
 
         Catch ex As Exception
 
