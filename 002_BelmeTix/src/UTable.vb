@@ -192,7 +192,7 @@ Public Class UTable
 
     Private Sub lstPreview_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstPreview.Click
 
-        RaiseEvent SelectedMacro(lstPreview.SelectedItems(0).Text)
+        If lstPreview.SelectedItems.Count > 0 Then RaiseEvent SelectedMacro(lstPreview.SelectedItems(0).Text)
 
     End Sub
 
