@@ -82,8 +82,8 @@ Public Class Upgrade
                     ' line are never run.
                     If mQuery <> "" Then
                         Try
-                            ' ProcessUpgrade runs once for every line that throws, not once per
-                            ' file.
+                            ' ProcessUpgrade runs at most once per file, on the first line that
+                            ' throws.
                             moleReader = m_DB.ExecuteQuery(mQuery)
                             ' A Nothing reader makes Close throw, which is counted as a failed
                             ' check.
@@ -94,6 +94,7 @@ Public Class Upgrade
                             'so process the upgrade (see the If because in case of a check it does not raise 
                             'a proper exception.
                             ProcessUpgrade(m_DB, generate_exception)
+                            Exit Do
                         End Try
                     End If
                 Loop Until mQuery = ""
@@ -105,10 +106,11 @@ Public Class Upgrade
                 If Not moleReader Is Nothing Then
                     If moleReader.Read Then
                         db_version = moleReader("ST_VERSION").ToString()
-                        ' Versions are compared as text, so "1.02.03" > "1.01.10" holds character
-                        ' by character.
-                        If Name > db_version OrElse force Then
-                            ProcessUpgrade(m_DB)
+                        Dim name_v As System.Version = Nothing
+                        Dim db_v As System.Version = Nothing
+                        ' Versions are compared by number where both parse, else as text.
+                        If (System.Version.TryParse(Name, name_v) AndAlso System.Version.TryParse(db_version, db_v) AndAlso name_v > db_v) OrElse (db_v Is Nothing AndAlso Name > db_version) OrElse force Then
+                            ProcessUpgrade(m_DB, generate_exception)
                         End If
                     End If
                 End If
@@ -212,6 +214,7 @@ Public Class Upgrade
                         mConfig.InsertLog("UPGRADE EXECUTED" & ControlChars.NewLine, False)
                     End If
                 Loop Until mQuery = ""
+                m_Reader.Close()
             Else
                 If generate_exception Then
                     Throw New Upgrade.UpgradeException
@@ -243,6 +246,7 @@ Public Class Upgrade
                     mConfig.InsertLog("FORCED QUERY" & ControlChars.NewLine, False)
                 End If
             Loop Until mQuery = ""
+            m_Reader.Close()
         End If
     End Sub
 #End Region
