@@ -48,9 +48,9 @@ Public Class Upgrades
 #Region "Private Methods"
     Public Sub Process(Optional ByVal generate_exception As Boolean = False)
         Dim di As New System.IO.DirectoryInfo(Application.StartupPath & "\SQL")
-        ' Scripts run in the order GetFiles returns, which the framework does not guarantee to be
-        ' sorted.
+        ' Scripts run in ascending version order taken from their names.
         Dim fis As System.IO.FileInfo() = di.GetFiles("Upgrade_*.sql")
+        Array.Sort(fis, Function(a As System.IO.FileInfo, b As System.IO.FileInfo) UpgradeVersion(a).CompareTo(UpgradeVersion(b)))
         Dim fi As System.IO.FileInfo
         Dim u As Upgrade
         Me.Clear()
@@ -89,6 +89,13 @@ Public Class Upgrades
         UpdateDBVersion()
     End Sub
 
+    Private Shared Function UpgradeVersion(ByVal fi As System.IO.FileInfo) As System.Version
+        Dim v As System.Version = Nothing
+        System.Version.TryParse(System.IO.Path.GetFileNameWithoutExtension(fi.Name).Substring(8), v)
+        If v Is Nothing Then v = New System.Version()
+        Return v
+    End Function
+
     Private Sub UpdateDBVersion()
         Dim m_DB As DataManager
         If mDataManager Is Nothing Then
@@ -107,16 +114,19 @@ Public Class Upgrades
             table_version = moleReader("ST_VERSION").ToString()
             table_id = moleReader("ID").ToString()
             moleReader.Close()
-            ' Only raises the stored version, never lowers it. The comparison is on text.
-            If table_version < version_str Then
+            ' Only raises the stored version, never lowers it. The comparison is by version number.
+            Dim stored_version As System.Version = Nothing
+            System.Version.TryParse(table_version, stored_version)
+            If (stored_version IsNot Nothing AndAlso stored_version < New System.Version(version_str)) OrElse (stored_version Is Nothing AndAlso table_version < version_str) Then
                 mConfig.InsertLog("UPDATE DB VERSION FROM '" & table_version & "' TO '" & version_str & "'" & ControlChars.NewLine, False)
                 squery = "UPDATE VERSION SET ST_VERSION = '" & version_str & "' WHERE ID = " & table_id
                 m_DB.ExecuteCommand(squery)
             End If
         Else
+            If Not moleReader Is Nothing Then moleReader.Close()
             ' With no VERSION row, a first row is inserted.
             squery = "INSERT INTO VERSION(ST_VERSION) VALUES('" & version_str & "')"
-            m_DB.ExecuteQuery(squery)
+            m_DB.ExecuteCommand(squery)
         End If
     End Sub
 #End Region
