@@ -320,6 +320,7 @@ Public Class Version
         Dim m_RelfCommand As Dallaza.Instruments.CommCommandRelf
         Dim rep As Integer = mRetry
         Do
+            If m_RelfCommand IsNot Nothing Then m_RelfCommand.Dispose()
             m_RelfCommand = New Dallaza.Instruments.CommCommandRelf(m_Serial)
             m_RelfCommand.CloseOnTerminate = mCloseOnTerminate
             m_RelfCommand.AbsoluteTimeout = mAbsoluteTimeout
@@ -359,6 +360,7 @@ Public Class Version
             flusso.Close()
             Return ver
         Catch ex As Exception
+            flusso.Close()
             Return Nothing
         End Try
     End Function
@@ -492,6 +494,7 @@ Public Class XMLVersionFile
                 Return New XMLVersionFile
             End If
         Catch ex As Exception
+            If flusso IsNot Nothing Then flusso.Close()
             Return Nothing
         End Try
     End Function
