@@ -698,6 +698,7 @@ Public Class FTable
                 cmdCancel.Enabled = True
                 mStopSingleEnabled = True
                 Dim c As Record
+                mStop = False
                 Dim CodePage As Integer = m.GetCodePage()
                 Dim recnum As Integer = Me.ListView1.SelectedItems.Count
                 Dim op As Integer = 1
@@ -738,9 +739,9 @@ Public Class FTable
                 mStopSingleEnabled = False
                 EnableButton(True, True)
 
-                If Not wScanPort.WasOpen Then wScanPort.FoundSerialPort.Close()
-                MMain.CommunicationFlag = False
             End If
+            If Not wScanPort.WasOpen Then wScanPort.FoundSerialPort.Close()
+            MMain.CommunicationFlag = False
 
         End If
     End Sub
@@ -951,8 +952,8 @@ Public Class FTable
             cmdCancel.Visible = False
             lblProgress.Text = ""
             Me.ProgressBar1.Visible = False
-            If result AndAlso Not TTable.Stopped AndAlso mPrompt Then
-                MessageBox.Show(Me, FMain.Dictionary.GetText("TXT_RXALL_SUCCESSFULLY", dtxt_rxall_successfully), FMain.Dictionary.GetText("TXT_TABLE_READING", DTXT_TABLE_READING), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            If result AndAlso Not TTable.Stopped Then
+                If mPrompt Then MessageBox.Show(Me, FMain.Dictionary.GetText("TXT_RXALL_SUCCESSFULLY", dtxt_rxall_successfully), FMain.Dictionary.GetText("TXT_TABLE_READING", DTXT_TABLE_READING), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 mTxRxOk = True
             End If
         ElseIf mSend Then
@@ -1018,6 +1019,7 @@ Public Class FTable
                     End If
                 Loop While retry
             Next
+            If Not ContinuePrompt Then mTxRxOk = False
             ' The table date is updated only when at least one record was read.
             If recCounter > 0 Then
                 TTable.UpdateCustomerDate()
