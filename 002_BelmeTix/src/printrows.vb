@@ -196,7 +196,7 @@ Public Class PrintRow
             End While
             tryagain -= 1
         Loop While CWb.LastException.Number <> 0 AndAlso tryagain > 0
-        mException = New PrintVectorException(CWb.LastException.Number, "READ ROW")
+        mException = New PrintVectorException(CWb.LastException.Number, "WRITE ROW")
         Write = (CWb.LastException.Number = 0)
     End Function
 
