@@ -56,6 +56,7 @@ Public Class PrintTable
             'non importa se non riesce a cancellarlo
         End Try
         writer = New StreamWriter(fileOut.FullName, False, finalEncoding)
+        Try
         writer.WriteLine("<?xml version='1.0' encoding='" & isoCode & "'?>")
 
         ' A stylesheet under Customization takes precedence. The href is relative to the XML
@@ -71,8 +72,8 @@ Public Class PrintTable
         ' Must run before the customer and scale lines, which it fills in.
         getDetails()
         writer.WriteLine("<CustName>" & ToXml(customerName) & "</CustName>")
-        writer.WriteLine("<ScaleName>" & scaleName & "</ScaleName>")
-        writer.WriteLine("<ScaleVersion>" & scaleVersion & "</ScaleVersion>")
+        writer.WriteLine("<ScaleName>" & ToXml(scaleName) & "</ScaleName>")
+        writer.WriteLine("<ScaleVersion>" & ToXml(scaleVersion) & "</ScaleVersion>")
         index = 0
         writer.WriteLine("<Columns>")
         ' Column0 is always INDEX, so field n is listed as Column(n+1) while its value tag is
@@ -117,14 +118,14 @@ Public Class PrintTable
                                 Next
 
                             End If
-                            writer.WriteLine("<Value" & index.ToString & ">" & values & "</Value" & index.ToString & ">")
+                            writer.WriteLine("<Value" & index.ToString & ">" & ToXml(values) & "</Value" & index.ToString & ">")
                         Else
                             ' A blank or -1 reference is written as NULL. Otherwise the
                             ' referenced record's value is written.
                             If splittedRow(index) = " " OrElse CInt(splittedRow(index)) = -1 Then
                                 writer.WriteLine("<Value" & index.ToString & ">NULL</Value" & index.ToString & ">")
                             Else
-                                writer.WriteLine("<Value" & index.ToString & ">" & myTable.Parent.Item(myTable.Fields(index).ForeignTable).Records.Item(CInt(splittedRow(index))).Value.ToString & "</Value" & index.ToString & ">")
+                                writer.WriteLine("<Value" & index.ToString & ">" & ToXml(myTable.Parent.Item(myTable.Fields(index).ForeignTable).Records.Item(CInt(splittedRow(index))).Value.ToString) & "</Value" & index.ToString & ">")
                             End If
                         End If
                     ElseIf (myTable.Fields(index).FieldsValues <> "") AndAlso myTable.Fields(index).FieldsValues <> "NULL" Then
@@ -139,7 +140,7 @@ Public Class PrintTable
                             If i > 0 Then Voce = Mid(vcVoce, 1, i - 1) Else Voce = Mid(vcVoce, i + 1)
                             If Voce = splittedRow(index) Then Exit For
                         Next
-                        writer.WriteLine("<Value" & index.ToString & ">" & Descrizione & "</Value" & index.ToString & ">")
+                        writer.WriteLine("<Value" & index.ToString & ">" & ToXml(Descrizione) & "</Value" & index.ToString & ">")
                     Else
                         writer.WriteLine("<Value" & index.ToString & ">" & ToXml(splittedRow(index)) & "</Value" & index.ToString & ">")
                     End If
@@ -149,7 +150,9 @@ Public Class PrintTable
         Next
         writer.WriteLine("</Records>")
         writer.WriteLine("</Archive>")
-        writer.Close()
+        Finally
+            writer.Close()
+        End Try
         Process.Start(FMain.FindFileAssociation("xml"), """" & Path.Combine(Application.StartupPath, "PrintArchive.xml") & """")
     End Sub
 
