@@ -541,6 +541,9 @@ Partial Public Class UData
         mprinter.Preview(g, leftl)
         g.Dispose()
         mValid = True
+        If mBitmap IsNot Nothing Then
+          mBitmap.Dispose()
+        End If
         mBitmap = bmp
         picPreview.Size = New Size(booklet, tall)
         If booklet <= scPrint.Width Then
