@@ -38,6 +38,7 @@ Public Class UTexts
         Dim layoutrect As New RectangleF(0.0F, 0.0F, size.Width, font.GetHeight(grph))
         Dim measurerec As RectangleF = grph.MeasureCharacterRanges(substr, font, layoutrect, sfmt)(0).GetBounds(grph)
 
+        sfmt.Dispose()
         Return measurerec.Width
     End Function
 
@@ -45,9 +46,9 @@ Public Class UTexts
 
         ReDim m_Texts(m_NumLines - 1)
         Dim height As Integer = 0
-        ' CInt rounds rather than truncates. For 40 characters, Log10 is 1.60, which rounds to 2,
+        ' CInt rounds rather than truncates. For 40 lines, Log10 is 1.60, which rounds to 2,
         ' so digits is 3.
-        Dim digits As Integer = CInt(Math.Log10(m_MaxCharsPerLine)) + 1
+        Dim digits As Integer = CInt(Math.Log10(Math.Max(m_NumLines, 1))) + 1
 
         For i As Integer = 0 To m_NumLines - 1
 
@@ -57,7 +58,10 @@ Public Class UTexts
             lab.BorderStyle = BorderStyle.None
             lab.Text = (i + 1).ToString
             lab.Location = New Point(0, height)
-            Dim wd As Integer = CharacterWidth(lab.CreateGraphics, lab.Font)
+            Dim wd As Integer
+            Using g As Graphics = lab.CreateGraphics
+                wd = CharacterWidth(g, lab.Font)
+            End Using
             lab.AutoSize = False
             ' The label is digits + 1 characters wide and the text box starts at digits + 2, which
             ' leaves a one-character gap between them.
@@ -68,7 +72,10 @@ Public Class UTexts
             m_Texts(i).MaxLength = m_MaxCharsPerLine
             m_Texts(i).Font = New Font("Courier New", 12)
             m_Texts(i).BorderStyle = BorderStyle.None
-            Dim charwidth As Integer = CharacterWidth(m_Texts(i).CreateGraphics, m_Texts(i).Font)
+            Dim charwidth As Integer
+            Using g As Graphics = m_Texts(i).CreateGraphics
+                charwidth = CharacterWidth(g, m_Texts(i).Font)
+            End Using
             ' Adds half a character of slack past the last column. A 10-pixel character and 20
             ' characters give a width of 205 pixels.
             m_Texts(i).Width = charwidth * m_MaxCharsPerLine + (charwidth \ 2)
@@ -133,6 +140,10 @@ Public Class UTexts
             ' read before the removal.
             txt.SelectedText = ""
             Dim startstr As String = txt.Text
+            Dim freelen As Integer = Math.Max(txt.MaxLength - startstr.Length, 0)
+            If strtopaste.Length > freelen Then
+                strtopaste = strtopaste.Substring(0, freelen)
+            End If
             Dim newstr As String = startstr.Substring(0, selstart) + strtopaste
             If startstr.Length >= selstart Then
                 newstr += startstr.Substring(selstart)
@@ -191,7 +202,10 @@ Public Class UTexts
                 If index < m_NumLines - 1 AndAlso m_Texts(index).Text.Length = m_Texts(index).MaxLength Then
                     ' if the textbox currently contains a string, insert the char and shitf the
                     ' rightmost char to the next textbox
-                    MoveTextsRight(index, atstart, e.KeyChar)
+                    If MoveTextsRight(index, atstart, e.KeyChar) AndAlso atstart Then
+                        m_Texts(index).SelectionStart = 1
+                        m_Texts(index).SelectionLength = 0
+                    End If
                 ElseIf atstart AndAlso m_Texts(index).Text.Length < m_Texts(index).MaxLength Then
                     m_Texts(index).Text = e.KeyChar + m_Texts(index).Text
                     m_Texts(index).SelectionStart = 1
