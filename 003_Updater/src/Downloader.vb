@@ -119,7 +119,7 @@ Public Class Downloader
                 req.Timeout = 2000
 
                 Using resp As Net.HttpWebResponse = req.GetResponse()
-                    If resp.ContentLength > 0 Then
+                    If resp.ContentLength <> 0 Then
 
                         Using stream As Stream = resp.GetResponseStream()
 
@@ -129,6 +129,7 @@ Public Class Downloader
                                 While True
 
                                     If bwThread.CancellationPending Then
+                                        _error = eDownloadError.Stopped
                                         Exit While
                                     End If
 
