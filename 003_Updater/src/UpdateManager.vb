@@ -72,7 +72,7 @@ Public Module UpdateManager
     '------------------------------------------------------------------------
     Public ReadOnly Property ApplicationFolder_Cloud() As String
         Get
-            Return CLOUD_SERVER & "/Updater/" & ApplicationName & "/"
+            Return CLOUD_SERVER & "Updater/" & ApplicationName & "/"
         End Get
     End Property
 
@@ -192,6 +192,7 @@ Public Module UpdateManager
             Catch ex As Exception
             End Try
         End If
+        regKey.Close()
 
         Return objProxy
     End Function
@@ -207,7 +208,7 @@ Public Module UpdateManager
             request.Timeout = 2000
             Using response As HttpWebResponse = request.GetResponse()
                 'If fail then an exception will be thrown here
-                If (response.ContentLength > 0) Then
+                If (response.ContentLength <> 0) Then
                     connected = True
                 End If
             End Using
@@ -226,7 +227,7 @@ Public Module UpdateManager
         Try
             Using response As HttpWebResponse = request.GetResponse()
                 'If fail then an exception will be thrown here
-                If (response.ContentLength > 0) Then
+                If (response.ContentLength <> 0) Then
                     Using rr As StreamReader = New StreamReader(response.GetResponseStream(), Encoding.UTF8)
                         Dim sourceCode As String = rr.ReadToEnd().Replace("""", "'").Trim()
                         If (sourceCode.Trim().Length > 0) Then
@@ -318,11 +319,11 @@ Public Module UpdateManager
                 Try
                     Using response As HttpWebResponse = request.GetResponse()
                         'If fail then an exception will be thrown here
-                        If (response.ContentLength > 0) Then
+                        If (response.ContentLength <> 0) Then
                             Using rr As StreamReader = New StreamReader(response.GetResponseStream(), Encoding.UTF8)
                                 Dim sourceCode As String = rr.ReadToEnd().Replace("""", "'").Trim()
                                 If (sourceCode.Trim().Length > 0) Then
-                                    If sourceCode.ToUpper().Contains(".EXE") Then
+                                    If sourceCode.ToUpper().Contains(".EXE") AndAlso sourceCode.ToUpper().Contains(">SETUP") Then
                                         fileName = sourceCode.Substring(sourceCode.ToUpper().IndexOf(">SETUP") + 1)
                                         fileName = fileName.Substring(0, fileName.ToUpper().IndexOf(".EXE") + 4)
                                         fileName = ApplicationFolder_Cloud & fileName
@@ -355,7 +356,7 @@ Public Module UpdateManager
             request.Timeout = 2000
             Using response As HttpWebResponse = request.GetResponse()
                 'If fail then an exception will be thrown here
-                If (response.ContentLength > 0) Then
+                If (response.ContentLength <> 0) Then
                     Using rr As StreamReader = New StreamReader(response.GetResponseStream())
                         content = rr.ReadToEnd()
                         rr.Close()

@@ -86,6 +86,8 @@ Public Class BelmeTixMoreTests
             Updater.UpdateManager.ApplicationVersion = "1.0"
             Assert.False(Updater.UpdateManager.CheckNewVersion())
         Finally
+            ' Under Mono, getProxy closing its own key of this path closes this one too.
+            key = Registry.CurrentUser.CreateSubKey(INTERNET_SETTINGS)
             If oldEnable Is Nothing Then key.DeleteValue("ProxyEnable", False) Else key.SetValue("ProxyEnable", oldEnable)
             If oldServer Is Nothing Then key.DeleteValue("ProxyServer", False) Else key.SetValue("ProxyServer", oldServer)
             key.Close()
