@@ -156,6 +156,10 @@ Public Class Scale
         m_WtReader = New Dallaza.Instruments.CommCommandVer(m_Serial)
         m_WtReader.Start(500)
 
+        While m_WtReader.Done = False
+            System.Threading.Thread.Sleep(10)
+        End While
+
         Dim res As String = m_WtReader.Response
         m_WtReader.Dispose()
         Return res
@@ -251,7 +255,7 @@ Public Class Scale
                             ctrl = ctrl Mod 256
 
                         Next
-                        Dim s As String = .Substring(i + 4, 2)
+                        Dim s As String = If(.Length >= i + 6, .Substring(i + 4, 2), "")
                         Dim j1 As Integer
                         If Integer.TryParse(s, NumberStyles.AllowHexSpecifier, CultureInfo.CurrentCulture.NumberFormat, j1) Then
                             If j1 = ctrl Then
@@ -316,6 +320,7 @@ Public Class Scale
             WaitScaleReady(comport)
 
         End If
+        cmd.Dispose()
 
     End Sub
 
@@ -338,6 +343,7 @@ Public Class Scale
             If cmd.LastException.Number = 0 Then
                 res = True
             End If
+            cmd.Dispose()
         End If
 
         If Not res Then
@@ -381,6 +387,7 @@ Public Class Scale
                     If cmd.LastException.Number = 0 Then
                         res = True
                     End If
+                    cmd.Dispose()
                 End If
 
                 max -= 1
@@ -412,6 +419,7 @@ Public Class Scale
                         comport.SetBaudRate(115200)
 
                     End If
+                    cmd_br.Dispose()
                 End If
             End If
         End If
