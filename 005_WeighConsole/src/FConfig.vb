@@ -428,6 +428,7 @@ Public Class FConfig
         If form.Ok Then
             mFields = form.Fields
         End If
+        form.Dispose()
     End Sub
 #Region "(Private) Event Handlers"
 #Region "    Private handlers"
@@ -461,6 +462,9 @@ Public Class FConfig
             While decPart.Length < 2
                 decPart = decPart & "0"
             End While
+            If decPart.Length > 2 Then
+                decPart = decPart.Substring(0, 2)
+            End If
             If decPart <> "" Then
                 millisecPart = Integer.Parse(decPart)
             End If
