@@ -666,7 +666,9 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
                 LabelW.Location = NewWeightLabelLoc
 
                 Dim NewLabelHeight As Single = CInt(mFontStartSize * Hrapp)
-                LabelW.Font = New Font(LabelW.Font.FontFamily, NewLabelHeight, LabelW.Font.Style)
+                Dim OldFont As Font = LabelW.Font
+                LabelW.Font = New Font(OldFont.FontFamily, NewLabelHeight, OldFont.Style)
+                OldFont.Dispose()
 
                 Dim NewWeightLabelSize As New Size( _
                  CInt(mWeightStartSize.Width * Wrapp), CInt(mWeightStartSize.Height * Hrapp))
@@ -799,6 +801,8 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
             End If
             ActiveKeyListener()
 
+        Else
+            ActiveKeyListener()
         End If
 
         If NumInstance > 0 Then
@@ -807,6 +811,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
             m_Serial = New SerialPort("Port.xml")
         End If
         m_Serial.Port232.Log = False
+        manageW.Dispose()
         manageW = New WeighManagement(m_Serial)
         mnuShow.Enabled = True
         mnuConfig.Enabled = True
@@ -978,7 +983,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
             ' SendKeys treats '+' as Shift, so ParseDigits puts a '+' before each digit when
             ' ShiftDigits is set. For example, "12.5" becomes "+1+2.+5" and each digit is
             ' typed with Shift held.
-            SendKeys.SendWait(ParseDigits(weight, mShiftDigits))
+            SendKeys.SendWait(ParseDigits(Regex.Replace(weight, "[+^%~(){}\[\]]", "{$0}"), mShiftDigits))
             Return
         End If
 
@@ -1030,7 +1035,11 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
                 symb = "," OrElse symb = ";" Then
                     SendAsciiCar(symb, Language)
                 Else
-                    digit &= symb
+                    If "+^%~(){}[]".IndexOf(symb) >= 0 Then
+                        digit &= "{" & symb & "}"
+                    Else
+                        digit &= symb
+                    End If
                 End If
             End If
             ' Each character adds a 10 ms pause, so a 10-character weight takes at least 100
@@ -1207,6 +1216,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
         mnuClose.Enabled = False
         Dim WList As New FWeighList(mDictionary, m_Serial, manageW, autoread)
         WList.ShowDialog(Me)
+        WList.Dispose()
 
         mnuShow.Enabled = True
         mnuConfig.Enabled = True
@@ -1612,6 +1622,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
                     Else
                         m_Serial.Serialize("")
                     End If
+                    manageW.Dispose()
                     manageW = New WeighManagement(m_Serial)
                 End If
             End If
