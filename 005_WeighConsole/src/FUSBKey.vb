@@ -208,7 +208,7 @@ Public Class FUSBKey
         AddHandler mSethUsb.OnProgress, AddressOf OnProgressManager
         If save_log Then
             With CType(port, SerialPort)
-                .Port232.Log = False
+                .Port232.Log = True
                 .Port232.LogTerm = Chr(3)
             End With
         End If
@@ -387,7 +387,7 @@ Public Class FUSBKey
 
         tmrManageUsb.Enabled = False
 
-        If CType(mPort, SerialPort).Port > 0 AndAlso CType(mPort, SerialPort).Port232.BaudRate = 115200 Then
+        If CType(mPort, SerialPort).Port > 0 AndAlso CType(mPort, SerialPort).Port232.BaudRate = 115200 AndAlso mPortBaud > 0 Then
             CType(mPort, SerialPort).Port232.SetBaudRate(mPortBaud)
         End If
 
@@ -700,6 +700,7 @@ Public Class FUSBKey
         Dim textSize As Integer = CInt(g.MeasureString(blabla, lblState.Font).Width)
         Dim spaceSize As Integer = CInt(g.MeasureString(" ", lblState.Font).Width)
         Dim numSpaces As Integer = CInt((lblWidth - textSize) / spaceSize / 2)
+        g.Dispose()
 
 
         If local_dots = 0 Then
@@ -930,6 +931,7 @@ Public Class FUSBKey
                 ShowState(txt, False, COLOR_OK, True)
 
                 If mWaitingProcess.HasExited Then
+                    mWaitingProcess.Dispose()
                     SetState(UsbState.Work)
                     If mExportWeighsOnly Then
                         btnClose.BeginInvoke(New ClickEventDelegate(AddressOf btnClose_Click), New Object() {btnClose, New EventArgs()})
@@ -1485,7 +1487,7 @@ Public Class FUSBKey
         End If
 
 
-        If CType(mPort, SerialPort).Port > 0 AndAlso CType(mPort, SerialPort).Port232.BaudRate = 115200 Then
+        If CType(mPort, SerialPort).Port > 0 AndAlso CType(mPort, SerialPort).Port232.BaudRate = 115200 AndAlso mPortBaud > 0 Then
             CType(mPort, SerialPort).Port232.SetBaudRate(mPortBaud)
         End If
 
