@@ -132,8 +132,8 @@ Public Class FWeighList
                             ndec = 0
                         End If
                         If ndec > 0 Then
-                            ' Example: 2 decimals give the format "0,00".
-                            weight_format = "0,"
+                            ' Example: 2 decimals give the format "0.00".
+                            weight_format = "0."
                             For j As Integer = 0 To ndec - 1
                                 weight_format += "0"
                             Next
@@ -172,10 +172,10 @@ Public Class FWeighList
                 End If
             End If
             If exist_datesec = True Then
-                ws.Range("C2").EntireColumn.NumberFormat = "gg/mm/aaaa hh:mm:ss"
+                ws.Range("C2").EntireColumn.NumberFormat = "dd/mm/yyyy hh:mm:ss"
             End If
             ws.UsedRange.EntireColumn.AutoFit()
-            ws.SaveAs(filename)
+            ws.SaveAs(filename, Excel.XlFileFormat.xlWorkbookNormal)
             mReceived = False
         Catch ex1 As Exception
             '***** ERRORE ***** 
@@ -276,9 +276,11 @@ Public Class FWeighList
             Next
 
             ' Cleared only after every row was written, so a failed save still counts as unsaved.
-            ' Any exception ends the save without a message.
+            ' Any exception ends the save with an error message.
             mReceived = False
         Catch ex As Exception
+            MessageBox.Show(ex.Message, Application.ProductName, _
+                            MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             'Chiude il file
             If Not sw Is Nothing Then
@@ -892,7 +894,7 @@ Public Class FWeighList
         If dgwWeighList.Rows(e.RowIndex).Tag IsNot Nothing AndAlso dgwWeighList.Rows(e.RowIndex).Tag = DTXT_WC_TOTAL Then
             ' MultiSelect is off with full-row selection, so SelectedRows holds at most one row. A
             ' selected total row shows red, other total rows lime.
-            If dgwWeighList.SelectedRows(0).Index = e.RowIndex Then
+            If dgwWeighList.SelectedRows.Count > 0 AndAlso dgwWeighList.SelectedRows(0).Index = e.RowIndex Then
                 e.CellStyle.SelectionBackColor = Color.Red
             Else
                 e.CellStyle.BackColor = Color.Lime

@@ -1,7 +1,7 @@
 ' Stand-in for Microsoft.Office.Interop.Excel: there is no Excel and no COM on this machine.
 ' It holds the types and members that 005's FWeighList calls (Application, Workbooks.Add,
 ' Worksheets, Cells, Font.Bold, Range(...).EntireColumn.NumberFormat, UsedRange, AutoFit,
-' SaveAs) and keeps the cells in memory; Worksheet.SaveAs writes a real .xls (BIFF8) with NPOI.
+' SaveAs, XlFileFormat) and keeps the cells in memory; Worksheet.SaveAs writes a real .xls (BIFF8) with NPOI.
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 
@@ -120,8 +120,8 @@ Public Class Worksheet
         End Get
     End Property
 
-    ''' <summary>Writes the workbook that holds this sheet as an Excel 97-2003 (.xls) file.</summary>
-    Public Sub SaveAs(Filename As String)
+    ''' <summary>Writes the workbook that holds this sheet as an Excel 97-2003 (.xls) file, the one format written here.</summary>
+    Public Sub SaveAs(Filename As String, Optional FileFormat As Object = Nothing)
         Dim wb As New HSSFWorkbook
         Dim styles As New Dictionary(Of String, ICellStyle)
         For Each ws As Worksheet In Book.Worksheets.Items
@@ -242,3 +242,7 @@ Public Class Range
         Return True
     End Function
 End Class
+
+Public Enum XlFileFormat
+    xlWorkbookNormal = -4143
+End Enum
