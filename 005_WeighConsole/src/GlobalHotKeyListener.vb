@@ -137,6 +137,13 @@ Public Class GlobalHotKeyListener
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If mRegistered Then UnregisterHotKey(Me.Handle, m_Id)
+        If Me.Handle <> IntPtr.Zero Then
+            Try
+                Me.DestroyHandle()
+            Catch ex As InvalidCastException
+                ' Mono destroys only a control's window here; this one stays until the program ends.
+            End Try
+        End If
         ' rimuove la registrazione dell'hot key globale
     End Sub
 
