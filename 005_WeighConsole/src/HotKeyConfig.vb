@@ -181,16 +181,19 @@ Public Class HotKeyConfig
     End Function
 
     ''' <summary>
-    ''' FileMode.Create truncates an existing file. Exceptions are discarded, so a failed save
-    ''' returns normally.
+    ''' FileMode.Create truncates an existing file only after the settings have been serialized,
+    ''' so a failed save leaves the old file. Exceptions are discarded, so a failed save returns
+    ''' normally.
     ''' </summary>
     Public Sub SerializeConfiguration(Optional config_file As String = "HotKeyConfig.xml")
         Dim ser As XmlSerializer = New XmlSerializer(GetType(HotKeyConfig))
         Dim file_stream As FileStream = Nothing
         Try
 
+            Dim buffer As New MemoryStream()
+            ser.Serialize(buffer, Me)
             file_stream = New FileStream(Application.StartupPath + "\" + config_file, FileMode.Create)
-            ser.Serialize(file_stream, Me)
+            buffer.WriteTo(file_stream)
         Catch ex As Exception
         Finally
             If file_stream IsNot Nothing Then
