@@ -1048,6 +1048,9 @@ Public Class FUSBKey
                 Case SethUsb.SETHUSB_RESULT.RES_WRITE_ACCESS_DENIED
                     MessageBox.Show(mDictionary.GetText("TXT_WC_WRITE_ERROR", DTXT_WC_WRITE_ERROR), Dallaza.Product.WCName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     SetState(UsbState.ReadDir)
+                Case SethUsb.SETHUSB_RESULT.RES_INVALID_NAME
+                    MessageBox.Show(mDictionary.GetText("TXT_WC_INVALID_NAME", DTXT_WC_INVALID_NAME), Dallaza.Product.WCName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    SetState(UsbState.ReadDir)
                 Case SethUsb.SETHUSB_RESULT.RES_COMMUNICATION_ERROR
                     SetState(UsbState.CommunicationError)
                 Case SethUsb.SETHUSB_RESULT.RES_FILE_EXISTING

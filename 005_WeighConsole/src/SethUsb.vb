@@ -677,8 +677,11 @@ Public Class SethUsb
     Public Function OpenFile(ByVal filename As String) As SETHUSB_RESULT
         Dim cmd() As Byte = Me.MakeCommand(ECOMMAND.FILE_OPEN)
         Dim index As Integer = cmd.Length
+        If filename.Length > 13 Then
+            filename = filename.Substring(0, 13)
+        End If
         ' With the 3-byte command, the upper bound becomes 15, so bytes 3..15 form a 13-byte name
-        ' field. A name longer than 13 characters does not fit.
+        ' field. A name longer than 13 characters is cut to fit.
         ReDim Preserve cmd(cmd.Length + 12)
         Dim k As Integer
         For k = 0 To filename.Length - 1
@@ -727,6 +730,7 @@ Public Class SethUsb
         ' dest is created or truncated before the file is opened on the stick. When the open
         ' fails, it is only closed.
         Dim fs As System.IO.FileStream = System.IO.File.Open(dest, IO.FileMode.Create)
+        Try
         Dim res As SETHUSB_RESULT = Me.OpenFile(filename)
         If res = SETHUSB_RESULT.RES_OK Then
             Dim cmd() As Byte = Me.MakeCommand(ECOMMAND.FILE_READ_BLOCK)
@@ -829,6 +833,9 @@ Public Class SethUsb
             fs.Close()
         End If
         Return res
+        Finally
+            fs.Close()
+        End Try
     End Function
 
     Public Function CreateFile(ByVal filename As String) As SETHUSB_RESULT
@@ -891,7 +898,14 @@ Public Class SethUsb
 
         ' The stick takes 8.3 names only, so the long local path is turned into its short form,
         ' and the last path part is used as the name.
-        GetShortPathName(longPath, shortPath, shortPath.Capacity)
+        Dim short_len As Integer = GetShortPathName(longPath, shortPath, shortPath.Capacity)
+        If short_len > shortPath.Capacity Then
+            shortPath = New StringBuilder(short_len)
+            short_len = GetShortPathName(longPath, shortPath, shortPath.Capacity)
+        End If
+        If (short_len = 0 OrElse short_len > shortPath.Capacity) AndAlso new_name = "" Then
+            Return SETHUSB_RESULT.RES_INVALID_NAME
+        End If
         Dim short_name As String = shortPath.ToString()
         Dim p() As String = short_name.Split("\")
         Dim name As String = p(p.Length - 1)
@@ -910,6 +924,7 @@ Public Class SethUsb
                 Dim pos As Integer = 0
                 Dim cmd() As Byte
                 Dim rx() As Byte = Nothing
+                Try
                 Do While pos < size AndAlso res = SETHUSB_RESULT.RES_OK AndAlso Not Me.mStopProcess
                     cmd = Me.MakeCommand(ECOMMAND.FILE_WRITE_BLOCK)
                     Dim index As Integer = cmd.Length
@@ -955,9 +970,14 @@ Public Class SethUsb
                         End If
                     End If
                 Loop
-                fs.Close()
+                Finally
+                    fs.Close()
+                End Try
                 cmd = Me.MakeCommand(ECOMMAND.FILE_CLOSE)
-                res = Me.SendReceive(cmd, ECOMMAND.FILE_CLOSE, rx)
+                Dim close_res As SETHUSB_RESULT = Me.SendReceive(cmd, ECOMMAND.FILE_CLOSE, rx)
+                If res = SETHUSB_RESULT.RES_OK Then
+                    res = close_res
+                End If
                 If res = SETHUSB_RESULT.RES_OK Then
                     ' A stopped upload deletes the partial file from the stick.
                     If Me.mStopProcess Then
@@ -1183,8 +1203,8 @@ Public Class SethUsb
         If res = SETHUSB_RESULT.RES_OK Then
             Dim ptr As GCHandle = GCHandle.Alloc(rx, GCHandleType.Pinned)
             ' Only Result is read from this reply.
-            Dim rdata As New TSystemVersion
-            rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TSystemVersion)
+            Dim rdata As New TOperationResult
+            rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
             ptr.Free()
             Select Case rdata.Result
                 Case 0
