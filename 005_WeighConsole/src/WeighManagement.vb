@@ -11,6 +11,8 @@ Public Class WeighManagement
 
     Dim bEnabled As Boolean = True
 
+    Private ReadOnly mLock As New Object
+
     Private mAskPID As Boolean
     Private mUnit As Boolean
     Private mAlibiFields As String
@@ -26,7 +28,9 @@ Public Class WeighManagement
     ''' pumping messages meanwhile. Returns at once if no tick is running.
     ''' </summary>
     Public Sub StopWeiReq()
-        bEnabled = False
+        SyncLock mLock
+            bEnabled = False
+        End SyncLock
         While bFlag
             mS.StopCom = True
             Application.DoEvents()
@@ -65,8 +69,12 @@ Public Class WeighManagement
     ''' themselves.
     ''' </summary>
     Private Sub mTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles mTimer.Elapsed
-        If bEnabled Then
-            bFlag = True
+        Dim bRun As Boolean
+        SyncLock mLock
+            bRun = bEnabled
+            If bRun Then bFlag = True
+        End SyncLock
+        If bRun Then
             Try
 
                 Dim sValue As String
@@ -124,6 +132,7 @@ Public Class WeighManagement
 
 
             ' Outside the Try, so polling resumes even after a failed read.
+            SyncLock mLock
             If bEnabled Then
                  Try
 
@@ -135,6 +144,7 @@ Public Class WeighManagement
 
 
             End If
+            End SyncLock
             bFlag = False
         End If
 
