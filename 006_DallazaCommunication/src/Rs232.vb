@@ -926,6 +926,8 @@ Public Class Rs232
                         Throw New Rs232.CIOChannelException("Unable to Set COM state0" & tstring)
                     End If
                 Catch
+                    CloseHandle(mhRS)
+                    mhRS = -1
                     InsertLog("Unable to set COM" & miPort.ToString & vbCrLf)
                     Throw New Rs232.CIOChannelException("Unable to set COM" & miPort.ToString)
                 End Try
@@ -971,7 +973,10 @@ Public Class Rs232
                         Threading.Thread.Sleep(10)
                         If DateAndTime.Timer - t > 3 Then
                             bResult = False
-                            mSocket.Shutdown(SocketShutdown.Both)
+                            Try
+                                mSocket.Shutdown(SocketShutdown.Both)
+                            Catch
+                            End Try
                             mSocket.Close()
                             Exit Do
                         End If
@@ -1044,7 +1049,12 @@ Public Class Rs232
     Private Sub PipeRxExe(ByVal ar As IAsyncResult)
         Dim stream As NamedPipeClientStream = DirectCast(ar.AsyncState, NamedPipeClientStream)
 
-        Dim bytesread As Integer = stream.EndRead(ar)
+        Dim bytesread As Integer
+        Try
+            bytesread = stream.EndRead(ar)
+        Catch
+            Return
+        End Try
         Dim idx As Integer = mRxDataPush
         Dim job As Integer = mRxDataPush + 1
         If job >= mRxData.Length Then
@@ -1292,7 +1302,7 @@ Public Class Rs232
                     If mRxDataPush > mRxDataPop Then
                         BytesToRead = mRxDataPush - mRxDataPop
                     Else
-                        BytesToRead = mRxData.Length - mRxDataPop - 1 + mRxDataPush
+                        BytesToRead = mRxData.Length - mRxDataPop + mRxDataPush
                     End If
                 Else
                     BytesToRead = 0
@@ -1812,9 +1822,9 @@ Public Class Rs232
             lpPortInfo = Marshal.AllocHGlobal(cbNeeded + 1)
             lngAns = EnumPorts("", 2, lpPortInfo, cbNeeded, cbNeeded, cReturned)
             If lngAns Then
-                ReDim allports(cReturned)
+                ReDim allports(cReturned - 1)
                 Dim pt As IntPtr = lpPortInfo
-                For i = 0 To cReturned
+                For i = 0 To cReturned - 1
                     Try
                         allports(i) = DirectCast(Marshal.PtrToStructure(pt, GetType(PORT_INFO_2)), PORT_INFO_2).pPortName
                         pt = New IntPtr(pt.ToInt32 + Marshal.SizeOf(GetType(PORT_INFO_2)))
@@ -1824,6 +1834,7 @@ Public Class Rs232
 
                 Next i
                 Marshal.FreeHGlobal(lpPortInfo)
+                lpPortInfo = IntPtr.Zero
             ElseIf Not lngAns Then
                 ' On failure the result is a one-element array holding "".
                 ReDim allports(0)
@@ -1833,6 +1844,8 @@ Public Class Rs232
             ReDim allports(0)
             allports(0) = ""
 
+        Finally
+            If lpPortInfo <> IntPtr.Zero Then Marshal.FreeHGlobal(lpPortInfo)
         End Try
         Return allports
 
