@@ -261,8 +261,12 @@ Public Class SerialPort
 
 
             Catch ex As Exception
-                ' An exception retries the same chunk after 10 ms, and this path has no retry
-                ' limit.
+                ' An exception retries the same chunk after 10 ms; four failures in a row end
+                ' the loop and return False.
+                rs.Add485Address = request485
+                ret = False
+                retry += 1L
+                If retry > 3 Then Exit While
                 System.Threading.Thread.Sleep(10)
 
             End Try
@@ -288,9 +292,9 @@ Public Class SerialPort
             Try
                 ret = rs.Write(bytes)
                 Request_Sent = True
+            Catch ex As Exception
                 retry += 1L
                 If retry > 10 Then Exit While
-            Catch ex As Exception
                 System.Threading.Thread.Sleep(10)
             End Try
         End While
@@ -310,9 +314,9 @@ Public Class SerialPort
             Try
                 ret = rs.Write(str)
                 Request_Sent = True
+            Catch ex As Exception
                 retry += 1L
                 If retry > 10 Then Exit While
-            Catch ex As Exception
                 System.Threading.Thread.Sleep(10)
             End Try
         End While
