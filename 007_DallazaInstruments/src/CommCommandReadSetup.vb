@@ -235,12 +235,12 @@ Public Class CommCommandReadSetup : Inherits CommCommand
                             bByteSent = False 'resetto la variabile e chiedo al sistema un nuovo frame
                             bFrameResponse = True
                             lAttempts = 5
-                        ElseIf (Microsoft.VisualBasic.Timer - hStartTime) * 1000 > MyBase.TimeOut Then
+                        ElseIf Math.Abs(Microsoft.VisualBasic.Timer - hStartTime) * 1000 > MyBase.TimeOut Then
                             ' After five retries, six sends of the same frame in all, the read
                             ' fails. An ERR03 reply is reported as the scale already being in
                             ' setup.
                             If lAttempts = 0 Then
-                                If ScaleResponse.StartsWith("ERR03") Then
+                                If sCurrentFrame.StartsWith("ERR03") Then
                                     mException = New Dallaza.Communication.CommCommandException(Dallaza.Communication.CommCommandException.Errors.AlreadyInSetup)
                                 Else
                                     mException = New Dallaza.Communication.CommCommandException(Dallaza.Communication.CommCommandException.Errors.ScaleNotResponding)
@@ -302,7 +302,7 @@ Public Class CommCommandReadSetup : Inherits CommCommand
                                 If comCommandSetHighBaud.LastException.Number <> LastClientException.NoError Then
                                     hStartTime = Microsoft.VisualBasic.Timer
                                     Do
-                                    Loop Until (Microsoft.VisualBasic.Timer - hStartTime >= 3)
+                                    Loop Until (Math.Abs(Microsoft.VisualBasic.Timer - hStartTime) >= 3)
                                 Else
                                     mCommPort.SetBaudRate(115200)
                                 End If
@@ -349,6 +349,9 @@ Public Class CommCommandReadSetup : Inherits CommCommand
                     Else
                         m_Done = True : mResponse = hStringBuilder.ToString
                     End If
+                Else
+                    mException = New Dallaza.Communication.CommCommandException(Dallaza.Communication.CommCommandException.Errors.ScaleNotResponding)
+                    Exit Do
                 End If
             Loop
         Else
