@@ -205,8 +205,10 @@ Public Class XmlLanguageReader
         ''' Elements without attributes are passed over.
         ''' </summary>
         Public Function GoToSection(ByVal SectionName As String, ByVal AttributeName As String, ByVal AttributeValue As String) As Boolean
+            Dim skipped As Boolean = False
             Do While Not MyBase.EOF
-                MyBase.Read()
+                If Not skipped Then MyBase.Read()
+                skipped = False
                 If (Me.NodeType = XmlNodeType.Element) And (Name = SectionName) And HasAttributes Then
                     If (GetAttribute(AttributeName) = AttributeValue) Then
                         Return True
@@ -214,6 +216,7 @@ Public Class XmlLanguageReader
                         ' Skip jumps over a same-named element with another attribute value, so
                         ' its children are not searched.
                         Skip()
+                        skipped = True
                     End If
                 End If
             Loop
