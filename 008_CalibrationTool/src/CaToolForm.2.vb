@@ -21,6 +21,7 @@ Partial Public Class CaToolForm
 
 #Region " VARIABLES "
     Protected Friend WithEvents Connection As W06RJE
+    Private m_FontMemory As New List(Of IntPtr)
 #End Region
 
     Protected ReadOnly Property PlatformSelectedIdx() As Integer
@@ -116,10 +117,21 @@ Partial Public Class CaToolForm
             ' Dummy receives the number of fonts installed from the buffer and is not read
             ' afterwards.
             AddFontMemResourceEx(FontPtr, FontData.Length, 0, Dummy)
-            Marshal.FreeHGlobal(FontPtr)
+            ' The collection keeps using this memory, so it is released when the form is disposed.
+            m_FontMemory.Add(FontPtr)
         Next
         Return Fonts
     End Function
+
+    Private Sub CaToolForm_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        If m_Fonts IsNot Nothing Then
+            m_Fonts.Dispose()
+        End If
+        For Each Ptr As IntPtr In m_FontMemory
+            Marshal.FreeHGlobal(Ptr)
+        Next
+        m_FontMemory.Clear()
+    End Sub
 
     ''' <summary>
     ''' The font loaded first is the one used for the display, as Families(0).
@@ -484,9 +496,10 @@ Partial Public Class CaToolForm
         m_Preferences = New Preferences
         Dim Serializer As New XmlSerializer(m_Preferences.GetType())
         Try
-            Dim Reader As New StreamReader(FullPath(PREFERENCES_FILENAME))
-            m_Preferences = CType(Serializer.Deserialize(Reader), Preferences)
-            Reader.Close()
+            Using Reader As New StreamReader(FullPath(PREFERENCES_FILENAME))
+                m_Preferences = CType(Serializer.Deserialize(Reader), Preferences)
+                Reader.Close()
+            End Using
         Catch ex As Exception
             m_Preferences.LanguageCode = "ENG"
             m_Preferences.SerialPortName = "COM1"
