@@ -40,8 +40,9 @@ Partial Public Class CaToolForm
     Private Sub SetLanguage(ByVal LanguageCode As String)
         Dim Tag As String = ""
         Dim Message As String = ""
+        Dim lr As XmlLanguageReader = Nothing
         Try
-            Dim lr As New XmlLanguageReader(FullPath(LANGUAGES_FILENAME))
+            lr = New XmlLanguageReader(FullPath(LANGUAGES_FILENAME))
 
             If m_Dictionary.Count Then
                 m_Dictionary.Clear()
@@ -61,9 +62,12 @@ Partial Public Class CaToolForm
                     End If
                 End While
             End If
-            lr.Close()
         Catch ex As Exception
             ShowMessage(ex.Message & "(Section=" & LanguageCode & ", Tag=" & Tag & ", Value=" & Message & ")", "", True)
+        Finally
+            If lr IsNot Nothing Then
+                lr.Close()
+            End If
         End Try
         TranslateAllLocalizedCombos()
         TranslateAllControls(Me)
@@ -99,6 +103,7 @@ Partial Public Class CaToolForm
                     SetLanguage(NewLanguageCode)
                 End If
             End If
+            LanguageForm.Dispose()
             BusyEnd()
         End If
     End Sub
@@ -125,10 +130,10 @@ Partial Public Class CaToolForm
             If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
                 Try
                     m_SetupDataEdited.Serialize(SaveFileDialog1.FileName)
+                    ShowMessage("_ExportXmlOk", SaveFileDialog1.FileName)
                 Catch ex As Exception
                     ShowMessage(ex.Message)
                 End Try
-                ShowMessage("_ExportXmlOk", SaveFileDialog1.FileName)
             End If
             BusyEnd()
         End If

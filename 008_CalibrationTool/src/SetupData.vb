@@ -528,7 +528,7 @@ Public Class SetupData
 
   ''' <summary>
   ''' Only M_Internal is written, so the instrument status is not saved to the file. Errors are
-  ''' shown in a message box and not passed to the caller.
+  ''' passed to the caller.
   ''' </summary>
   Public Sub Serialize(XmlFileName As String)
     Try
@@ -541,7 +541,7 @@ Public Class SetupData
       TextWriter.Close()
 
     Catch ex As Exception
-      MsgBox(ex.Message)
+      Throw
     End Try
   End Sub
 
