@@ -96,7 +96,7 @@ Partial Public Class CaToolForm
         End If
 
         ' Allow to Capture the same channel twice if needed.
-        If EquIsChannelDone(m_EquLoadedChannel) Then
+        If EquIsChannelDone(m_EquCurrentChannel) Then
             If MsgBox(GetTranslatedText("_EquConfirmDoneAlready"), vbYesNo Or vbDefaultButton2) = MsgBoxResult.No Then Exit Sub
         End If
 
