@@ -24,9 +24,9 @@ Partial Public Class CaToolForm
 
             If InProgress = False Then
                 If Not Connection Is Nothing Then
-                    ' Cleared only at the end of this block, so every path through the Select must
-                    ' reach it.
+                    ' Cleared in the Finally at the end of this block, so an exception cannot leave it set.
                     InProgress = True
+                    Try
 
                     ' Checked before the Select so a terminated link is handled in this same tick,
                     ' whatever the previous state was.
@@ -253,7 +253,9 @@ Partial Public Class CaToolForm
                     ' Each time LegalForTrade mode is broken then Export XML button is disabled
                     but_ExportXml.Enabled = m_SetupDataEdited.IsFilled
 
-                    InProgress = False
+                    Finally
+                        InProgress = False
+                    End Try
                 End If
             End If  ' In progress
         Else
@@ -438,7 +440,10 @@ Partial Public Class CaToolForm
         End If
         ' Receive platform dependant info
         For PlatformIdx = 0 To m_SetupDataReceived.PlatformUpperBound
-            ReceiveSetupDataPlatform(m_SetupDataReceived, PlatformIdx, IncludeCalibrationPointsCurrentPlatform)
+            If Not ReceiveSetupDataPlatform(m_SetupDataReceived, PlatformIdx, IncludeCalibrationPointsCurrentPlatform) Then
+                ErrorManager.ReportMessage("ReceiveSetupDataPlatform() returned False in ReceiveAndRenderAllSetupData()")
+                Exit Function
+            End If
         Next
 
         ' Replaces the whole edited copy, so any edits not yet sent are dropped.
@@ -565,7 +570,7 @@ Partial Public Class CaToolForm
             ' The request to RX can be heavy; it may be useful to receive only current platform cal points
             If (m_MyState = MyState._ConnectionEstablished) Or
                ((PlatformIdx = PlatformSelectedIdx) And IncludeCalibrationPointsCurrentPlatform) Then
-                ReceivePlatformCalPoints(SetupDataDest, PlatformIdx)
+                If Not ReceivePlatformCalPoints(SetupDataDest, PlatformIdx) Then Return False
             End If
 
             SetupDataDest.ClearCalibratedInfo(PlatformIdx)
