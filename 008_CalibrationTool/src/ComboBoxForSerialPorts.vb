@@ -121,6 +121,8 @@ Public Class ComboBoxForSerialPorts
                     If Items.Contains(m_serialPortNameDisappeared) Then
                         SelectedItem = m_serialPortNameDisappeared
                         m_serialPortNameDisappeared = ""
+                    Else
+                        SelectedItem = CurrentStr
                     End If
                 End If
                 m_serialPortAutomaticChange = False
@@ -160,6 +162,7 @@ Public Class ComboBoxForSerialPorts
             DroppedDown = DropedDownState
 
         End If
+        Enabled = True
     End Sub
 
 #End Region
