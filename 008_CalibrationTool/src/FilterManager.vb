@@ -54,22 +54,22 @@ Public Class FilterManager
 
 
     ''' <summary>
-    ''' Does nothing when a custom filter already exists, so its earlier values stay in place.
+    ''' When a custom filter already exists, its values are replaced by the given ones.
     ''' </summary>
     Private Sub FilterCustomAdd(ByVal Rate As Integer, ByVal WindowSize As Integer, ByVal AverageSize As Integer, ByVal PitSize As Integer)
 
         If FilterCustomIsPresent() = False Then
 
             theFilterCustom = New FilterCnf.Filter
-            With theFilterCustom
-                .Id = 0
-                .Name = FILTER_CUSTOM_NAME
-                .Rate = Rate
-                .Win = WindowSize
-                .Ave = AverageSize
-                .Pit = PitSize
-            End With
         End If
+        With theFilterCustom
+            .Id = 0
+            .Name = FILTER_CUSTOM_NAME
+            .Rate = Rate
+            .Win = WindowSize
+            .Ave = AverageSize
+            .Pit = PitSize
+        End With
     End Sub
 
 
@@ -99,8 +99,11 @@ Public Class FilterManager
         ' then replaces it.
         Dim Serializer As XmlSerializer = New XmlSerializer(theFilterCnf.GetType)
         Dim Reader As StreamReader = New StreamReader(XmlFileFullPath)
-        theFilterCnf = Serializer.Deserialize(Reader)
-        Reader.Close()
+        Try
+            theFilterCnf = Serializer.Deserialize(Reader)
+        Finally
+            Reader.Close()
+        End Try
 
         ' One channel applies until SetChannelCount is called.
         theChannelCount = 1
@@ -135,9 +138,8 @@ Public Class FilterManager
 
         theGroupId = GroupId
         If theGroupId <> 0 Then
-            ' Group 0 leaves the current list as it is. The list is built with the one-channel
-            ' count, not theChannelCount.
-            theFilterList = GetFiltersInGroup(GroupId).ToArray
+            ' Group 0 leaves the current list as it is. The list is built with theChannelCount.
+            theFilterList = GetFiltersInGroup(GroupId, theChannelCount).ToArray
         End If
     End Sub
 
@@ -232,7 +234,7 @@ Public Class FilterManager
 
 
     ''' <summary>
-    ''' With no match, a custom filter is added, or an existing one kept with its old values, and
+    ''' With no match, a custom filter is added, or an existing one given the new values, and
     ''' CUSTOM is returned.
     ''' </summary>
     Public Function FilterFindNameByParamsOrAddCustom(ByVal Rate As Integer, ByVal WindowSize As Integer, ByVal AverageSize As Integer, ByVal PitSize As Integer) As String
