@@ -244,7 +244,7 @@ Public Class SetupData
 
       For i As Integer = 0 To Me.CalPointCount(PlatformIdx)
         ' on adjuste si différent de ZERO NEAR
-        If (Me.CalPointSampleWeight(PlatformIdx, i) > 3 * (NewMultiplier / NewDivisor)) Then Me.CalPointSampleWeight(PlatformIdx, i) *= NewMultiplier
+        If (Me.CalPointSampleWeight(PlatformIdx, i) > 3) Then Me.CalPointSampleWeight(PlatformIdx, i) *= NewMultiplier
         If (Me.CalPointSampleWeight(PlatformIdx, i) > 3 * (NewMultiplier / NewDivisor)) Then Me.CalPointSampleWeight(PlatformIdx, i) /= NewDivisor
       Next i
 
@@ -536,9 +536,10 @@ Public Class SetupData
       Dim Serializer As XmlSerializer
       Serializer = New XmlSerializer(M_Internal.GetType)
 
-      Dim TextWriter As New System.IO.StreamWriter(XmlFileName)
-      Serializer.Serialize(TextWriter, M_Internal)
-      TextWriter.Close()
+      Using TextWriter As New System.IO.StreamWriter(XmlFileName)
+        Serializer.Serialize(TextWriter, M_Internal)
+        TextWriter.Close()
+      End Using
 
     Catch ex As Exception
       Throw
@@ -553,13 +554,16 @@ Public Class SetupData
 
     Dim xs As XmlSerializer
     xs = New XmlSerializer(M_Internal.GetType)
+    Dim Previous As SetupDataInternal = M_Internal
     Try
-      Dim fs As New System.IO.StreamReader(FileName)
-      M_Internal = Nothing
-      M_Internal = xs.Deserialize(fs)
-      fs.Close()
+      Using fs As New System.IO.StreamReader(FileName)
+        M_Internal = Nothing
+        M_Internal = xs.Deserialize(fs)
+        fs.Close()
+      End Using
       Return True
     Catch ex As Exception
+      M_Internal = Previous
       ErrorManager.ReportException(ex, " occurred in SetupData.Deserialize()")
       Return False
     End Try

@@ -208,6 +208,19 @@ Public Class CalibrationToolTests
         File.Delete(FileName)
     End Sub
 
+    ''' <summary>
+    ''' More decimals scale up each calibration weight above the zero band, the last point too.
+    ''' </summary>
+    <Fact>
+    Public Sub SetupData_MoreDecimalsRescaleTheCalibrationWeights()
+        Dim Setup As New SetupData()
+        Setup.PlatformCount = 1
+        Setup.DecimalCount(0) = 1
+        Setup.CalPointSampleWeight(0, 1) = 50
+        Setup.DecimalCount(0, True) = 3
+        Assert.Equal(5000, Setup.CalPointSampleWeight(0, 1))
+    End Sub
+
     <Fact>
     Public Sub FilterManager_NamesThePresetOrAddsCustom()
         Dim Filters As New FilterManager(Path.Combine(InstrumentFixture.Folder, "_FilterCnf.xct"))
