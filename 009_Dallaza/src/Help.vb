@@ -27,7 +27,7 @@ Public Class Help
                 Dim helpfile As String = ""
                 If System.IO.File.Exists(filename) Then
                     helpfile = filename
-                Else
+                ElseIf ii = mLanguage.Count - 1 Then
                     filename = mFilesPath + "\" + argument + ".html"
                     If System.IO.File.Exists(filename) Then
                         helpfile = filename
@@ -35,8 +35,9 @@ Public Class Help
                 End If
                 If helpfile <> "" Then
                     ' The dialog is modal, and only the first page found is shown.
-                    Dim f As New FHtmlHelp(title, helpfile)
-                    f.ShowDialog()
+                    Using f As New FHtmlHelp(title, helpfile)
+                        f.ShowDialog()
+                    End Using
                     Exit For
                 End If
             Next
