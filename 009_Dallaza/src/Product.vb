@@ -239,14 +239,20 @@ Public Shared Sub LoadProduct()
                 If System.IO.File.Exists(img) Then
                     ' A Bitmap built from a file keeps that file locked while the Bitmap is
                     ' alive.
-                    mProductImage = New Bitmap(img)
+                    Try
+                        mProductImage = New Bitmap(img)
+                    Catch ex As Exception
+                    End Try
                 End If
             End If
             s = d.GetText("BACKIMAGE", "")
             If s <> "" Then
                 Dim img As String = System.IO.Path.Combine(Application.StartupPath, "Customization", s)
                 If System.IO.File.Exists(img) Then
-                    mProductBackImage = New Bitmap(img)
+                    Try
+                        mProductBackImage = New Bitmap(img)
+                    Catch ex As Exception
+                    End Try
                 End If
             End If
             ' Contact fields are taken as they are, with no fallback to the built-in values.
