@@ -310,37 +310,37 @@ Public Class Customers
                         ' ID is then put back because the scales are read from the import file
                         ' under that ID.
                         Try
-                        For Each c As Customer In sel
-                            Dim id As Integer = c.ID
-                            c.ID = 0
-                            c.Save()
-                            Dim newid As Integer = c.ID
-                            c.ID = id
-                            Dim custScales As Scales = c(mdb, -1)
-                            Dim n As Integer = custScales.Items.Count
-                            Dim sc_actual As Integer = 1
-                            For Each sc As Scale In custScales
-                                sc.CopyScale(newid, Nothing, mdb)
-                                Dim perc As Double = sc_actual / n
-                                sc_actual += 1
-                                ' Progress runs 10 units per customer. For example, the second
-                                ' customer (actual = 1) at its 2nd of 4 scales gives 0.5 * 10 + 10
-                                ' = 15. A customer with no scales does not advance the bar.
-                                Dim r As Integer = perc * 10 + actual * 10
-                                fw.UpdateProgressBar(r)
-                            Next
-                            ' The scales are now copied under newid, so the customer takes the new
-                            ' ID to match its record in the current database. Me.Add then skips
-                            ' saving because the ID is no longer 0.
-                            c.ID = newid
-                            mCustomers.Add(c)
+                            For Each c As Customer In sel
+                                Dim id As Integer = c.ID
+                                c.ID = 0
+                                c.Save()
+                                Dim newid As Integer = c.ID
+                                c.ID = id
+                                Dim custScales As Scales = c(mdb, -1)
+                                Dim n As Integer = custScales.Items.Count
+                                Dim sc_actual As Integer = 1
+                                For Each sc As Scale In custScales
+                                    sc.CopyScale(newid, Nothing, mdb)
+                                    Dim perc As Double = sc_actual / n
+                                    sc_actual += 1
+                                    ' Progress runs 10 units per customer. For example, the second
+                                    ' customer (actual = 1) at its 2nd of 4 scales gives 0.5 * 10 + 10
+                                    ' = 15. A customer with no scales does not advance the bar.
+                                    Dim r As Integer = perc * 10 + actual * 10
+                                    fw.UpdateProgressBar(r)
+                                Next
+                                ' The scales are now copied under newid, so the customer takes the new
+                                ' ID to match its record in the current database. Me.Add then skips
+                                ' saving because the ID is no longer 0.
+                                c.ID = newid
+                                mCustomers.Add(c)
 
-                            Me.Add(c)
-                            HasToRefresh = True
-                            actual += 1
-                        Next
+                                Me.Add(c)
+                                HasToRefresh = True
+                                actual += 1
+                            Next
                         Catch ex As Exception
-                            MessageBox.Show(FMain.Dictionary.GetText("TXT_IMPORTCUSTOMERS_ERROR", DTXT_IMPORTCUSTOMERS_ERROR), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                MessageBox.Show(FMain.Dictionary.GetText("TXT_IMPORTCUSTOMERS_ERROR", DTXT_IMPORTCUSTOMERS_ERROR), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                         fw.Close()
 

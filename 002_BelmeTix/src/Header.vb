@@ -656,31 +656,31 @@ Public Class Headers
         m_Scale = Scale
         Dim dr As System.Data.OleDb.OleDbDataReader = mydm.ExecuteQuery("SELECT * From HEADERS WHERE ID_SCL  = " & Scale.ID & " Order by HED_NAME")
         Try
-        While dr.Read()
-            Dim h As New Header
-            h.ID = CInt(dr("ID").ToString)
-            h.Name = CText.FromUnicode(dr("HED_NAME").ToString)
-            h.Notes = CText.FromUnicode(dr("HED_NOTES").ToString)
-            h.Number = CInt(dr("HED_NUMBER"))
-            h.Enabled = CType(CInt(dr("HED_ENABLED")), Header.HeaderEnabling)
-            h.Items(1).Font = dr("HED_FONT1").ToString
-            h.Items(1).Text = CText.FromUnicode(dr("HED_TEXT1").ToString)
-            h.Items(2).Font = dr("HED_FONT2").ToString
-            h.Items(2).Text = CText.FromUnicode(dr("HED_TEXT2").ToString)
-            h.Items(3).Font = dr("HED_FONT3").ToString
-            h.Items(3).Text = CText.FromUnicode(dr("HED_TEXT3").ToString)
-            h.Items(4).Font = dr("HED_FONT4").ToString
-            h.Items(4).Text = CText.FromUnicode(dr("HED_TEXT4").ToString)
-            h.Scale = m_Scale
-            Dim tprn As String = ""
-            If Not IsDBNull(dr("PRINTER")) Then
-                tprn = CStr(dr("PRINTER"))
-            End If
-            h.Printer = tprn
-            Add(h)
-        End While
+            While dr.Read()
+                Dim h As New Header
+                h.ID = CInt(dr("ID").ToString)
+                h.Name = CText.FromUnicode(dr("HED_NAME").ToString)
+                h.Notes = CText.FromUnicode(dr("HED_NOTES").ToString)
+                h.Number = CInt(dr("HED_NUMBER"))
+                h.Enabled = CType(CInt(dr("HED_ENABLED")), Header.HeaderEnabling)
+                h.Items(1).Font = dr("HED_FONT1").ToString
+                h.Items(1).Text = CText.FromUnicode(dr("HED_TEXT1").ToString)
+                h.Items(2).Font = dr("HED_FONT2").ToString
+                h.Items(2).Text = CText.FromUnicode(dr("HED_TEXT2").ToString)
+                h.Items(3).Font = dr("HED_FONT3").ToString
+                h.Items(3).Text = CText.FromUnicode(dr("HED_TEXT3").ToString)
+                h.Items(4).Font = dr("HED_FONT4").ToString
+                h.Items(4).Text = CText.FromUnicode(dr("HED_TEXT4").ToString)
+                h.Scale = m_Scale
+                Dim tprn As String = ""
+                If Not IsDBNull(dr("PRINTER")) Then
+                    tprn = CStr(dr("PRINTER"))
+                End If
+                h.Printer = tprn
+                Add(h)
+            End While
         Finally
-        dr.Close()
+            dr.Close()
         End Try
 
     End Sub

@@ -471,32 +471,32 @@ Public Class PrintVector
         Dim wbw As New BinaryWriter(fstream)
 
         Try
-        If Not m_PrintRows Is Nothing Then
+            If Not m_PrintRows Is Nothing Then
 
-            Dim rowData As String
-            Dim j As Integer
+                Dim rowData As String
+                Dim j As Integer
 
-            For Each tr As PrintRow In m_PrintRows
-                ' Each character is written as a single byte; CType raises an OverflowException
-                ' for a code above 255.
-                rowData = tr(m_Scale, False)
+                For Each tr As PrintRow In m_PrintRows
+                    ' Each character is written as a single byte; CType raises an OverflowException
+                    ' for a code above 255.
+                    rowData = tr(m_Scale, False)
 
-                If (rowData.Length = 1) Then
-                    wbw.Write(CType(AscW(Mid(rowData, 1, 1)), Byte))
-                Else
-                    For j = 1 To rowData.Length
-                        wbw.Write(CType(AscW(Mid(rowData, j, 1)), Byte))
-                    Next
-                End If
-            Next
-            wbw.Close()
-            Export = True
-        Else
-            wbw.Close()
-            Export = False
-        End If
+                    If (rowData.Length = 1) Then
+                        wbw.Write(CType(AscW(Mid(rowData, 1, 1)), Byte))
+                    Else
+                        For j = 1 To rowData.Length
+                            wbw.Write(CType(AscW(Mid(rowData, j, 1)), Byte))
+                        Next
+                    End If
+                Next
+                wbw.Close()
+                Export = True
+            Else
+                wbw.Close()
+                Export = False
+            End If
         Finally
-            wbw.Close()
+                wbw.Close()
         End Try
     End Function
     Public Function Preview(ByVal Path_File As String) As Boolean
@@ -1906,175 +1906,175 @@ Public Class PrintVector
         ' The writer uses UTF-16, matching the encoding named in the XML declaration.
         sw = New StreamWriter(fp.FullName, False, uEncoding)
         Try
-        sw.WriteLine("<?xml version='1.0' encoding='utf-16'?>")
-        ' A stylesheet under Customization takes precedence over the default one next to the XML.
-        If File.Exists(Application.StartupPath & "\Customization\PrintFormat.xsl") Then
-            sw.WriteLine("<?xml-stylesheet type='text/xsl' href='Customization\PrintFormat.xsl'?>")
-        Else
-            sw.WriteLine("<?xml-stylesheet type='text/xsl' href='PrintFormat.xsl'?>")
-        End If
-        sw.WriteLine("<Vectors>")
-        sw.WriteLine("<Vector>")
-        Dim c As Customer = New Customers(DataManager.getSingletonDataManager).SeekItem(Me.m_Scale.IDCST)
-        ' Quotes become apostrophes and parentheses become character references before the text
-        ' goes into the XML. The same escaping is repeated for every text field.
-        sw.WriteLine("<Customer>" & c.Name.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;") & "</Customer>")
-        sw.WriteLine("<Scale>" & Me.m_Scale.SN.ToString & "</Scale>")
-        sw.WriteLine("<Name>" & Me.m_Name.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;") & "</Name>")
+            sw.WriteLine("<?xml version='1.0' encoding='utf-16'?>")
+            ' A stylesheet under Customization takes precedence over the default one next to the XML.
+            If File.Exists(Application.StartupPath & "\Customization\PrintFormat.xsl") Then
+                sw.WriteLine("<?xml-stylesheet type='text/xsl' href='Customization\PrintFormat.xsl'?>")
+            Else
+                sw.WriteLine("<?xml-stylesheet type='text/xsl' href='PrintFormat.xsl'?>")
+            End If
+            sw.WriteLine("<Vectors>")
+            sw.WriteLine("<Vector>")
+            Dim c As Customer = New Customers(DataManager.getSingletonDataManager).SeekItem(Me.m_Scale.IDCST)
+            ' Quotes become apostrophes and parentheses become character references before the text
+            ' goes into the XML. The same escaping is repeated for every text field.
+            sw.WriteLine("<Customer>" & c.Name.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;") & "</Customer>")
+            sw.WriteLine("<Scale>" & Me.m_Scale.SN.ToString & "</Scale>")
+            sw.WriteLine("<Name>" & Me.m_Name.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;") & "</Name>")
 
-        sw.WriteLine("<Notes>")
-        For Each t As String In Me.m_Notes.Split(sp, StringSplitOptions.None)
-            sw.WriteLine("<Note><Value>" & t.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;") & "</Value></Note>")
-        Next
-        sw.WriteLine("</Notes>")
-        sw.WriteLine("<Number>" & Me.m_Number & "</Number>")
+            sw.WriteLine("<Notes>")
+            For Each t As String In Me.m_Notes.Split(sp, StringSplitOptions.None)
+                sw.WriteLine("<Note><Value>" & t.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;") & "</Value></Note>")
+            Next
+            sw.WriteLine("</Notes>")
+            sw.WriteLine("<Number>" & Me.m_Number & "</Number>")
 
-        Dim print_preview As String = ""
-        sw.WriteLine("<Rows>")
-        If Not Me.PrintRows Is Nothing Then
-            Dim tempintvalue As Integer = 0
-            Dim tempbytemode As Integer = 0
-            Dim tr As PrintRow
-            For Each tr In m_PrintRows
-                Dim str1 As String
-                Dim str2 As String
-                sw.WriteLine("<Row>")
-                sw.WriteLine("<Index>" & tr.Index() & "</Index>")
-                Dim pb1 As Integer = Me.m_Scale.PrintBlocksStart()
-                Dim pb2 As Integer = Me.m_Scale.ParameterPrintBlocksStart()
-                Dim fcv1 As Integer
-                Dim fcv2 As Integer = 0
-                ' When ParameterPrintBlocksStart is 0, or the value is below it, the value is
-                ' shown as it is. Higher values are unpacked as in AddBlock into block and
-                ' parameter, shown as "a;b". fcv1 then holds the block number used for the macro
-                ' lookup.
-                If pb2 = 0 OrElse tr.Value < pb2 Then
-                    str1 = tr.Value.ToString()
-                    fcv1 = tr.Value
-                Else
-                    fcv1 = tr.Value
-                    fcv2 = fcv1 Mod 256
-                    fcv1 -= fcv2
-                    fcv1 \= 256
-                    fcv1 -= 128
-                    fcv1 += pb2
-                    str1 = fcv1.ToString & ";" & fcv2.ToString
-                End If
-                sw.WriteLine("<Value>" & str1 & "</Value>")
+            Dim print_preview As String = ""
+            sw.WriteLine("<Rows>")
+            If Not Me.PrintRows Is Nothing Then
+                Dim tempintvalue As Integer = 0
+                Dim tempbytemode As Integer = 0
+                Dim tr As PrintRow
+                For Each tr In m_PrintRows
+                    Dim str1 As String
+                    Dim str2 As String
+                    sw.WriteLine("<Row>")
+                    sw.WriteLine("<Index>" & tr.Index() & "</Index>")
+                    Dim pb1 As Integer = Me.m_Scale.PrintBlocksStart()
+                    Dim pb2 As Integer = Me.m_Scale.ParameterPrintBlocksStart()
+                    Dim fcv1 As Integer
+                    Dim fcv2 As Integer = 0
+                    ' When ParameterPrintBlocksStart is 0, or the value is below it, the value is
+                    ' shown as it is. Higher values are unpacked as in AddBlock into block and
+                    ' parameter, shown as "a;b". fcv1 then holds the block number used for the macro
+                    ' lookup.
+                    If pb2 = 0 OrElse tr.Value < pb2 Then
+                        str1 = tr.Value.ToString()
+                        fcv1 = tr.Value
+                    Else
+                        fcv1 = tr.Value
+                        fcv2 = fcv1 Mod 256
+                        fcv1 -= fcv2
+                        fcv1 \= 256
+                        fcv1 -= 128
+                        fcv1 += pb2
+                        str1 = fcv1.ToString & ";" & fcv2.ToString
+                    End If
+                    sw.WriteLine("<Value>" & str1 & "</Value>")
 
-                str2 = ""
-                Dim term_offset As Integer = 0
-                ' A plain print block takes the preview of the macro with the same ID; a block
-                ' with no macro gets an empty preview.
-                If pb1 > 0 AndAlso fcv1 >= pb1 Then
-                    If pb2 = 0 OrElse fcv1 < pb2 Then
+                    str2 = ""
+                    Dim term_offset As Integer = 0
+                    ' A plain print block takes the preview of the macro with the same ID; a block
+                    ' with no macro gets an empty preview.
+                    If pb1 > 0 AndAlso fcv1 >= pb1 Then
+                        If pb2 = 0 OrElse fcv1 < pb2 Then
+                            For Each m As Macro In Me.m_Scale.Macros
+                                If m.ID = fcv1 Then
+                                    str2 = m.Preview
+                                    ' Terminators counts the line ends the macro prints. Each one adds
+                                    ' an LF to the report's preview text and puts " + T" on the row's
+                                    ' preview.
+                                    term_offset += m.Terminators
+                                    GoTo cont
+                                End If
+                            Next
+                            GoTo cont
+                        End If
+                    End If
+                    If pb1 > 0 AndAlso fcv1 >= pb1 AndAlso pb2 > 0 AndAlso fcv1 >= pb2 Then
                         For Each m As Macro In Me.m_Scale.Macros
                             If m.ID = fcv1 Then
-                                str2 = m.Preview
-                                ' Terminators counts the line ends the macro prints. Each one adds
-                                ' an LF to the report's preview text and puts " + T" on the row's
-                                ' preview.
-                                term_offset += m.Terminators
-                                GoTo cont
+                                ' A parameter block uses the macro's own Preview when it is set.
+                                ' Otherwise it uses the first ParamePreview entry that fits the
+                                ' parameter. A Numeric entry must equal it exactly. For any other
+                                ' entry, Expressions is a regular expression anchored at both ends and
+                                ' tested against the parameter written in decimal.
+                                If m.Preview <> "" Then
+                                    str2 = m.Preview
+                                ElseIf Not m.ParamePreview Is Nothing Then
+                                    For i2 As Integer = 0 To m.ParamePreview.Count - 1
+                                        If m.ParamePreview(i2).Numeric Then
+                                            If m.ParamePreview(i2).Parameter <> fcv2 Then
+                                                Continue For
+                                            End If
+                                            str2 = m.ParamePreview(i2).Preview
+                                            term_offset += m.Terminators
+                                            GoTo cont
+                                        End If
+                                        Dim r1 As New Regex("^" & m.ParamePreview(i2).Expressions & "$")
+                                        Dim temps As String = fcv2.ToString
+                                        If r1.Match(temps).Success Then
+                                            str2 = m.ParamePreview(i2).Preview
+                                            term_offset += m.Terminators
+                                            GoTo cont
+                                        End If
+
+                                    Next
+                                    GoTo cont
+                                End If
+
                             End If
                         Next
                         GoTo cont
                     End If
-                End If
-                If pb1 > 0 AndAlso fcv1 >= pb1 AndAlso pb2 > 0 AndAlso fcv1 >= pb2 Then
-                    For Each m As Macro In Me.m_Scale.Macros
-                        If m.ID = fcv1 Then
-                            ' A parameter block uses the macro's own Preview when it is set.
-                            ' Otherwise it uses the first ParamePreview entry that fits the
-                            ' parameter. A Numeric entry must equal it exactly. For any other
-                            ' entry, Expressions is a regular expression anchored at both ends and
-                            ' tested against the parameter written in decimal.
-                            If m.Preview <> "" Then
-                                str2 = m.Preview
-                            ElseIf Not m.ParamePreview Is Nothing Then
-                                For i2 As Integer = 0 To m.ParamePreview.Count - 1
-                                    If m.ParamePreview(i2).Numeric Then
-                                        If m.ParamePreview(i2).Parameter <> fcv2 Then
-                                            Continue For
-                                        End If
-                                        str2 = m.ParamePreview(i2).Preview
-                                        term_offset += m.Terminators
-                                        GoTo cont
-                                    End If
-                                    Dim r1 As New Regex("^" & m.ParamePreview(i2).Expressions & "$")
-                                    Dim temps As String = fcv2.ToString
-                                    If r1.Match(temps).Success Then
-                                        str2 = m.ParamePreview(i2).Preview
-                                        term_offset += m.Terminators
-                                        GoTo cont
-                                    End If
-
-                                Next
-                                GoTo cont
+                    If fcv1 > 31 AndAlso fcv1 < 256 Then
+                        Dim ansicp As Encoding = tempprinter.Encoding
+                        str2 = tempprinter.ViewString(ChrW(tr.Value))
+                        ' With a multi-byte printer encoding, a byte above 127 that shows as "?" on
+                        ' its own is held as a lead byte and joined with the next row as lead * 256 +
+                        ' trail. &H82 followed by &HA0 gives &H82A0, which is 33440. The lead row's
+                        ' preview is left empty.
+                        If Not ansicp.IsSingleByte Then
+                            If tempbytemode > 0 Then
+                                tempintvalue = (tempintvalue * 256) + tr.Value
+                                tempbytemode = 0
+                                str2 = tempprinter.ViewString(ChrW(tempintvalue))
+                            ElseIf tr.Value > 127 AndAlso str2 = "?" Then
+                                tempbytemode = 1
+                                tempintvalue = tr.Value
+                                str2 = ""
                             End If
-
-                        End If
-                    Next
-                    GoTo cont
-                End If
-                If fcv1 > 31 AndAlso fcv1 < 256 Then
-                    Dim ansicp As Encoding = tempprinter.Encoding
-                    str2 = tempprinter.ViewString(ChrW(tr.Value))
-                    ' With a multi-byte printer encoding, a byte above 127 that shows as "?" on
-                    ' its own is held as a lead byte and joined with the next row as lead * 256 +
-                    ' trail. &H82 followed by &HA0 gives &H82A0, which is 33440. The lead row's
-                    ' preview is left empty.
-                    If Not ansicp.IsSingleByte Then
-                        If tempbytemode > 0 Then
-                            tempintvalue = (tempintvalue * 256) + tr.Value
-                            tempbytemode = 0
-                            str2 = tempprinter.ViewString(ChrW(tempintvalue))
-                        ElseIf tr.Value > 127 AndAlso str2 = "?" Then
-                            tempbytemode = 1
-                            tempintvalue = tr.Value
-                            str2 = ""
                         End If
                     End If
-                End If
-cont:
-                If fcv1 = 13 Then
-                    print_preview &= vbCr
+    cont:
+                    If fcv1 = 13 Then
+                        print_preview &= vbCr
 
-                ElseIf fcv1 = 10 Then
-                    print_preview &= vbLf
-                Else
-                    Dim tempstr As String = str2.Replace("\x0D", vbCr)
-                    tempstr = tempstr.Replace("\x0A", vbLf)
-                    print_preview &= tempstr
-                    For add_term As Integer = 0 To term_offset - 1
+                    ElseIf fcv1 = 10 Then
                         print_preview &= vbLf
-                    Next
-                End If
-                If term_offset > 0 Then
-                    str2 &= " + T"
-                End If
-                str2 = str2.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;").Replace(" ", "&#xa0;")
-                sw.WriteLine("<Preview>" & str2 & "</Preview>")
-                Dim desc As String = tr.PrintDescription(m_Scale).Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;")
-                sw.WriteLine("<Description>" & desc & "</Description>")
-                sw.WriteLine("</Row>")
+                    Else
+                        Dim tempstr As String = str2.Replace("\x0D", vbCr)
+                        tempstr = tempstr.Replace("\x0A", vbLf)
+                        print_preview &= tempstr
+                        For add_term As Integer = 0 To term_offset - 1
+                            print_preview &= vbLf
+                        Next
+                    End If
+                    If term_offset > 0 Then
+                        str2 &= " + T"
+                    End If
+                    str2 = str2.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;").Replace(" ", "&#xa0;")
+                    sw.WriteLine("<Preview>" & str2 & "</Preview>")
+                    Dim desc As String = tr.PrintDescription(m_Scale).Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;")
+                    sw.WriteLine("<Description>" & desc & "</Description>")
+                    sw.WriteLine("</Row>")
+                Next
+                tr = Nothing
+                r = True
+            Else
+                r = False
+            End If
+            sw.WriteLine("</Rows>")
+            sw.WriteLine("<Preview>")
+            For Each t As String In print_preview.Split(sp, StringSplitOptions.None)
+                sw.WriteLine("<Row><Value>" & t.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;").Replace(" ", "&#xa0;") & "</Value></Row>")
             Next
-            tr = Nothing
-            r = True
-        Else
-            r = False
-        End If
-        sw.WriteLine("</Rows>")
-        sw.WriteLine("<Preview>")
-        For Each t As String In print_preview.Split(sp, StringSplitOptions.None)
-            sw.WriteLine("<Row><Value>" & t.Replace("&", "&amp;").Replace("""", "'").Replace("<", "&lt;").Replace(">", "&gt;").Replace("(", "&#x28;").Replace(")", "&#x29;").Replace(" ", "&#xa0;") & "</Value></Row>")
-        Next
-        sw.WriteLine("</Preview>")
+            sw.WriteLine("</Preview>")
 
-        sw.WriteLine("</Vector>")
-        sw.WriteLine("</Vectors>")
+            sw.WriteLine("</Vector>")
+            sw.WriteLine("</Vectors>")
         Finally
-            sw.Close()
+                sw.Close()
         End Try
 
         ' The report opens in the program associated with .xml files (Mono's shell execute runs no document).

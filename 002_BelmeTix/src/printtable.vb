@@ -57,101 +57,101 @@ Public Class PrintTable
         End Try
         writer = New StreamWriter(fileOut.FullName, False, finalEncoding)
         Try
-        writer.WriteLine("<?xml version='1.0' encoding='" & isoCode & "'?>")
+            writer.WriteLine("<?xml version='1.0' encoding='" & isoCode & "'?>")
 
-        ' A stylesheet under Customization takes precedence. The href is relative to the XML
-        ' file's folder.
-        If File.Exists(Application.StartupPath & "\Customization\PrintArchives.xsl") Then
-            archiveDetailsXSL = "Customization\PrintArchives.xsl"
-        Else
-            archiveDetailsXSL = "PrintArchives.xsl"
-        End If
-        writer.WriteLine("<?xml-stylesheet type='text/xsl' href='" & archiveDetailsXSL & "'?>")
-        writer.WriteLine("<Archive>")
-        writer.WriteLine("<ArchiveName>" & ToXml(myTable.Name) & "</ArchiveName>")
-        ' Must run before the customer and scale lines, which it fills in.
-        getDetails()
-        writer.WriteLine("<CustName>" & ToXml(customerName) & "</CustName>")
-        writer.WriteLine("<ScaleName>" & ToXml(scaleName) & "</ScaleName>")
-        writer.WriteLine("<ScaleVersion>" & ToXml(scaleVersion) & "</ScaleVersion>")
-        index = 0
-        writer.WriteLine("<Columns>")
-        ' Column0 is always INDEX, so field n is listed as Column(n+1) while its value tag is
-        ' Value(n).
-        writer.WriteLine("<Column" & index.ToString & ">INDEX</Column" & index.ToString & ">")
-        For Each mField In myTable.Fields
-            index += 1
-            writer.WriteLine("<Column" & index.ToString & ">" & ToXml(mField.Name) & "</Column" & index.ToString & ">")
-        Next
-        writer.WriteLine("</Columns>")
-        writer.WriteLine("<Records>")
-        For Each mRecord In myTable.Records
-
-            If mRecord.Value <> "NULL" Then
-                writer.WriteLine("<Record>")
-                writer.WriteLine("<Index>" & mRecord.Index.ToString & "</Index>")
-                ' Fields are separated by ';' and the last piece is dropped, which expects a
-                ' trailing ';'. "1;abc;" yields the values "1" and "abc".
-                splittedRow = mRecord.Value.Split(";"c)
-                For index = 0 To splittedRow.Length - 2
-                    ' In ScaleIO importa grappe o tariffe con valore vuoto (0-12580 =>,100,000,,)
-                    ' questi valori andavano in eccezione perche' trattati come valore numerico
-                    If splittedRow(index) = "" Then splittedRow(index) = " "
-
-                    ' Pieces beyond the field count are ignored.
-                    If index >= myTable.Fields.Items.Count Then Exit For
-                    If myTable.Fields(index).ForeignTable > -1 Then
-                        If myTable.Fields(index).Number > 0 Then
-                            'modifica per generare lista valore grappa
-                            Dim stringaDescrizioni$ = splittedRow(index)
-                            Dim puntatori() As String
-
-                            Dim values As String = " "
-                            ' The text holds 4-digit record numbers, so "00030012" refers to
-                            ' records 3 and 12, whose values are joined after a leading space.
-                            ' A length that is not a multiple of 4 writes only the space.
-                            If stringaDescrizioni.Length Mod 4 = 0 Then
-                                ReDim puntatori(stringaDescrizioni.Length \ 4 - 1)
-                                For i As Integer = 0 To stringaDescrizioni.Length \ 4 - 1
-                                    puntatori(i) = stringaDescrizioni.Substring(i * 4, 4)
-                                    values &= myTable.Parent.Item(myTable.Fields(index).ForeignTable).Records.Item(CInt(puntatori(i))).Value
-                                Next
-
-                            End If
-                            writer.WriteLine("<Value" & index.ToString & ">" & ToXml(values) & "</Value" & index.ToString & ">")
-                        Else
-                            ' A blank or -1 reference is written as NULL. Otherwise the
-                            ' referenced record's value is written.
-                            If splittedRow(index) = " " OrElse CInt(splittedRow(index)) = -1 Then
-                                writer.WriteLine("<Value" & index.ToString & ">NULL</Value" & index.ToString & ">")
-                            Else
-                                writer.WriteLine("<Value" & index.ToString & ">" & ToXml(myTable.Parent.Item(myTable.Fields(index).ForeignTable).Records.Item(CInt(splittedRow(index))).Value.ToString) & "</Value" & index.ToString & ">")
-                            End If
-                        End If
-                    ElseIf (myTable.Fields(index).FieldsValues <> "") AndAlso myTable.Fields(index).FieldsValues <> "NULL" Then
-                        ' FieldsValues lists "code;description" entries separated by '|'. If
-                        ' no code matches, the last entry's description is written. An entry
-                        ' without ';' serves as both code and description.
-                        Dim VetVoci As Array, vcVoce As String, i As Integer, Voce As String, Descrizione As String = ""
-                        VetVoci = myTable.Fields(index).FieldsValues.Split("|"c)
-                        For Each vcVoce In VetVoci
-                            i = InStr(vcVoce, ";")
-                            Descrizione = Mid(vcVoce, i + 1)
-                            If i > 0 Then Voce = Mid(vcVoce, 1, i - 1) Else Voce = Mid(vcVoce, i + 1)
-                            If Voce = splittedRow(index) Then Exit For
-                        Next
-                        writer.WriteLine("<Value" & index.ToString & ">" & ToXml(Descrizione) & "</Value" & index.ToString & ">")
-                    Else
-                        writer.WriteLine("<Value" & index.ToString & ">" & ToXml(splittedRow(index)) & "</Value" & index.ToString & ">")
-                    End If
-                Next
-                writer.WriteLine("</Record>")
+            ' A stylesheet under Customization takes precedence. The href is relative to the XML
+            ' file's folder.
+            If File.Exists(Application.StartupPath & "\Customization\PrintArchives.xsl") Then
+                archiveDetailsXSL = "Customization\PrintArchives.xsl"
+            Else
+                archiveDetailsXSL = "PrintArchives.xsl"
             End If
-        Next
-        writer.WriteLine("</Records>")
-        writer.WriteLine("</Archive>")
+            writer.WriteLine("<?xml-stylesheet type='text/xsl' href='" & archiveDetailsXSL & "'?>")
+            writer.WriteLine("<Archive>")
+            writer.WriteLine("<ArchiveName>" & ToXml(myTable.Name) & "</ArchiveName>")
+            ' Must run before the customer and scale lines, which it fills in.
+            getDetails()
+            writer.WriteLine("<CustName>" & ToXml(customerName) & "</CustName>")
+            writer.WriteLine("<ScaleName>" & ToXml(scaleName) & "</ScaleName>")
+            writer.WriteLine("<ScaleVersion>" & ToXml(scaleVersion) & "</ScaleVersion>")
+            index = 0
+            writer.WriteLine("<Columns>")
+            ' Column0 is always INDEX, so field n is listed as Column(n+1) while its value tag is
+            ' Value(n).
+            writer.WriteLine("<Column" & index.ToString & ">INDEX</Column" & index.ToString & ">")
+            For Each mField In myTable.Fields
+                index += 1
+                writer.WriteLine("<Column" & index.ToString & ">" & ToXml(mField.Name) & "</Column" & index.ToString & ">")
+            Next
+            writer.WriteLine("</Columns>")
+            writer.WriteLine("<Records>")
+            For Each mRecord In myTable.Records
+
+                If mRecord.Value <> "NULL" Then
+                    writer.WriteLine("<Record>")
+                    writer.WriteLine("<Index>" & mRecord.Index.ToString & "</Index>")
+                    ' Fields are separated by ';' and the last piece is dropped, which expects a
+                    ' trailing ';'. "1;abc;" yields the values "1" and "abc".
+                    splittedRow = mRecord.Value.Split(";"c)
+                    For index = 0 To splittedRow.Length - 2
+                        ' In ScaleIO importa grappe o tariffe con valore vuoto (0-12580 =>,100,000,,)
+                        ' questi valori andavano in eccezione perche' trattati come valore numerico
+                        If splittedRow(index) = "" Then splittedRow(index) = " "
+
+                        ' Pieces beyond the field count are ignored.
+                        If index >= myTable.Fields.Items.Count Then Exit For
+                        If myTable.Fields(index).ForeignTable > -1 Then
+                            If myTable.Fields(index).Number > 0 Then
+                                'modifica per generare lista valore grappa
+                                Dim stringaDescrizioni$ = splittedRow(index)
+                                Dim puntatori() As String
+
+                                Dim values As String = " "
+                                ' The text holds 4-digit record numbers, so "00030012" refers to
+                                ' records 3 and 12, whose values are joined after a leading space.
+                                ' A length that is not a multiple of 4 writes only the space.
+                                If stringaDescrizioni.Length Mod 4 = 0 Then
+                                    ReDim puntatori(stringaDescrizioni.Length \ 4 - 1)
+                                    For i As Integer = 0 To stringaDescrizioni.Length \ 4 - 1
+                                        puntatori(i) = stringaDescrizioni.Substring(i * 4, 4)
+                                        values &= myTable.Parent.Item(myTable.Fields(index).ForeignTable).Records.Item(CInt(puntatori(i))).Value
+                                    Next
+
+                                End If
+                                writer.WriteLine("<Value" & index.ToString & ">" & ToXml(values) & "</Value" & index.ToString & ">")
+                            Else
+                                ' A blank or -1 reference is written as NULL. Otherwise the
+                                ' referenced record's value is written.
+                                If splittedRow(index) = " " OrElse CInt(splittedRow(index)) = -1 Then
+                                    writer.WriteLine("<Value" & index.ToString & ">NULL</Value" & index.ToString & ">")
+                                Else
+                                    writer.WriteLine("<Value" & index.ToString & ">" & ToXml(myTable.Parent.Item(myTable.Fields(index).ForeignTable).Records.Item(CInt(splittedRow(index))).Value.ToString) & "</Value" & index.ToString & ">")
+                                End If
+                            End If
+                        ElseIf (myTable.Fields(index).FieldsValues <> "") AndAlso myTable.Fields(index).FieldsValues <> "NULL" Then
+                            ' FieldsValues lists "code;description" entries separated by '|'. If
+                            ' no code matches, the last entry's description is written. An entry
+                            ' without ';' serves as both code and description.
+                            Dim VetVoci As Array, vcVoce As String, i As Integer, Voce As String, Descrizione As String = ""
+                            VetVoci = myTable.Fields(index).FieldsValues.Split("|"c)
+                            For Each vcVoce In VetVoci
+                                i = InStr(vcVoce, ";")
+                                Descrizione = Mid(vcVoce, i + 1)
+                                If i > 0 Then Voce = Mid(vcVoce, 1, i - 1) Else Voce = Mid(vcVoce, i + 1)
+                                If Voce = splittedRow(index) Then Exit For
+                            Next
+                            writer.WriteLine("<Value" & index.ToString & ">" & ToXml(Descrizione) & "</Value" & index.ToString & ">")
+                        Else
+                            writer.WriteLine("<Value" & index.ToString & ">" & ToXml(splittedRow(index)) & "</Value" & index.ToString & ">")
+                        End If
+                    Next
+                    writer.WriteLine("</Record>")
+                End If
+            Next
+            writer.WriteLine("</Records>")
+            writer.WriteLine("</Archive>")
         Finally
-            writer.Close()
+                writer.Close()
         End Try
         Process.Start(FMain.FindFileAssociation("xml"), """" & Path.Combine(Application.StartupPath, "PrintArchive.xml") & """")
     End Sub
