@@ -731,110 +731,110 @@ Public Class SethUsb
         ' fails, it is only closed.
         Dim fs As System.IO.FileStream = System.IO.File.Open(dest, IO.FileMode.Create)
         Try
-        Dim res As SETHUSB_RESULT = Me.OpenFile(filename)
-        If res = SETHUSB_RESULT.RES_OK Then
-            Dim cmd() As Byte = Me.MakeCommand(ECOMMAND.FILE_READ_BLOCK)
-            Dim index As Integer = cmd.Length
-            ReDim Preserve cmd(cmd.Length + 1)
-            ' Requested block size, low byte first: 150 is sent as &H96, &H00, and 512 as &H00,
-            ' &H02.
-            cmd(index) = CByte(Me.mBlockSize And &HFF)
-            index += 1
-            cmd(index) = CByte((Me.mBlockSize >> 8) And &HFF)
-            index += 1
-            Dim cont As Boolean = True
-            Dim bytes_copied As Integer = 0
-            Dim rx() As Byte = Nothing
-            Dim last_good_seq As Byte = 0
-            Dim bad_seq As Byte = 0
-            Dim error_transmission As Integer = 0
-            Dim first_seq As Byte = Asc("1"c)
-            Do While cont AndAlso res = SETHUSB_RESULT.RES_OK AndAlso Not Me.mStopProcess
-                ' After a repeated block, the next attempts only listen instead of sending a new
-                ' request.
-                res = Me.SendReceive(cmd, ECOMMAND.FILE_READ_BLOCK, rx, False, IIf(error_transmission > 0, True, False))
-                If res = SETHUSB_RESULT.RES_OK Then
-                    ' Grows rx to at least the size of TFileRead (520 bytes), so PtrToStructure
-                    ' never reads past a short reply.
-                    ReDim Preserve rx(Marshal.SizeOf(GetType(TFileRead)))
-                    Dim rdata As New TFileRead
-                    Dim ptr As GCHandle = GCHandle.Alloc(rx, GCHandleType.Pinned)
-                    rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TFileRead)
-                    ptr.Free()
-                    If rdata.Size > 0 Then
-                        ' A reply id of "0" becomes the wrap target for the expected id instead of
-                        ' "1".
-                        If Me.mRxPacketId = Asc("0"c) Then
-                            first_seq = Me.mRxPacketId
-                        End If
-                        ' The first data reply sets the expected id. After that, each accepted
-                        ' block expects the previous id + 1, wrapping after "9". While
-                        ' error_transmission is non-zero the expected id stays put.
-                        If last_good_seq = 0 Then
-                            last_good_seq = Me.mRxPacketId
-                        ElseIf error_transmission = 0 Then
-                            bad_seq = last_good_seq
-                            last_good_seq += 1
-                            If last_good_seq > Asc("9"c) Then
-                                last_good_seq = first_seq
-                            End If
-                        End If
-                        If Me.mRxPacketId = last_good_seq Then
-                            fs.Write(rdata.Data, 0, rdata.Size)
-                            bytes_copied += rdata.Size
-                            error_transmission = 0
-                            RaiseEvent OnProgress(bytes_copied, size)
-                        Else
-                            ' A reply carrying the previous id repeats a block already written, so
-                            ' it is skipped and retried. Past NUM_RETRY repeats the counter
-                            ' resets, and the expected id advances on the next data reply. Any
-                            ' other id aborts the copy.
-                            If Me.mRxPacketId = bad_seq Then
-                                error_transmission += 1
-                                If error_transmission > NUM_RETRY Then
-                                    error_transmission = 0
-                                End If
-                            Else
-                                res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
-                            End If
-                        End If
-                    ElseIf rdata.IsEOF = 0 Then
-                        res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
-                    End If
-                    ' The EOF flag ends the loop after that block's data has been written.
-                    If rdata.IsEOF > 0 Then
-                        cont = False
-                    End If
-                End If
-            Loop
+            Dim res As SETHUSB_RESULT = Me.OpenFile(filename)
             If res = SETHUSB_RESULT.RES_OK Then
-                If Not Me.mStopProcess Then
-                    RaiseEvent OnProgress(size, size)
+                Dim cmd() As Byte = Me.MakeCommand(ECOMMAND.FILE_READ_BLOCK)
+                Dim index As Integer = cmd.Length
+                ReDim Preserve cmd(cmd.Length + 1)
+                ' Requested block size, low byte first: 150 is sent as &H96, &H00, and 512 as &H00,
+                ' &H02.
+                cmd(index) = CByte(Me.mBlockSize And &HFF)
+                index += 1
+                cmd(index) = CByte((Me.mBlockSize >> 8) And &HFF)
+                index += 1
+                Dim cont As Boolean = True
+                Dim bytes_copied As Integer = 0
+                Dim rx() As Byte = Nothing
+                Dim last_good_seq As Byte = 0
+                Dim bad_seq As Byte = 0
+                Dim error_transmission As Integer = 0
+                Dim first_seq As Byte = Asc("1"c)
+                Do While cont AndAlso res = SETHUSB_RESULT.RES_OK AndAlso Not Me.mStopProcess
+                    ' After a repeated block, the next attempts only listen instead of sending a new
+                    ' request.
+                    res = Me.SendReceive(cmd, ECOMMAND.FILE_READ_BLOCK, rx, False, IIf(error_transmission > 0, True, False))
+                    If res = SETHUSB_RESULT.RES_OK Then
+                        ' Grows rx to at least the size of TFileRead (520 bytes), so PtrToStructure
+                        ' never reads past a short reply.
+                        ReDim Preserve rx(Marshal.SizeOf(GetType(TFileRead)))
+                        Dim rdata As New TFileRead
+                        Dim ptr As GCHandle = GCHandle.Alloc(rx, GCHandleType.Pinned)
+                        rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TFileRead)
+                        ptr.Free()
+                        If rdata.Size > 0 Then
+                            ' A reply id of "0" becomes the wrap target for the expected id instead of
+                            ' "1".
+                            If Me.mRxPacketId = Asc("0"c) Then
+                                first_seq = Me.mRxPacketId
+                            End If
+                            ' The first data reply sets the expected id. After that, each accepted
+                            ' block expects the previous id + 1, wrapping after "9". While
+                            ' error_transmission is non-zero the expected id stays put.
+                            If last_good_seq = 0 Then
+                                last_good_seq = Me.mRxPacketId
+                            ElseIf error_transmission = 0 Then
+                                bad_seq = last_good_seq
+                                last_good_seq += 1
+                                If last_good_seq > Asc("9"c) Then
+                                    last_good_seq = first_seq
+                                End If
+                            End If
+                            If Me.mRxPacketId = last_good_seq Then
+                                fs.Write(rdata.Data, 0, rdata.Size)
+                                bytes_copied += rdata.Size
+                                error_transmission = 0
+                                RaiseEvent OnProgress(bytes_copied, size)
+                            Else
+                                ' A reply carrying the previous id repeats a block already written, so
+                                ' it is skipped and retried. Past NUM_RETRY repeats the counter
+                                ' resets, and the expected id advances on the next data reply. Any
+                                ' other id aborts the copy.
+                                If Me.mRxPacketId = bad_seq Then
+                                    error_transmission += 1
+                                    If error_transmission > NUM_RETRY Then
+                                        error_transmission = 0
+                                    End If
+                                Else
+                                    res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
+                                End If
+                            End If
+                        ElseIf rdata.IsEOF = 0 Then
+                            res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
+                        End If
+                        ' The EOF flag ends the loop after that block's data has been written.
+                        If rdata.IsEOF > 0 Then
+                            cont = False
+                        End If
+                    End If
+                Loop
+                If res = SETHUSB_RESULT.RES_OK Then
+                    If Not Me.mStopProcess Then
+                        RaiseEvent OnProgress(size, size)
+                    End If
                 End If
-            End If
-            ' The local file is closed and FILE_CLOSE is sent on every path after a successful
-            ' open; the close result is ignored.
-            fs.Close()
-            cmd = Me.MakeCommand(ECOMMAND.FILE_CLOSE)
-            rx = Nothing
-            Me.SendReceive(cmd, ECOMMAND.FILE_CLOSE, rx)
+                ' The local file is closed and FILE_CLOSE is sent on every path after a successful
+                ' open; the close result is ignored.
+                fs.Close()
+                cmd = Me.MakeCommand(ECOMMAND.FILE_CLOSE)
+                rx = Nothing
+                Me.SendReceive(cmd, ECOMMAND.FILE_CLOSE, rx)
 
-            ' On stop or error the partial local file is removed. A failed delete is ignored.
-            If (Me.mStopProcess OrElse (res <> SETHUSB_RESULT.RES_OK)) AndAlso System.IO.File.Exists(dest) Then
-                Try
-                    System.IO.File.Delete(dest)
-                Catch ex As Exception
+                ' On stop or error the partial local file is removed. A failed delete is ignored.
+                If (Me.mStopProcess OrElse (res <> SETHUSB_RESULT.RES_OK)) AndAlso System.IO.File.Exists(dest) Then
+                    Try
+                        System.IO.File.Delete(dest)
+                    Catch ex As Exception
 
-                End Try
+                    End Try
+                End If
+                ' -1 tells listeners the transfer is over, whatever the outcome.
+                RaiseEvent OnProgress(-1, size)
+            Else
+                fs.Close()
             End If
-            ' -1 tells listeners the transfer is over, whatever the outcome.
-            RaiseEvent OnProgress(-1, size)
-        Else
-            fs.Close()
-        End If
-        Return res
+            Return res
         Finally
-            fs.Close()
+                fs.Close()
         End Try
     End Function
 
@@ -925,53 +925,53 @@ Public Class SethUsb
                 Dim cmd() As Byte
                 Dim rx() As Byte = Nothing
                 Try
-                Do While pos < size AndAlso res = SETHUSB_RESULT.RES_OK AndAlso Not Me.mStopProcess
-                    cmd = Me.MakeCommand(ECOMMAND.FILE_WRITE_BLOCK)
-                    Dim index As Integer = cmd.Length
-                    ' Example: a 1000-byte file with BlockSize 150 is sent as six blocks of 150
-                    ' bytes and one of 100.
-                    If (size - pos) >= Me.mBlockSize Then
-                        packet_size = Me.mBlockSize
-                    Else
-                        packet_size = (size - pos)
-                    End If
-                    ' Room for the 2 length bytes plus the data after the 3-byte command: 150 data
-                    ' bytes make 155 bytes before the packet id.
-                    ReDim Preserve cmd(cmd.Length + 1 + packet_size)
-                    cmd(index) = CByte(packet_size And &HFF)
-                    index += 1
-                    cmd(index) = CByte((packet_size >> 8) And &HFF)
-                    index += 1
-                    For k As Integer = 0 To packet_size - 1
-                        cmd(index) = CByte(fs.ReadByte)
-                        index += 1
-                    Next
-                    res = Me.SendReceive(cmd, ECOMMAND.FILE_WRITE_BLOCK, rx)
-                    If res = SETHUSB_RESULT.RES_OK Then
-                        Dim ptr As GCHandle = GCHandle.Alloc(rx, GCHandleType.Pinned)
-                        Dim rdata As New TOperationResult
-                        rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
-                        ptr.Free()
-                        ' pos advances only when the module reports success, so progress counts
-                        ' accepted bytes.
-                        If rdata.Result = 0 Then
-                            pos += packet_size
-                            RaiseEvent OnProgress(pos, size)
+                    Do While pos < size AndAlso res = SETHUSB_RESULT.RES_OK AndAlso Not Me.mStopProcess
+                        cmd = Me.MakeCommand(ECOMMAND.FILE_WRITE_BLOCK)
+                        Dim index As Integer = cmd.Length
+                        ' Example: a 1000-byte file with BlockSize 150 is sent as six blocks of 150
+                        ' bytes and one of 100.
+                        If (size - pos) >= Me.mBlockSize Then
+                            packet_size = Me.mBlockSize
                         Else
-                            Select Case rdata.Result
-                                Case 1
-                                    'no disk
-                                    res = SETHUSB_RESULT.RES_NO_DISK
-                                Case 6
-                                    res = SETHUSB_RESULT.RES_WRITE_ACCESS_DENIED
-                                Case Else
-                                    res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
-                            End Select
+                            packet_size = (size - pos)
                         End If
-                    End If
-                Loop
+                        ' Room for the 2 length bytes plus the data after the 3-byte command: 150 data
+                        ' bytes make 155 bytes before the packet id.
+                        ReDim Preserve cmd(cmd.Length + 1 + packet_size)
+                        cmd(index) = CByte(packet_size And &HFF)
+                        index += 1
+                        cmd(index) = CByte((packet_size >> 8) And &HFF)
+                        index += 1
+                        For k As Integer = 0 To packet_size - 1
+                            cmd(index) = CByte(fs.ReadByte)
+                            index += 1
+                        Next
+                        res = Me.SendReceive(cmd, ECOMMAND.FILE_WRITE_BLOCK, rx)
+                        If res = SETHUSB_RESULT.RES_OK Then
+                            Dim ptr As GCHandle = GCHandle.Alloc(rx, GCHandleType.Pinned)
+                            Dim rdata As New TOperationResult
+                            rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
+                            ptr.Free()
+                            ' pos advances only when the module reports success, so progress counts
+                            ' accepted bytes.
+                            If rdata.Result = 0 Then
+                                pos += packet_size
+                                RaiseEvent OnProgress(pos, size)
+                            Else
+                                Select Case rdata.Result
+                                    Case 1
+                                        'no disk
+                                        res = SETHUSB_RESULT.RES_NO_DISK
+                                    Case 6
+                                        res = SETHUSB_RESULT.RES_WRITE_ACCESS_DENIED
+                                    Case Else
+                                        res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
+                                End Select
+                            End If
+                        End If
+                    Loop
                 Finally
-                    fs.Close()
+                        fs.Close()
                 End Try
                 cmd = Me.MakeCommand(ECOMMAND.FILE_CLOSE)
                 Dim close_res As SETHUSB_RESULT = Me.SendReceive(cmd, ECOMMAND.FILE_CLOSE, rx)

@@ -133,17 +133,17 @@ Public Class WeighManagement
 
             ' Outside the Try, so polling resumes even after a failed read.
             SyncLock mLock
-            If bEnabled Then
-                 Try
+                If bEnabled Then
+                     Try
 
-                     StartWeiReq()
+                         StartWeiReq()
 
-                 Catch ex As Exception
-                 End Try
-             Else
+                     Catch ex As Exception
+                     End Try
+                 Else
 
 
-            End If
+                End If
             End SyncLock
             bFlag = False
         End If
