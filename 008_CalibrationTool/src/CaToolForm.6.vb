@@ -28,233 +28,233 @@ Partial Public Class CaToolForm
                     InProgress = True
                     Try
 
-                    ' Checked before the Select so a terminated link is handled in this same tick,
-                    ' whatever the previous state was.
-                    If Connection.IsTerminated Then
-                        AppSetState(MyState._ConnectionTerminated)
-                    End If
+                        ' Checked before the Select so a terminated link is handled in this same tick,
+                        ' whatever the previous state was.
+                        If Connection.IsTerminated Then
+                            AppSetState(MyState._ConnectionTerminated)
+                        End If
 
-                    Select Case m_MyState
-                        Case MyState._ConnectionRequest
-                            If Connection.Open(ComboSerialPorts.Text, CInt(ComboBaudRate.Text)) Then
-                                ShowMessage("_TryConnecting", "", False, 0)
-                                AppSetState(MyState._ActivateProtocolWRJE)
-                            Else
-                                ckb_Connect.Checked = False
-                            End If
-                        Case MyState._ActivateProtocolWRJE
-                            ' The counter counts down by one per tick; while it is above 3 the
-                            ' instrument address is sent before WRJE. Starting at 5, the first two
-                            ' ticks send address and WRJE, the next three send WRJE only, and at 0
-                            ' the handshake starts.
-                            If m_CntProtocolActivation > 0 Then
-                                If m_CntProtocolActivation > 3 Then
-                                    Connection.TxRaw(cbx_InstrumentAddress.Text)
+                        Select Case m_MyState
+                            Case MyState._ConnectionRequest
+                                If Connection.Open(ComboSerialPorts.Text, CInt(ComboBaudRate.Text)) Then
+                                    ShowMessage("_TryConnecting", "", False, 0)
+                                    AppSetState(MyState._ActivateProtocolWRJE)
+                                Else
+                                    ckb_Connect.Checked = False
                                 End If
-                                Connection.TxRaw("WRJE" & vbCr)
-                                m_CntProtocolActivation -= 1
-                            Else
-                                AppSetState(MyState._StartConnection)
-                            End If
-                        Case MyState._StartConnection
-                            ' The state is changed before the blocking handshake, and is then
-                            ' replaced by the outcome.
-                            AppSetState(MyState.TryingConnecting)
+                            Case MyState._ActivateProtocolWRJE
+                                ' The counter counts down by one per tick; while it is above 3 the
+                                ' instrument address is sent before WRJE. Starting at 5, the first two
+                                ' ticks send address and WRJE, the next three send WRJE only, and at 0
+                                ' the handshake starts.
+                                If m_CntProtocolActivation > 0 Then
+                                    If m_CntProtocolActivation > 3 Then
+                                        Connection.TxRaw(cbx_InstrumentAddress.Text)
+                                    End If
+                                    Connection.TxRaw("WRJE" & vbCr)
+                                    m_CntProtocolActivation -= 1
+                                Else
+                                    AppSetState(MyState._StartConnection)
+                                End If
+                            Case MyState._StartConnection
+                                ' The state is changed before the blocking handshake, and is then
+                                ' replaced by the outcome.
+                                AppSetState(MyState.TryingConnecting)
 
-                            If ReceiveHwInfo() = False Then
-                                AppSetState(MyState._ActivateProtocolWRJE)
-                            Else
-                                ' The HIRES result does not decide the outcome; only a failed
-                                ' VERSION? sends the handshake back to protocol activation.
+                                If ReceiveHwInfo() = False Then
+                                    AppSetState(MyState._ActivateProtocolWRJE)
+                                Else
+                                    ' The HIRES result does not decide the outcome; only a failed
+                                    ' VERSION? sends the handshake back to protocol activation.
+                                    If m_IsHires Then
+                                        VerifyTxOk(Connection.TxAndWaitOk("HIRES"))
+                                    End If
+
+                                    If Not VerifyTxOk(Connection.TxAndWaitOk("VERSION?")) Then
+                                        AppSetState(MyState._ActivateProtocolWRJE)
+                                    Else
+                                        ' VERSION? answers with application, common library and setup
+                                        ' versions in fields 1 to 3.
+                                        m_SetupDataReceived.ApplicationVersion = Connection.GetAnswer(1)
+                                        m_SetupDataReceived.CommonLibVersion = Connection.GetAnswer(2)
+                                        m_SetupDataReceived.SetupVersion = Connection.GetAnswer(3)
+
+                                        AppSetState(MyState._ConnectionEstablished)
+                                    End If
+                                End If
+
+                            Case MyState._ConnectionEstablished
                                 If m_IsHires Then
                                     VerifyTxOk(Connection.TxAndWaitOk("HIRES"))
                                 End If
+                                VerifyTxOk(Connection.TxAndWaitOk("TIMEOUT", m_Config.Options.TimeoutSecWRJE.ToString))
+                                BusyBegin("TimerTick_Tick()")
 
-                                If Not VerifyTxOk(Connection.TxAndWaitOk("VERSION?")) Then
-                                    AppSetState(MyState._ActivateProtocolWRJE)
-                                Else
-                                    ' VERSION? answers with application, common library and setup
-                                    ' versions in fields 1 to 3.
-                                    m_SetupDataReceived.ApplicationVersion = Connection.GetAnswer(1)
-                                    m_SetupDataReceived.CommonLibVersion = Connection.GetAnswer(2)
-                                    m_SetupDataReceived.SetupVersion = Connection.GetAnswer(3)
+                                If ReceiveAndRenderAllSetupData() Then
+                                    ' Snapshot of the setup exactly as first read from the instrument,
+                                    ' taken before any edit.
+                                    m_SetupDataReceived.CopyTo(m_SetupDataReceivedFirst)
 
-                                    AppSetState(MyState._ConnectionEstablished)
-                                End If
-                            End If
-
-                        Case MyState._ConnectionEstablished
-                            If m_IsHires Then
-                                VerifyTxOk(Connection.TxAndWaitOk("HIRES"))
-                            End If
-                            VerifyTxOk(Connection.TxAndWaitOk("TIMEOUT", m_Config.Options.TimeoutSecWRJE.ToString))
-                            BusyBegin("TimerTick_Tick()")
-
-                            If ReceiveAndRenderAllSetupData() Then
-                                ' Snapshot of the setup exactly as first read from the instrument,
-                                ' taken before any edit.
-                                m_SetupDataReceived.CopyTo(m_SetupDataReceivedFirst)
-
-                                ' The saved platform index is used only if the instrument still
-                                ' has that many platforms; otherwise the first platform is
-                                ' selected.
-                                If (m_Preferences.PlatformSelectedIndex < m_SetupDataReceived.PlatformCount) Then
-                                    cbx_PlatformSelect.SelectedIndex = m_Preferences.PlatformSelectedIndex
-                                Else
-                                    cbx_PlatformSelect.SelectedIndex = 0
-                                End If
-
-                                BusyEnd()
-
-                                tmr_Tick.Interval = NormalTimerInterval
-
-                                AppSetState(MyState.Connected)
-                                ' Channel 0 means the "All" entry, matching the FILTERED? request
-                                ' below.
-                                m_ChannelNoRx = 0
-
-                                Dim RxCmdFilteredRequest As String
-
-                                If m_IsRequestingWeight Then
-                                    RxCmdFilteredRequest = "WEIGHT?"
-                                Else
-                                    RxCmdFilteredRequest = "FILTERED?"
-                                End If
-                                Connection.PeriodicRequestStart(RxCmdFilteredRequest, AddressOf OnRxFilteredDelegate,
-                                                                Nothing, RX_TIMEOUT_MS, False)
-                            Else
-                                BusyEnd()
-                                ErrorManager.ReportMessage("ReceiveAndRenderAllSetupData() returned False in TimerTick_Tick()")
-                            End If
-
-                        Case MyState.Connected, MyState.Equalizing, MyState.Calibrating
-                            ' Update message in case of error coming from RX
-                            If m_ErrorChannel Then
-                                txb_Display.ForeColor = Color.Red
-                                lbl_ChannelNo.Text = CStr(m_ErrorChannel)
-                                lbl_ChannelNo.Visible = True
-                                lbl_ErrorChannelNo.Visible = True
-                            Else
-                                lbl_ChannelNo.Visible = False
-                                lbl_ErrorChannelNo.Visible = False
-                            End If
-
-                            If m_MyState = MyState.Equalizing Then
-                                If m_EquState = EquState.Started Then
-                                    ' The zero step is ready only when index 0 is stable and no
-                                    ' channel is loaded yet.
-                                    ThisIsEqualizationReady = (m_Channels(0).IsStable And CBool(m_EquLoadedChannel = 0))
-                                    ButtonSetColorCode(but_EquZero, ThisIsEqualizationReady)
-                                ElseIf m_EquLoadedChannel <= 0 Then
-                                    m_EquArrow.Show(False, True)
-                                    ButtonRestoreColorAndDisable(but_EquCapture)
-                                Else
-                                    ' A loaded channel is ready only when it is stable and has not
-                                    ' already been captured.
-                                    ThisIsEqualizationReady = (m_Channels(m_EquLoadedChannel).IsStable And
-                                                               Not EquIsChannelDone(m_EquLoadedChannel))
-                                    ButtonSetColorCode(but_EquCapture, ThisIsEqualizationReady)
-                                    m_EquArrow.Show(True, True)
-                                    ' The button colour is set before this check, so while this
-                                    ' call returns True the button can show ready while the arrow
-                                    ' does not.
-                                    If EquArrowMoveToChannel(m_EquLoadedChannel) Then
-                                        ThisIsEqualizationReady = False
+                                    ' The saved platform index is used only if the instrument still
+                                    ' has that many platforms; otherwise the first platform is
+                                    ' selected.
+                                    If (m_Preferences.PlatformSelectedIndex < m_SetupDataReceived.PlatformCount) Then
+                                        cbx_PlatformSelect.SelectedIndex = m_Preferences.PlatformSelectedIndex
+                                    Else
+                                        cbx_PlatformSelect.SelectedIndex = 0
                                     End If
-                                    m_EquArrow.ColorGreen(ThisIsEqualizationReady)
 
-                                    If m_EquLoadedChannel <> m_EquCurrentChannel Then
-                                        m_EquCurrentChannel = m_EquLoadedChannel
-                                        ' Set Display Channel box only if not already selected
-                                        If m_EquCurrentChannel <> m_ChannelNoDisplayed Then
-                                            ' Raises DisplayChannel_SelectedIndexChanged; in the
-                                            ' ZeroDone and Channels steps that handler only
-                                            ' records the displayed channel and does not restart
-                                            ' the periodic request.
-                                            cbx_DisplayChannel.SelectedIndex = m_EquCurrentChannel
+                                    BusyEnd()
+
+                                    tmr_Tick.Interval = NormalTimerInterval
+
+                                    AppSetState(MyState.Connected)
+                                    ' Channel 0 means the "All" entry, matching the FILTERED? request
+                                    ' below.
+                                    m_ChannelNoRx = 0
+
+                                    Dim RxCmdFilteredRequest As String
+
+                                    If m_IsRequestingWeight Then
+                                        RxCmdFilteredRequest = "WEIGHT?"
+                                    Else
+                                        RxCmdFilteredRequest = "FILTERED?"
+                                    End If
+                                    Connection.PeriodicRequestStart(RxCmdFilteredRequest, AddressOf OnRxFilteredDelegate,
+                                                                    Nothing, RX_TIMEOUT_MS, False)
+                                Else
+                                    BusyEnd()
+                                    ErrorManager.ReportMessage("ReceiveAndRenderAllSetupData() returned False in TimerTick_Tick()")
+                                End If
+
+                            Case MyState.Connected, MyState.Equalizing, MyState.Calibrating
+                                ' Update message in case of error coming from RX
+                                If m_ErrorChannel Then
+                                    txb_Display.ForeColor = Color.Red
+                                    lbl_ChannelNo.Text = CStr(m_ErrorChannel)
+                                    lbl_ChannelNo.Visible = True
+                                    lbl_ErrorChannelNo.Visible = True
+                                Else
+                                    lbl_ChannelNo.Visible = False
+                                    lbl_ErrorChannelNo.Visible = False
+                                End If
+
+                                If m_MyState = MyState.Equalizing Then
+                                    If m_EquState = EquState.Started Then
+                                        ' The zero step is ready only when index 0 is stable and no
+                                        ' channel is loaded yet.
+                                        ThisIsEqualizationReady = (m_Channels(0).IsStable And CBool(m_EquLoadedChannel = 0))
+                                        ButtonSetColorCode(but_EquZero, ThisIsEqualizationReady)
+                                    ElseIf m_EquLoadedChannel <= 0 Then
+                                        m_EquArrow.Show(False, True)
+                                        ButtonRestoreColorAndDisable(but_EquCapture)
+                                    Else
+                                        ' A loaded channel is ready only when it is stable and has not
+                                        ' already been captured.
+                                        ThisIsEqualizationReady = (m_Channels(m_EquLoadedChannel).IsStable And
+                                                                   Not EquIsChannelDone(m_EquLoadedChannel))
+                                        ButtonSetColorCode(but_EquCapture, ThisIsEqualizationReady)
+                                        m_EquArrow.Show(True, True)
+                                        ' The button colour is set before this check, so while this
+                                        ' call returns True the button can show ready while the arrow
+                                        ' does not.
+                                        If EquArrowMoveToChannel(m_EquLoadedChannel) Then
+                                            ThisIsEqualizationReady = False
                                         End If
-                                    End If
-                                End If
+                                        m_EquArrow.ColorGreen(ThisIsEqualizationReady)
 
-                                ShowWeightStability(ThisIsEqualizationReady)
-                            End If
-
-                            If m_MyState = MyState.Calibrating Then
-                                ' The moved flag is consumed once, so CalOnArrowMoved runs a
-                                ' single time per move.
-                                If m_CalArrowMoved Then
-                                    m_CalArrowMoved = False
-                                    CalOnArrowMoved()
-                                End If
-                                ThisIsEqualizationReady = m_Channels(0).IsStable
-
-                                If m_CalState = CalState.ZeroToDo Then
-                                    ButtonSetColorCode(but_CalZero, ThisIsEqualizationReady)
-                                Else
-                                    ' Point 0 is taken by the zero step and has no earlier point
-                                    ' to compare with.
-                                    If m_CalCurrentPoint > 0 Then
-                                        Dim ConvVal As Object
-                                        Dim LastCapturedConvVal As Object
-
-                                        ConvVal = Text2Int(m_txbCalPtConvVal(m_CalCurrentPoint).Text)
-
-                                        If (ConvVal <> 0) Or (m_CalCurrentPoint > 0) Then
-                                            LastCapturedConvVal = Text2Int(m_txbCalPtConvVal(m_CalCurrentPoint - 1).Text)
-
-                                            ' The typed conversion value must exceed the previous
-                                            ' point's by at least 1: previous 1000 and current
-                                            ' 1000 is not ready, 1001 is ready.
-                                            If (ConvVal - LastCapturedConvVal) < 1 Then
-                                                ThisIsEqualizationReady = False
+                                        If m_EquLoadedChannel <> m_EquCurrentChannel Then
+                                            m_EquCurrentChannel = m_EquLoadedChannel
+                                            ' Set Display Channel box only if not already selected
+                                            If m_EquCurrentChannel <> m_ChannelNoDisplayed Then
+                                                ' Raises DisplayChannel_SelectedIndexChanged; in the
+                                                ' ZeroDone and Channels steps that handler only
+                                                ' records the displayed channel and does not restart
+                                                ' the periodic request.
+                                                cbx_DisplayChannel.SelectedIndex = m_EquCurrentChannel
                                             End If
                                         End If
                                     End If
 
-                                    ButtonSetColorCode(but_CalCapture, ThisIsEqualizationReady)
+                                    ShowWeightStability(ThisIsEqualizationReady)
                                 End If
-                                m_CalArrow.ColorGreen(ThisIsEqualizationReady)
 
-                                ShowWeightStability(ThisIsEqualizationReady)
-                            End If
+                                If m_MyState = MyState.Calibrating Then
+                                    ' The moved flag is consumed once, so CalOnArrowMoved runs a
+                                    ' single time per move.
+                                    If m_CalArrowMoved Then
+                                        m_CalArrowMoved = False
+                                        CalOnArrowMoved()
+                                    End If
+                                    ThisIsEqualizationReady = m_Channels(0).IsStable
 
-                        Case MyState._ConnectionInterrupted
-                            ' Runs once per interruption, because the state moves straight on to
-                            ' ConnectionTryngRestoring.
-                            Cursor = Cursors.WaitCursor
-                            MessageSaveAndClear()
-                            ShowMessage("_WarnConnectionLost", "", True, 0)
-                            EnableEverything(False)
-                            AppSetState(MyState.ConnectionTryngRestoring)
+                                    If m_CalState = CalState.ZeroToDo Then
+                                        ButtonSetColorCode(but_CalZero, ThisIsEqualizationReady)
+                                    Else
+                                        ' Point 0 is taken by the zero step and has no earlier point
+                                        ' to compare with.
+                                        If m_CalCurrentPoint > 0 Then
+                                            Dim ConvVal As Object
+                                            Dim LastCapturedConvVal As Object
 
-                        Case MyState._ConnectionRestored
-                            ShowMessage("_ConnectionRestored", "", False, -1)
-                            EnableEverything(True)
-                            Cursor = Cursors.Default
+                                            ConvVal = Text2Int(m_txbCalPtConvVal(m_CalCurrentPoint).Text)
 
-                            ' HWINFO? is read again after a restore because the instrument status
-                            ' it returns feeds RenderLegalForTrade; if it fails the connection is
-                            ' treated as terminated.
-                            If ReceiveHwInfo() Then
-                                RenderLegalForTrade(m_SetupDataReceived)
-                                AppSetState(MyState.Connected)
-                            Else
-                                AppSetState(MyState._ConnectionTerminated)
-                            End If
+                                            If (ConvVal <> 0) Or (m_CalCurrentPoint > 0) Then
+                                                LastCapturedConvVal = Text2Int(m_txbCalPtConvVal(m_CalCurrentPoint - 1).Text)
 
-                        Case MyState._ConnectionTerminated
-                            EnableEverything(True)
-                            Cursor = Cursors.Default
-                            ckb_Connect.Checked = False
-                            AppSetState(MyState.NotConnected)
+                                                ' The typed conversion value must exceed the previous
+                                                ' point's by at least 1: previous 1000 and current
+                                                ' 1000 is not ready, 1001 is ready.
+                                                If (ConvVal - LastCapturedConvVal) < 1 Then
+                                                    ThisIsEqualizationReady = False
+                                                End If
+                                            End If
+                                        End If
 
-                    End Select  ' Case m_MyState
+                                        ButtonSetColorCode(but_CalCapture, ThisIsEqualizationReady)
+                                    End If
+                                    m_CalArrow.ColorGreen(ThisIsEqualizationReady)
 
-                    ' Each time LegalForTrade mode is broken then Export XML button is disabled
-                    but_ExportXml.Enabled = m_SetupDataEdited.IsFilled
+                                    ShowWeightStability(ThisIsEqualizationReady)
+                                End If
+
+                            Case MyState._ConnectionInterrupted
+                                ' Runs once per interruption, because the state moves straight on to
+                                ' ConnectionTryngRestoring.
+                                Cursor = Cursors.WaitCursor
+                                MessageSaveAndClear()
+                                ShowMessage("_WarnConnectionLost", "", True, 0)
+                                EnableEverything(False)
+                                AppSetState(MyState.ConnectionTryngRestoring)
+
+                            Case MyState._ConnectionRestored
+                                ShowMessage("_ConnectionRestored", "", False, -1)
+                                EnableEverything(True)
+                                Cursor = Cursors.Default
+
+                                ' HWINFO? is read again after a restore because the instrument status
+                                ' it returns feeds RenderLegalForTrade; if it fails the connection is
+                                ' treated as terminated.
+                                If ReceiveHwInfo() Then
+                                    RenderLegalForTrade(m_SetupDataReceived)
+                                    AppSetState(MyState.Connected)
+                                Else
+                                    AppSetState(MyState._ConnectionTerminated)
+                                End If
+
+                            Case MyState._ConnectionTerminated
+                                EnableEverything(True)
+                                Cursor = Cursors.Default
+                                ckb_Connect.Checked = False
+                                AppSetState(MyState.NotConnected)
+
+                        End Select  ' Case m_MyState
+
+                        ' Each time LegalForTrade mode is broken then Export XML button is disabled
+                        but_ExportXml.Enabled = m_SetupDataEdited.IsFilled
 
                     Finally
-                        InProgress = False
+                            InProgress = False
                     End Try
                 End If
             End If  ' In progress
