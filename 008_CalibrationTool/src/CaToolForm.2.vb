@@ -498,7 +498,6 @@ Partial Public Class CaToolForm
         Try
             Using Reader As New StreamReader(FullPath(PREFERENCES_FILENAME))
                 m_Preferences = CType(Serializer.Deserialize(Reader), Preferences)
-                Reader.Close()
             End Using
         Catch ex As Exception
             m_Preferences.LanguageCode = "ENG"

@@ -531,19 +531,12 @@ Public Class SetupData
   ''' passed to the caller.
   ''' </summary>
   Public Sub Serialize(XmlFileName As String)
-    Try
+    Dim Serializer As XmlSerializer
+    Serializer = New XmlSerializer(M_Internal.GetType)
 
-      Dim Serializer As XmlSerializer
-      Serializer = New XmlSerializer(M_Internal.GetType)
-
-      Using TextWriter As New System.IO.StreamWriter(XmlFileName)
-        Serializer.Serialize(TextWriter, M_Internal)
-        TextWriter.Close()
-      End Using
-
-    Catch ex As Exception
-      Throw
-    End Try
+    Using TextWriter As New System.IO.StreamWriter(XmlFileName)
+      Serializer.Serialize(TextWriter, M_Internal)
+    End Using
   End Sub
 
   ''' <summary>
@@ -559,7 +552,6 @@ Public Class SetupData
       Using fs As New System.IO.StreamReader(FileName)
         M_Internal = Nothing
         M_Internal = xs.Deserialize(fs)
-        fs.Close()
       End Using
       Return True
     Catch ex As Exception
