@@ -133,9 +133,9 @@ Public Class FieldsStructure
         ' The reader is closed only after all rows have been added.
         DBtmp.Close()
     End Sub
-    Private Function SeekItem(ByVal IndexToSeek As Integer) As FieldStructure
+    Private Function SeekItem(ByVal IDToSeek As Integer) As FieldStructure
         For Each i As FieldStructure In Me
-            If i.ID = IndexToSeek Then Return i
+            If i.ID = IDToSeek Then Return i
         Next
         Return Nothing
     End Function

@@ -2665,7 +2665,6 @@ Public Class Scale
         Dim RETRY As Integer = 10
         Dim tries As Integer
         Dim ver_comm As Dallaza.Instruments.CommCommandVer
-        tries = RETRY
         Dim ris As Boolean = False
         Dim timeout As Integer = 2000
         Dim base_baudrate As Integer
