@@ -355,7 +355,6 @@ Public Class ArchivesStructure
 
             Dim xmldoc As New Xml.XmlDocument
             xmldoc.XmlResolver = Nothing
-            Dim a As String = enc2.GetString(text1)
             Dim b As String = enc2.GetString(text1)
             Dim writer As New System.IO.StreamWriter(FFile, False, enc2)
             Try

@@ -113,8 +113,7 @@ Public Class Customer
 
     Public Property Name() As String
         Get
-            Dim mName As String = m_Name
-            Return mName
+            Return m_Name
         End Get
         Set(ByVal Value As String)
             m_Name = Value
@@ -123,8 +122,7 @@ Public Class Customer
 
     Public Property Address() As String
         Get
-            Dim mAddress As String = m_Address
-            Return mAddress
+            Return m_Address
         End Get
         Set(ByVal Value As String)
             m_Address = Value
@@ -133,8 +131,7 @@ Public Class Customer
 
     Public Property Location() As String
         Get
-            Dim mLocation As String = m_Location
-            Return mLocation
+            Return m_Location
         End Get
         Set(ByVal Value As String)
             m_Location = Value
@@ -143,8 +140,7 @@ Public Class Customer
 
     Public Property Country() As String
         Get
-            Dim mCountry As String = m_Country
-            Return mCountry
+            Return m_Country
         End Get
         Set(ByVal Value As String)
             m_Country = Value
@@ -153,8 +149,7 @@ Public Class Customer
 
     Public Property Email() As String
         Get
-            Dim mEmail As String = m_Email
-            Return mEmail
+            Return m_Email
         End Get
         Set(ByVal Value As String)
             m_Email = Value
@@ -163,8 +158,7 @@ Public Class Customer
 
     Public Property Web() As String
         Get
-            Dim mWeb As String = m_Web
-            Return mWeb
+            Return m_Web
         End Get
         Set(ByVal Value As String)
             m_Web = Value
@@ -173,8 +167,7 @@ Public Class Customer
 
     Public Property Phone() As String
         Get
-            Dim mPhone As String = m_Phone
-            Return mPhone
+            Return m_Phone
         End Get
         Set(ByVal Value As String)
             m_Phone = Value
@@ -183,8 +176,7 @@ Public Class Customer
 
     Public Property Notes() As String
         Get
-            Dim mNotes As String = m_Notes
-            Return mNotes
+            Return m_Notes
         End Get
         Set(ByVal Value As String)
             m_Notes = Value
@@ -194,8 +186,7 @@ Public Class Customer
 
     Public Property ID() As Integer
         Get
-            Dim mID As Integer = m_ID
-            Return mID
+            Return m_ID
         End Get
         Set(ByVal Value As Integer)
             m_ID = Value
@@ -466,27 +457,27 @@ Public Class Customer
     End Property
 
     Private Sub m_MenuNew_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim J As IBase = NewItem()
+        NewItem()
     End Sub
 
     Private Sub m_MenuEdit_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim J As Boolean = EditItem()
+        EditItem()
     End Sub
 
     Private Sub m_MenuCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim J As Boolean = CopyItem()
+        CopyItem()
     End Sub
 
     Private Sub m_MenuExport_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim J As Boolean = ExportItem()
+        ExportItem()
     End Sub
 
     Private Sub m_MenuImport_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim J As Boolean = ImportItem()
+        ImportItem()
     End Sub
 
     Private Sub m_MenuImportScale_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim J As Boolean = ImportScale()
+        ImportScale()
     End Sub
 
     Private Sub m_MenuUndelete_Click(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -521,7 +521,6 @@ Public Class Customers
     ''' file already at the chosen path is replaced.
     ''' </summary>
     Public Shared Function ExportItems(ByVal custs As Collection) As Boolean
-        Dim cust As Integer = custs.Count
         Dim OFD As New SaveFileDialog
         OFD.Title = FMain.Dictionary.GetText("TXT_CUSTOMER_EXPORT", DTXT_CUSTOMER_EXPORT)
         OFD.Filter = "MDB files (*.mdb)|*.mdb"

@@ -1336,8 +1336,7 @@ Public Class FScale
           Dim archive As String = child.InnerXml.Replace("<ARCS>", "<ARCS RELF='" & sc.Version.Version & "'>")
           'SALVATAGGIO FILE TEMP
           Dim Unic As New UnicodeEncoding
-          Dim outFile As String = xmlfileout
-          Dim ost As New StreamWriter(outFile, False, Unic)
+          Dim ost As New StreamWriter(xmlfileout, False, Unic)
           Dim doc1 As New XmlDocument With {.XmlResolver = Nothing, .InnerXml = archive}
           doc1.Save(ost)
           ost.Close()
