@@ -90,10 +90,9 @@ Public Class FItem
     End Property
 
     Private Sub txtIndex_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtIndex.KeyDown
-        ' Key codes 48–57 are the top-row digits and 96–105 the keypad digits; besides these, only
-        ' Back, Delete, Left and Right reach the box.
-        If CInt(e.KeyCode) < 48 OrElse CInt(e.KeyCode) > 57 Then
-            If CInt(e.KeyCode) < 96 OrElse CInt(e.KeyCode) > 105 Then
+        ' Only the top-row and keypad digits, Back, Delete, Left and Right reach the box.
+        If e.KeyCode < Keys.D0 OrElse e.KeyCode > Keys.D9 Then
+            If e.KeyCode < Keys.NumPad0 OrElse e.KeyCode > Keys.NumPad9 Then
                 If e.KeyCode <> Keys.Back AndAlso e.KeyCode <> Keys.Delete AndAlso e.KeyCode <> Keys.Left AndAlso e.KeyCode <> Keys.Right Then
                     e.SuppressKeyPress = True
                 End If
