@@ -438,7 +438,6 @@ Public Class FSetup
         ' lval is the value the setup had on entry. It is imported after the defaults so that
         ' stored values override them.
         Dim lval As String = TSetup.Value
-        Dim original_lval As String = TSetup.Value
         ' In default mode, loading the elements collects a default setup string. It is turned into
         ' a value of SetupFlashAreaSize below, before the original value is imported on top of it.
         SetupElement.SetDefault = True
@@ -484,7 +483,7 @@ Public Class FSetup
         Else
             ' In store-only mode no elements are built, so the original value is restored as it
             ' was.
-            TSetup.Value = original_lval
+            TSetup.Value = lval
         End If
 
         m_OrigSetup = TSetup.Value
@@ -602,13 +601,13 @@ Public Class FSetup
 
     Private Function ReadSetup() As Boolean
         Dim portbak As Dallaza.Communication.SerialPort
-        Dim ToClose As Boolean
+        Dim WasOpen As Boolean
         Dim ret As Boolean
         Dim exit_loop As Integer = 0
         portbak = m_SerialPort
-        ' ToClose holds whether the port was already open; the port is closed at the end only if
+        ' WasOpen holds whether the port was already open; the port is closed at the end only if
         ' this method opened it.
-        ToClose = m_SerialPort.IsOpen
+        WasOpen = m_SerialPort.IsOpen
         If Not portbak.IsOpen Then portbak.Open()
         If portbak.IsOpen Then
 
@@ -646,7 +645,7 @@ Public Class FSetup
             Loop While exit_loop > 0
 
         End If
-        If ToClose = False Then portbak.Close()
+        If WasOpen = False Then portbak.Close()
         Return ret
     End Function
 
@@ -1985,10 +1984,10 @@ Public Class FSetup
                 If TypeOf c Is UFieldSetup Then
                     Dim UF As UFieldSetup = DirectCast(c, UFieldSetup)
                     ' A field is marked when the scale is legal and the field is either forced by
-                    ' its OIML state, or has the default state, lies in area 0 and sits below the
+                    ' its OIML state, or has the default state, lies in the flash area and sits below the
                     ' write address.
                     If legal_scale AndAlso _
-                       ((CInt(UF.Element.AreaLocation) = 0 AndAlso _
+                       ((UF.Element.AreaLocation = SetupElements.SETUP_AREA_LOCATION.SETUP_FLASH AndAlso _
                         UF.Element.Location < AddressWriteSetup AndAlso _
                         UF.Element.Oiml = SetupElement.OIML_STATE.OIML_DEFAULT) _
                         Or UF.Element.Oiml = SetupElement.OIML_STATE.OIML_TRUE) Then
@@ -2304,8 +2303,8 @@ Public Class FSetup
             Dim scan As New ScanPort
             If scan.Verify_Port(TSetup.Scale.Version, True, True, False) Then
                 m_SerialPort = scan.FoundSerialPort
-                Dim WasClosing As Boolean = m_SerialPort.IsOpen
-                If WasClosing = False Then
+                Dim WasOpen As Boolean = m_SerialPort.IsOpen
+                If WasOpen = False Then
                     m_SerialPort.Open()
                 End If
                 If m_SerialPort.IsOpen Then
@@ -2334,7 +2333,7 @@ Public Class FSetup
 
                 End If
                 ' The port is closed only if this method opened it.
-                If WasClosing = False Then
+                If WasOpen = False Then
                     m_SerialPort.Close()
                 End If
             End If
