@@ -725,16 +725,16 @@ Public Class FXMLs
                                         whynot = "Wrong RELF element of VERSION section"
                                         Exit For
                                     Else
-                                        Dim relf_hw_id As String
+                                        Dim relf_name As String
                                         Dim relf_release As String
                                         ' Characters 10-17 (the space-padded name, trimmed)
                                         ' followed by characters 4-9 (the release) must rebuild
                                         ' vers. Example: the form defaults give RELF
                                         ' "0101000000NNNNNNNNXX00011056", so vers must be
                                         ' "NNNNNNNN000000".
-                                        relf_hw_id = relf.Substring(10, 8)
+                                        relf_name = relf.Substring(10, 8)
                                         relf_release = relf.Substring(4, 6)
-                                        If vers <> relf_hw_id.Trim & relf_release Then
+                                        If vers <> relf_name.Trim & relf_release Then
                                             ok = XML_STATUS.XML_STATUS_WRONG
                                             whynot = "Wrong RELF element of VERSION section"
                                             Exit For
@@ -1315,8 +1315,7 @@ Public Class FXMLs
             mXmlOk = XML_STATUS.XML_STATUS_WARNING
 
         End If
-        ' Subitem 3 is XML_SUBITEM_WHYNOT.
-        Me.lblWhynot.Text = item.SubItems(3).Text
+        Me.lblWhynot.Text = item.SubItems(XML_SUBITEMS.XML_SUBITEM_WHYNOT).Text
         Me.mValid = True
         Me.picXmlOk.Invalidate()
     End Sub
@@ -1535,7 +1534,7 @@ Public Class FXMLs
             attr.Value = new_vers
             Me.mXmlVers.RemoveAttribute("ver")
             Me.mXmlVers.Attributes.Append(attr)
-            Me.lstXMLs.SelectedItems(0).SubItems(2).Text = new_vers
+            Me.lstXMLs.SelectedItems(0).SubItems(XML_SUBITEMS.XML_SUBITEM_VERS).Text = new_vers
             mXmlModified = True
             Me.btnSave.Enabled = True
         End If
@@ -1908,7 +1907,7 @@ Public Class FXMLs
                 ' two characters long. Example: "ABC123IT.xml" gives "ABC123", then "ABC123IT" for
                 ' one language or "ABC123XX" for several.
                 vers_info = aft.Substring(0, aft.Length - 4)
-                Dim found_non_num As Boolean = False
+                Dim multi_language As Boolean = False
                 ' A name without any digit is trimmed to an empty string.
                 While vers_info <> "" AndAlso Not IsNumeric(vers_info.Substring(vers_info.Length - 1, 1))
                     vers_info = vers_info.Substring(0, vers_info.Length - 1)
@@ -1920,11 +1919,11 @@ Public Class FXMLs
                         ' That gives the XX suffix, XX in the RELF language field, and keeps the
                         ' stored language list.
                         If old_languages(i) <> mScaleLanguageID.ToUpper(System.Globalization.CultureInfo.InvariantCulture) Then
-                            found_non_num = True
+                            multi_language = True
                             Exit For
                         End If
                     Next
-                    If found_non_num Then
+                    If multi_language Then
                         vers_info = vers_info & "XX"
                     Else
                         vers_info = vers_info & mScaleLanguageID
@@ -1947,7 +1946,7 @@ Public Class FXMLs
                 Dim relf_node As System.Xml.XmlNode
                 relf_node = mXmlDoc.CreateElement("RELF")
                 Dim relf_info As String = scale.Version.ay.Substring(0, scale.Version.ay.Length - 4)
-                If found_non_num Then
+                If multi_language Then
                     ' Characters 18-19 are the language field of the 28-character RELF layout; XX
                     ' there matches the XX suffix of ver.
                     relf_info = relf_info.Substring(0, 18) & "XX" & relf_info.Substring(20)
@@ -1957,7 +1956,7 @@ Public Class FXMLs
                 Dim languages_node As System.Xml.XmlNode
                 languages_node = mXmlDoc.CreateElement("LANGUAGES")
                 Dim all_languages As String = ""
-                If found_non_num Then
+                If multi_language Then
                     Dim i As Integer
                     For i = 0 To old_languages.Length - 1
                         all_languages &= old_languages(i)
@@ -2080,7 +2079,7 @@ Public Class FXMLs
                 End If
 
                 ' A row is always selected here, because both branches above select one.
-                Me.lstXMLs.SelectedItems(0).SubItems(2).Text = vers_info
+                Me.lstXMLs.SelectedItems(0).SubItems(XML_SUBITEMS.XML_SUBITEM_VERS).Text = vers_info
 
                 Dim sec As System.Xml.XmlNode
                 Dim item As System.Windows.Forms.ListViewItem
@@ -2416,7 +2415,7 @@ Public Class FXMLs
                 xml_set.InnerXml = new_set.InnerXml
             End If
             ' The list column changes at once; the file changes only on Save.
-            Me.lstXMLs.SelectedItems(0).SubItems(1).Text = new_xmlver
+            Me.lstXMLs.SelectedItems(0).SubItems(XML_SUBITEMS.XML_SUBITEM_XMLVER).Text = new_xmlver
             mXmlModified = True
             Me.btnSave.Enabled = True
         End If
