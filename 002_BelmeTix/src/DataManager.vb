@@ -39,16 +39,16 @@ Public Class DataManager
     ''' </summary>
     Public Sub New()
         MyBase.New()
-        Dim messages As New Configuration
+        Dim conf As New Configuration
         'This call is required by the Component Designer.
         InitializeComponent()
         'Add any initialization after the InitializeComponent() call
         'Connessione al DB
-        messages = Configuration.DeSerializeConfiguration()
+        conf = Configuration.DeSerializeConfiguration()
         ' This must come after InitializeComponent, because the ConnectionString setter writes
         ' to DBConnection. The string comes from the configuration indexer keyed by
         ' UseJetOleDbProvider.
-        Me.ConnectionString = messages(DataManager.UseJetOleDbProvider)
+        Me.ConnectionString = conf(DataManager.UseJetOleDbProvider)
         cnn = New OleDbConnection(Me.ConnectionString)
         Try
             cnn.Open()
@@ -67,9 +67,9 @@ Public Class DataManager
     Public Sub New(ByVal dblocation As String)
         MyBase.New()
         InitializeComponent()
-        Dim messages As New Configuration
-        messages.DatabasePath = dblocation
-        Dim connString As String = messages(True)
+        Dim conf As New Configuration
+        conf.DatabasePath = dblocation
+        Dim connString As String = conf(True)
         Me.ConnectionString = connString
         cnn = New OleDbConnection(connString)
         cnn.Open()
@@ -108,9 +108,9 @@ Public Class DataManager
         Dim rdr As OleDbDataReader = Nothing
         DBErrorMessage = ""
         Try
-            Dim messages As Configuration = Configuration.DeSerializeConfiguration()
-            messages.InsertLog(cmdText, True)
-            messages.InsertLog(vbNewLine, True)
+            Dim conf As Configuration = Configuration.DeSerializeConfiguration()
+            conf.InsertLog(cmdText, True)
+            conf.InsertLog(vbNewLine, True)
         Catch ex As Exception
 
         End Try
@@ -170,9 +170,9 @@ Public Class DataManager
         Dim affctrow As Integer
         DBErrorMessage = ""
         Try
-            Dim messages As Configuration = Configuration.DeSerializeConfiguration()
-            messages.InsertLog(cmdText, True)
-            messages.InsertLog(vbNewLine, True)
+            Dim conf As Configuration = Configuration.DeSerializeConfiguration()
+            conf.InsertLog(cmdText, True)
+            conf.InsertLog(vbNewLine, True)
         Catch ex As Exception
 
         End Try
@@ -224,9 +224,9 @@ Public Class DataManager
         DBErrorMessage = ""
 
         Try
-            Dim messages As Configuration = Configuration.DeSerializeConfiguration()
-            messages.InsertLog(cmdText, True)
-            messages.InsertLog(vbNewLine, True)
+            Dim conf As Configuration = Configuration.DeSerializeConfiguration()
+            conf.InsertLog(cmdText, True)
+            conf.InsertLog(vbNewLine, True)
         Catch ex As Exception
 
         End Try
