@@ -2220,12 +2220,12 @@ Public Class PrintVector
         Next
         If r Then
             nformats = Nothing
-            Dim ofq As Integer = 0
+            Dim count As Integer = 0
             For i As Integer = 1 To arrcontrol.Length - 1
                 If arrcontrol(i) = 1 Then
-                    ReDim Preserve nformats(ofq)
-                    nformats(ofq) = i
-                    ofq += 1
+                    ReDim Preserve nformats(count)
+                    nformats(count) = i
+                    count += 1
                 End If
             Next
 

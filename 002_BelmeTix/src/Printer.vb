@@ -1706,12 +1706,12 @@ Partial Public Class Printer
     Public Shared Function GetPrinters() As String()
         Dim printernames() As String = Nothing
         Dim nprinters As Integer = 0
-        Dim prands As String = Application.StartupPath + "\Printer"
-        Dim filesrands() As String = Nothing
-        If Directory.Exists(prands) = True Then
-            filesrands = Directory.GetFiles(prands)
-            If Not filesrands Is Nothing AndAlso filesrands.Length > 0 Then
-                For Each prfile As String In filesrands
+        Dim printer_path As String = Application.StartupPath + "\Printer"
+        Dim printer_files() As String = Nothing
+        If Directory.Exists(printer_path) = True Then
+            printer_files = Directory.GetFiles(printer_path)
+            If Not printer_files Is Nothing AndAlso printer_files.Length > 0 Then
+                For Each prfile As String In printer_files
                     Dim strarr() As String = prfile.Split(New String() {"\", "/"}, StringSplitOptions.RemoveEmptyEntries)
                     Dim onlyname As String = strarr(strarr.Length - 1)
                     onlyname = onlyname.ToUpper(CultureInfo.InvariantCulture)

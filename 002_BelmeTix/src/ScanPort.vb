@@ -130,21 +130,21 @@ Public Class ScanPort
         Return port_ok
     End Function
     Public Function Verify_Port(Optional ByVal SkipScan As Boolean = False, Optional ByVal ask_relf As Boolean = False) As Boolean
-        Dim page As SerialPort = FMain.CommunicationPort
+        Dim port As SerialPort = FMain.CommunicationPort
         ' Records whether the shared port was already open before probing it.
-        Me.WasOpen = page.IsOpen
+        Me.WasOpen = port.IsOpen
         Try
             If (ask_relf) Then
                 Dim _version As New Version
-                _version.Read(page)
+                _version.Read(port)
             End If
 
-            Dim MachineResponse As ResponseLevel = TestPort(page)
+            Dim MachineResponse As ResponseLevel = TestPort(port)
             ' With SkipScan there is no AutoScan, so instead there is one retry at 9600 baud,
             ' unless the port locks its baud rate.
-            If (MachineResponse = ResponseLevel.NONE And SkipScan) AndAlso Not page.Port232.LockBaudRate Then
-                page.SetBaudRate(9600)
-                MachineResponse = TestPort(page)
+            If (MachineResponse = ResponseLevel.NONE And SkipScan) AndAlso Not port.Port232.LockBaudRate Then
+                port.SetBaudRate(9600)
+                MachineResponse = TestPort(port)
             End If
             Select Case MachineResponse
                 Case ScanPort.ResponseLevel.NONE

@@ -674,16 +674,16 @@ Public Class Table
             End If
             If MessageBox.Show(msgstr, Product.ProductName, _
                             MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                Dim rephasesomethingchanged As Boolean = False
+                Dim somethingchanged As Boolean = False
                 For i As Integer = 0 To referencedrecord.Length - 1
                     ' Records with no references that are not already NULL are cleared, and only
                     ' then saved.
                     If referencedrecord(i) = 0 AndAlso Records.Item(i).Value <> "NULL" Then
                         Records.Item(i).Value = "NULL"
-                        rephasesomethingchanged = True
+                        somethingchanged = True
                     End If
                 Next
-                If rephasesomethingchanged Then
+                If somethingchanged Then
                     Save()
                     RaiseEvent OnReceiveTable(0)
                 End If

@@ -611,11 +611,11 @@ Partial Public Class UData
             change_term = True
           Else
             Dim Mess As String = String.Format(mDictionary.GetText("TXT_ASK_CHANGE_PRNTERM", DTXT_ASK_CHANGE_PRNTERM), _pv.Number.ToString, _pv.Term, pFormat.Term)
-            Dim such As String = mDictionary.GetText("TXT_YES", DTXT_YES)
-            Dim su As String = mDictionary.GetText("TXT_YES_ALL", DTXT_YES_ALL)
-            Dim non As String = mDictionary.GetText("TXT_NO", DTXT_NO)
-            Dim no As String = mDictionary.GetText("TXT_NO_ALL", DTXT_NO_ALL)
-            Dim ask As New FAsk(Mess, such, su, non, no)
+            Dim yes_text As String = mDictionary.GetText("TXT_YES", DTXT_YES)
+            Dim yes_all_text As String = mDictionary.GetText("TXT_YES_ALL", DTXT_YES_ALL)
+            Dim no_text As String = mDictionary.GetText("TXT_NO", DTXT_NO)
+            Dim no_all_text As String = mDictionary.GetText("TXT_NO_ALL", DTXT_NO_ALL)
+            Dim ask As New FAsk(Mess, yes_text, yes_all_text, no_text, no_all_text)
             ask.ShowDialog()
             ' Clicked follows the order of the button texts: 1 yes, 2 yes to all, 3 no, 4 no to
             ' all.

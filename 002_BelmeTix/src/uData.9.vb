@@ -530,24 +530,24 @@ Partial Public Class UData
       siz.Width += PREVIEW_UNIT_SIZE
       siz.Height += PREVIEW_UNIT_SIZE
       Dim ratio As Double = 1
-      Dim booklet As Integer = CInt(siz.Width * ratio)
-      Dim tall As Integer = CInt(siz.Height * ratio)
-      Dim leftl As Integer = CInt(35 * ratio)
+      Dim previewWidth As Integer = CInt(siz.Width * ratio)
+      Dim previewHeight As Integer = CInt(siz.Height * ratio)
+      Dim leftOffset As Integer = CInt(35 * ratio)
       ' No bitmap is made for a zero size, and the previous preview stays in place.
-      If booklet > 0 AndAlso tall > 0 Then
-        Dim bmp As New Bitmap(booklet, tall)
+      If previewWidth > 0 AndAlso previewHeight > 0 Then
+        Dim bmp As New Bitmap(previewWidth, previewHeight)
         Dim g As Graphics = Graphics.FromImage(bmp)
         g.ScaleTransform(ratio, ratio)
-        mprinter.Preview(g, leftl)
+        mprinter.Preview(g, leftOffset)
         g.Dispose()
         mValid = True
         If mBitmap IsNot Nothing Then
           mBitmap.Dispose()
         End If
         mBitmap = bmp
-        picPreview.Size = New Size(booklet, tall)
-        If booklet <= scPrint.Width Then
-          picPreview.Left = (scPrint.Width - booklet) \ 2
+        picPreview.Size = New Size(previewWidth, previewHeight)
+        If previewWidth <= scPrint.Width Then
+          picPreview.Left = (scPrint.Width - previewWidth) \ 2
         Else
           picPreview.Left = 0
         End If
