@@ -2077,7 +2077,7 @@ Public Class Scale
     Public Function BasicVersion() As Integer
         If m_BasicVersion >= 0 Then Return m_BasicVersion
 
-        m_BasicVersion = 100
+        m_BasicVersion = Basic.BASIC_DEFAULT_VERSION
 
         Dim setup As New Setup(Me)
         Dim xmlFileSetup As String = setup.XmlSetupFile
@@ -2103,7 +2103,7 @@ Public Class Scale
                             ' TryParse writes 0 into the field on failure, so the default 100 has
                             ' to be put back.
                             If Integer.TryParse(n.InnerText, m_BasicVersion) = False Then
-                                m_BasicVersion = 100
+                                m_BasicVersion = Basic.BASIC_DEFAULT_VERSION
                             End If
 
                             Exit For
@@ -2122,7 +2122,7 @@ Public Class Scale
     Public Function TokensVersion() As Integer
         If m_TokensVersion >= 0 Then Return m_TokensVersion
 
-        m_TokensVersion = 100
+        m_TokensVersion = Token.TOKENS_DEFAULT_VERSION
 
         Dim setup As New Setup(Me)
         Dim xmlFileSetup As String = setup.XmlSetupFile
@@ -2146,7 +2146,7 @@ Public Class Scale
                     For Each n As Xml.XmlNode In element.ChildNodes
                         If n.Name.ToUpper(Globalization.CultureInfo.InvariantCulture) = "TOKENS" Then
                             If Integer.TryParse(n.InnerText, m_TokensVersion) = False Then
-                                m_TokensVersion = 100
+                                m_TokensVersion = Token.TOKENS_DEFAULT_VERSION
                             End If
 
                             Exit For

@@ -255,13 +255,13 @@ Partial Public Class UData
 
     Private Sub StopRefreshRTf()
         RTFData.SuspendLayout()
-        SendMessage(RTFData.Handle, 11, IntPtr.Zero, IntPtr.Zero)
+        SendMessage(RTFData.Handle, WM_SETREDRAW, IntPtr.Zero, IntPtr.Zero)
     End Sub
 
     Private Sub StartRefreshRtf()
         RTFData.ResumeLayout()
         Dim wpParam = New IntPtr(1)
-        SendMessage(RTFData.Handle, 11, wpParam, IntPtr.Zero)
+        SendMessage(RTFData.Handle, WM_SETREDRAW, wpParam, IntPtr.Zero)
         RTFData.Refresh()
     End Sub
 

@@ -28,7 +28,7 @@ Partial Public Class UData
             Dim basic_version As Integer = sc.BasicVersion()
             ' Versions up to 100 always use Basic.xml. A higher one, say 205, uses
             ' Basic\Basic205.xml when that file exists and falls back to Basic.xml otherwise.
-            If basic_version > 100 Then
+            If basic_version > Basic.BASIC_DEFAULT_VERSION Then
                 Dim basic_file As String = Application.StartupPath & "\" & String.Format("Basic\Basic{0}.xml", basic_version)
                 If IO.File.Exists(basic_file) Then file_path = basic_file
             End If
@@ -236,7 +236,7 @@ Partial Public Class UData
             Dim tokens As Integer = sc.TokensVersion()
             ' Versions up to 100 always use Tokens.xml; a higher one uses Tokens{n}.xml when
             ' present.
-            If tokens > 100 Then
+            If tokens > Token.TOKENS_DEFAULT_VERSION Then
                 Dim tokens_file As String = Application.StartupPath & "\" & String.Format("Tokens\Tokens{0}.xml", tokens)
                 If IO.File.Exists(tokens_file) Then file_path = tokens_file
             End If

@@ -140,7 +140,7 @@ Partial Public Class UData
 
 			' The version is stored as major*100+minor, so 215 shows "2.15" and 105 shows "1.05".
 			' Values of 100 or less hide both labels.
-			If nVersion > 100 Then
+			If nVersion > Basic.BASIC_DEFAULT_VERSION Then
 				lblBasicVersion.Visible = True
 				lblBasicVersion.Text = FMain.Dictionary.GetText("TXT_BASIC_VERSION", DTXT_BASIC_VERSION) & ": " & (nVersion \ 100).ToString & "." & (nVersion Mod 100).ToString("00")
 				lblIncompatible.Visible = True

@@ -532,7 +532,7 @@ Partial Public Class UData
       Dim ratio As Double = 1
       Dim previewWidth As Integer = CInt(siz.Width * ratio)
       Dim previewHeight As Integer = CInt(siz.Height * ratio)
-      Dim leftOffset As Integer = CInt(35 * ratio)
+      Dim leftOffset As Integer = CInt(PREVIEW_UNIT_SIZE * ratio)
       ' No bitmap is made for a zero size, and the previous preview stays in place.
       If previewWidth > 0 AndAlso previewHeight > 0 Then
         Dim bmp As New Bitmap(previewWidth, previewHeight)
