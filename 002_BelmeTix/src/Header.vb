@@ -59,7 +59,7 @@ Public Class Header
 	End Property
 	Public Property ID As Integer 
 		Get
-			Return CType(m_ID, Integer)
+			Return m_ID
 		End Get
 		Set (Value As Integer)
 			m_ID = Value
@@ -147,7 +147,7 @@ Public Class Header
 
     Public Property Scale As Scale
         Get
-            Return CType(m_Scale, Scale)
+            Return m_Scale
         End Get
         Set
             m_Scale = Value
@@ -323,7 +323,7 @@ Public Class Header
 
         For i As Integer = 0 To txt.Length - 2
             Dim v As Integer = AscW(txt(i))
-            If v < CInt(&H20) Then
+            If v < &H20 Then
                 rt &= "@[" & v.ToString & "]"
             Else
                 rt &= CStr(txt(i))

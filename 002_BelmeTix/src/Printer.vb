@@ -650,7 +650,7 @@ Partial Public Class Printer
                         Dim realenc As Encoding = Encoding.GetEncoding(CInt(codepage))
                         Dim uenc As New UnicodeEncoding()
                         Dim encbytes As Byte() = uenc.GetBytes(translated)
-                        Dim convbytes As Byte() = Encoding.Convert(CType(uenc, Encoding), realenc, encbytes)
+                        Dim convbytes As Byte() = Encoding.Convert(uenc, realenc, encbytes)
                         Dim i As Integer
                         Dim realtxt As String = ""
                         For i = 0 To convbytes.Length - 1
@@ -700,7 +700,7 @@ Partial Public Class Printer
         Dim realenc As Encoding = Encoding.GetEncoding(codepage)
         Dim uenc As New UnicodeEncoding()
         Dim encbytes As Byte() = uenc.GetBytes(txt)
-        Dim convbytes As Byte() = Encoding.Convert(CType(uenc, Encoding), realenc, encbytes)
+        Dim convbytes As Byte() = Encoding.Convert(uenc, realenc, encbytes)
         Dim i As Integer
         Dim realtxt As String = ""
         For i = 0 To convbytes.Length - 1
@@ -723,7 +723,7 @@ Partial Public Class Printer
         Dim realenc As Encoding = Encoding.GetEncoding(codepage)
         Dim uenc As New UnicodeEncoding()
         Dim encbytes As Byte() = uenc.GetBytes(txt)
-        Dim convbytes As Byte() = Encoding.Convert(CType(uenc, Encoding), realenc, encbytes)
+        Dim convbytes As Byte() = Encoding.Convert(uenc, realenc, encbytes)
         Return realenc.GetString(convbytes)
     End Function
 
@@ -822,7 +822,7 @@ Partial Public Class Printer
                         nbyte += 1
                     End If
                 Next
-                Dim convbytes As Byte() = Encoding.Convert(enc, CType(uenc, Encoding), encbytes)
+                Dim convbytes As Byte() = Encoding.Convert(enc, uenc, encbytes)
                 view = uenc.GetString(convbytes)
                 If enc.IsSingleByte = False AndAlso value.Length = 1 AndAlso AscW(view) = mLeadByte Then
                     view = "?"

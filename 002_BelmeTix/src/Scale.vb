@@ -727,7 +727,7 @@ Public Class Scale
             clg_version = clg_version.Substring(0, 8) & clg_version.Substring(10, 8)
             scl_version = scl_version.Substring(0, 8) & scl_version.Substring(10, 8)
             If clg_version = scl_version Then
-                Dim serial_command As New Dallaza.Instruments.CommCommandSerialNumber(CType(SerialPort, Dallaza.Communication.CommPort))
+                Dim serial_command As New Dallaza.Instruments.CommCommandSerialNumber(SerialPort)
                 serial_command.Start(1000)
                 Do While (serial_command.Done = False)
                     System.Threading.Thread.Sleep(100)

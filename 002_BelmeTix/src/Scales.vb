@@ -21,7 +21,7 @@ Public Class Scales
     Public Function SeekItem(ByVal IDToSeek As Integer) As Scale
         For Each S As Scale In InnerList
             If S.ID = IDToSeek Then
-                Return CType(S, Scale)
+                Return S
             End If
         Next
         Return Nothing

@@ -1700,7 +1700,7 @@ handle_frame:
                                             ' ignored, so the node text is kept. An unknown
                                             ' description falls back to the first option and
                                             ' sets NotFoundValue.
-                                            Dim att_descr As Xml.XmlAttribute = CType(newnode.Attributes("description"), Xml.XmlAttribute)
+                                            Dim att_descr As Xml.XmlAttribute = newnode.Attributes("description")
                                             Dim found_value As String = ""
                                             'new criteria - no description - set the minimum value
                                             Dim firstvalue As String = ""

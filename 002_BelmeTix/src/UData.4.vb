@@ -26,7 +26,7 @@ Partial Public Class UData
     ''' Equal red, green and blue components give a light grey, distinct from the white enabled
     ''' colour.
     ''' </summary>
-    Private RTFBACKCOLOR_DISABLED As Color = System.Drawing.Color.FromArgb(CType(235, Byte), CType(235, Byte), CType(235, Byte))
+    Private RTFBACKCOLOR_DISABLED As Color = System.Drawing.Color.FromArgb(235, 235, 235)
 #End Region
 
 #Region "Private Fields"

@@ -313,12 +313,12 @@ Partial Public Class UData
           If p Mod 5 = 0 Then
             ' With a height of 30, every fifth column gets a tick from 20 to 30 and a label in a
             ' 15-unit font. Other ticks run from 24 to 30.
-            g.DrawLine(Pens.Black, CSng(f), CSng(picRuler.Height * 2 \ 3), CSng(f), CSng(picRuler.Height))
+            g.DrawLine(Pens.Black, f, CSng(picRuler.Height * 2 \ 3), f, CSng(picRuler.Height))
             Dim str As String = p.ToString
             Dim SizeText As SizeF = g.MeasureString(str, spFont)
-            g.DrawString(p.ToString, spFont, Brushes.Black, CSng(f) - SizeText.Width / 2, 0)
+            g.DrawString(p.ToString, spFont, Brushes.Black, f - SizeText.Width / 2, 0)
           Else
-            g.DrawLine(Pens.Black, CSng(f), CSng(picRuler.Height * 4 \ 5), CSng(f), CSng(picRuler.Height))
+            g.DrawLine(Pens.Black, f, CSng(picRuler.Height * 4 \ 5), f, CSng(picRuler.Height))
           End If
         End If
         f += cw

@@ -403,7 +403,7 @@ Public Class XMLVersionFile
     ''' </summary>
     Public Function MajorVersion() As Integer
         Dim major As Integer = 0
-        Dim arr() As String = mVersion.Split(CType(".", Char))
+        Dim arr() As String = mVersion.Split("."c)
         If arr IsNot Nothing AndAlso arr.Length = 3 Then
             If Not Integer.TryParse(arr(0), major) Then
                 major = 0
@@ -414,7 +414,7 @@ Public Class XMLVersionFile
 
     Public Function MinorVersion() As Integer
         Dim minor As Integer = 0
-        Dim arr() As String = mVersion.Split(CType(".", Char))
+        Dim arr() As String = mVersion.Split("."c)
         If arr IsNot Nothing AndAlso arr.Length = 3 Then
             If Not Integer.TryParse(arr(1), minor) Then
                 minor = 0
@@ -425,7 +425,7 @@ Public Class XMLVersionFile
 
     Public Function SubVersion() As Integer
         Dim sub_version As Integer = 0
-        Dim arr() As String = mVersion.Split(CType(".", Char))
+        Dim arr() As String = mVersion.Split("."c)
         If arr IsNot Nothing AndAlso arr.Length = 3 Then
             If Not Integer.TryParse(arr(2), sub_version) Then
                 sub_version = 0
