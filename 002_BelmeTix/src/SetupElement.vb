@@ -150,7 +150,6 @@ Public Class SetupElement
         Catch ex As Exception
             ' Errors are swallowed. A reference with no registered fragment keeps the original
             ' node.
-            Dim cakk As String = ex.Message
         End Try
 
         Return aNode

@@ -495,7 +495,6 @@ Partial Public Class UData
                     Else
                         ManageScite(False, False, True)
                         CreateRuler()
-                        Dim iTable As PrintVector = DirectCast(mSelectedObject, PrintVector)
 
                         ' Only one formatting applies, in this order: special characters, then
                         ' macro highlighting, then plain text. mOriginalRtfText holds the text

@@ -141,18 +141,16 @@ Public Class UTable
 
         For Each t_Macro As Macro In mScale.Macros
 
-            Dim m As Macro = t_Macro
-
             ' Matching is case-insensitive with invariant casing, and an empty search lists every
             ' macro. search_text must not be Nothing.
-            If InStr(m.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture), _
+            If InStr(t_Macro.Name.ToUpper(System.Globalization.CultureInfo.InvariantCulture), _
                     search_text.ToUpper(System.Globalization.CultureInfo.InvariantCulture)) > 0 _
                     OrElse search_text = "" Then
 
                 ' add
-                Dim item As ListViewItem = lstPreview.Items.Add(m.ID.ToString)
-                item.SubItems.Add(m.Name)
-                item.SubItems.Add(m.Preview)
+                Dim item As ListViewItem = lstPreview.Items.Add(t_Macro.ID.ToString)
+                item.SubItems.Add(t_Macro.Name)
+                item.SubItems.Add(t_Macro.Preview)
 
             End If
 

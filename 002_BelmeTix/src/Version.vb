@@ -152,8 +152,7 @@ Public Class Version
 
     Public Property Hardware_Version() As String
         Get
-            Dim temp As String = m_Hardware_Version
-            Return temp
+            Return m_Hardware_Version
         End Get
         Set(ByVal Value As String)
             Me.m_Hardware_Version = Value
@@ -162,8 +161,7 @@ Public Class Version
 
     Public Property Legal_Version() As String
         Get
-            Dim temp As String = m_Legal_Version
-            Return temp
+            Return m_Legal_Version
         End Get
         Set(ByVal Value As String)
             Me.m_Legal_Version = Value
@@ -172,8 +170,7 @@ Public Class Version
 
     Public Property Firmware_Release() As String
         Get
-            Dim temp As String = m_Firmware_Release
-            Return temp
+            Return m_Firmware_Release
         End Get
         Set(ByVal Value As String)
             Me.m_Firmware_Release = Value
@@ -182,8 +179,7 @@ Public Class Version
 
     Public Property Firmware_SubRelease() As String
         Get
-            Dim temp As String = m_Firmware_SubRelease
-            Return temp
+            Return m_Firmware_SubRelease
         End Get
         Set(ByVal Value As String)
             Me.m_Firmware_SubRelease = Value
@@ -202,8 +198,7 @@ Public Class Version
 
     Public Property Firmware_BugRelease() As String
         Get
-            Dim temp As String = m_Firmware_BugRelease
-            Return temp
+            Return m_Firmware_BugRelease
         End Get
         Set(ByVal Value As String)
             Me.m_Firmware_BugRelease = Value
@@ -212,8 +207,7 @@ Public Class Version
 
     Public Property Firmware_Name() As String
         Get
-            Dim temp As String = m_Firmware_Name
-            Return temp
+            Return m_Firmware_Name
         End Get
         Set(ByVal Value As String)
             Me.m_Firmware_Name = Value
@@ -222,8 +216,7 @@ Public Class Version
         
     Public Property Language() As String
         Get
-            Dim temp As String = m_Language
-            Return temp
+            Return m_Language
         End Get
         Set(ByVal Value As String)
             Me.m_Language = Value
@@ -232,8 +225,7 @@ Public Class Version
 
     Public Property Key_Level() As String
         Get
-            Dim temp As String = m_Key_Level
-            Return temp
+            Return m_Key_Level
         End Get
         Set(ByVal Value As String)
             Me.m_Key_Level = Value
@@ -242,8 +234,7 @@ Public Class Version
 
     Public Property Key_Option() As String
         Get
-            Dim temp As String = m_Key_Option
-            Return temp
+            Return m_Key_Option
         End Get
         Set(ByVal Value As String)
             Me.m_Key_Option = Value
@@ -252,8 +243,7 @@ Public Class Version
 
     Public Property Pic_Level() As String
         Get
-            Dim temp As String = m_Pic_Level
-            Return temp
+            Return m_Pic_Level
         End Get
         Set(ByVal Value As String)
             Me.m_Pic_Level = Value
@@ -262,8 +252,7 @@ Public Class Version
 
     Public Property Pic_Option() As String
         Get
-            Dim temp As String = m_Pic_Option
-            Return temp
+            Return m_Pic_Option
         End Get
         Set(ByVal Value As String)
             Me.m_Pic_Option = Value
@@ -272,8 +261,7 @@ Public Class Version
 
     Public Property COM_Data() As String
         Get
-            Dim temp As String = m_Com_Data
-            Return temp
+            Return m_Com_Data
         End Get
         Set(ByVal Value As String)
             Me.m_Com_Data = Value
@@ -342,8 +330,7 @@ Public Class Version
         ' Concatenates the three two-digit fields, so "01", "02", "03" gives Val("010203") =
         ' 10203, and m_Relf must use the same six-digit form. Val reads up to the first
         ' non-numeric character and yields 0 for "".
-        Dim ret As Boolean = Val(Me.m_Firmware_Release & Me.m_Firmware_SubRelease & Me.m_Firmware_BugRelease) >= (Val(m_Relf))
-        Return ret
+        Return Val(Me.m_Firmware_Release & Me.m_Firmware_SubRelease & Me.m_Firmware_BugRelease) >= (Val(m_Relf))
     End Function
 
     Public Shared Function DeSerializeVersion() As Version

@@ -170,7 +170,6 @@ Partial Public Class UData
   ''' is, without that CR removal. With no terminator, LFs are simply dropped.
   ''' </summary>
   Function ConvertRtf(Optional toconvert As String = Nothing) As String
-    Dim res As String
     Dim test As String
     If SciEditor.Visible Then
       test = SciEditor.Text
@@ -181,9 +180,7 @@ Partial Public Class UData
     If toconvert IsNot Nothing Then
       test = toconvert
     End If
-    res = test.Replace(vbLf, GetTerminator())
-
-    Return res
+    Return test.Replace(vbLf, GetTerminator())
   End Function
 #End Region
 
