@@ -133,8 +133,8 @@ Public Class Dictionary
                 End Try
                 ' Re-decodes those bytes from the catalog's Windows code page into UTF-16, so
                 ' the text shows in that language's script.
-                Dim bytesUTF8 As Byte() = Encoding.Convert(cp1, cpUTF16, bytesCp)
-                Dim utf16 As String = cpUTF16.GetString(bytesUTF8)
+                Dim bytesUTF16 As Byte() = Encoding.Convert(cp1, cpUTF16, bytesCp)
+                Dim utf16 As String = cpUTF16.GetString(bytesUTF16)
                 temp = utf16
             End If
             ' "||" separates pieces and a single "|" inside a piece becomes a line break.
