@@ -71,10 +71,10 @@ Public Class Scale
     End Sub
 
     Public Sub MakeZero(m_Serial As Dallaza.Communication.SerialPort)
-        Dim m_Tare As Dallaza.Instruments.CommCommandZero
+        Dim m_Zero As Dallaza.Instruments.CommCommandZero
 
-        m_Tare = New Dallaza.Instruments.CommCommandZero(m_Serial)
-        m_Tare.Start()
+        m_Zero = New Dallaza.Instruments.CommCommandZero(m_Serial)
+        m_Zero.Start()
     End Sub
 
     ''' <summary>
@@ -150,18 +150,18 @@ Public Class Scale
     End Function
 
     Public Function GetVer(m_Serial As Dallaza.Communication.SerialPort) As String
-        Dim m_WtReader As CommCommandVer
+        Dim m_Ver As CommCommandVer
 
         ' leggi firmware
-        m_WtReader = New Dallaza.Instruments.CommCommandVer(m_Serial)
-        m_WtReader.Start(500)
+        m_Ver = New Dallaza.Instruments.CommCommandVer(m_Serial)
+        m_Ver.Start(500)
 
-        While m_WtReader.Done = False
+        While m_Ver.Done = False
             System.Threading.Thread.Sleep(10)
         End While
 
-        Dim res As String = m_WtReader.Response
-        m_WtReader.Dispose()
+        Dim res As String = m_Ver.Response
+        m_Ver.Dispose()
         Return res
     End Function
 

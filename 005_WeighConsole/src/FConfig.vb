@@ -92,8 +92,8 @@ Public Class FConfig
         Private m_Keyboard As KeybCode
 
         Public Sub Add(ByVal name As String, ByVal code As Integer)
-            Dim aircraft As New KeybCode(name, code)
-            Me.InnerList.Add(aircraft)
+            Dim key As New KeybCode(name, code)
+            Me.InnerList.Add(key)
         End Sub
 
 

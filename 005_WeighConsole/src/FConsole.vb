@@ -496,11 +496,11 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
                     If resp = DialogResult.No Then
                         If NumRetries = 1 Then
                             Dim windowName As String = Rc.MainWindowTitle
-                            Dim WindowsZimageLT As System.IntPtr = FindWindow(System.IntPtr.Zero, windowName)
-                            If WindowsZimageLT <> System.IntPtr.Zero Then
-                                SendMessage(WindowsZimageLT, WM_SYSCOMMAND, SC_RESTORE, System.IntPtr.Zero)
-                                SetForegroundWindow(WindowsZimageLT)
-                                BringWindowToTop(WindowsZimageLT)
+                            Dim otherWindow As System.IntPtr = FindWindow(System.IntPtr.Zero, windowName)
+                            If otherWindow <> System.IntPtr.Zero Then
+                                SendMessage(otherWindow, WM_SYSCOMMAND, SC_RESTORE, System.IntPtr.Zero)
+                                SetForegroundWindow(otherWindow)
+                                BringWindowToTop(otherWindow)
                             End If
                             ret = True
                         Else

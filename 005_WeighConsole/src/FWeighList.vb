@@ -763,8 +763,8 @@ Public Class FWeighList
         mWManager.StopWeiReq()
         ' DirectCast throws if mPort is not a SerialPort. The baud rate is saved before
         ' SetHighBaudRate so it can be restored afterwards.
-        Dim petrolporta As SerialPort = DirectCast(mPort, SerialPort)
-        Dim oldBR As Integer = petrolporta.Port232.BaudRate
+        Dim serial As SerialPort = DirectCast(mPort, SerialPort)
+        Dim oldBR As Integer = serial.Port232.BaudRate
         'Legge i dati
         Dim ms As New Scale
         Dim ieeprom As Integer = ms.GetEepromPresent(mPort)
@@ -837,9 +837,9 @@ Public Class FWeighList
             ManageListError(ieeprom)
         End If
         'Ripristina la velocita' di connessione 
-        If petrolporta.Port > 0 AndAlso petrolporta.Port232.BaudRate = 115200 Then
+        If serial.Port > 0 AndAlso serial.Port232.BaudRate = 115200 Then
             'L'eventuale RocketPort gestisce internamente il cambiamento di velocita'
-            petrolporta.SetBaudRate(oldBR)
+            serial.SetBaudRate(oldBR)
         End If
         mWManager.StartWeiReq()
     End Sub

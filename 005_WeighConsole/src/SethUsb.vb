@@ -1220,9 +1220,9 @@ Public Class SethUsb
     ''' Checks only that a whole frame decodes; the decoded bytes are discarded.
     ''' </summary>
     Public Function TestFrame(ByVal frame() As Byte) As Boolean
-        Dim afcc(frame.Length - 1) As Byte
+        Dim decoded(frame.Length - 1) As Byte
         Dim indx As Integer = 0
-        Return Me.mStxEtxProtocol.DecodeMessage(frame, frame.Length, afcc, indx)
+        Return Me.mStxEtxProtocol.DecodeMessage(frame, frame.Length, decoded, indx)
     End Function
 
 
