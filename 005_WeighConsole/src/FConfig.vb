@@ -122,8 +122,8 @@ Public Class FConfig
             For ok = Keys.F1 To Keys.F12
                 Add(ok.ToString, CInt(ok))
             Next
-            Add("Num key /", CInt(111))
-            Add("Num key *", CInt(106))
+            Add("Num key /", CInt(Keys.Divide))
+            Add("Num key *", CInt(Keys.Multiply))
 
         End Sub
 #End Region
@@ -178,13 +178,13 @@ Public Class FConfig
         mFields = SerialConf.Fields
         ' The bits are ALT=1, CTRL=2, SHIFT=4. They must stay the same as the values summed in
         ' cmdOk_Click.
-        If (SerialConf.Modifiers And 2) <> 0 Then
+        If (SerialConf.Modifiers And GlobalHotKeyListener.HotKeyModifierFlags.MOD_CONTROL) <> 0 Then
             chkCTRL.Checked = True
         End If
-        If (SerialConf.Modifiers And 1) <> 0 Then
+        If (SerialConf.Modifiers And GlobalHotKeyListener.HotKeyModifierFlags.MOD_ALT) <> 0 Then
             chkALT.Checked = True
         End If
-        If (SerialConf.Modifiers And 4) <> 0 Then
+        If (SerialConf.Modifiers And GlobalHotKeyListener.HotKeyModifierFlags.MOD_SHIFT) <> 0 Then
             chkSHIFT.Checked = True
         End If
 
@@ -312,15 +312,15 @@ Public Class FConfig
         Dim bModifierChecked As Boolean = False
 
         If chkCTRL.Checked Then
-            SerialConf.Modifiers += 2
+            SerialConf.Modifiers += GlobalHotKeyListener.HotKeyModifierFlags.MOD_CONTROL
             bModifierChecked = True
         End If
         If chkALT.Checked Then
-            SerialConf.Modifiers += 1
+            SerialConf.Modifiers += GlobalHotKeyListener.HotKeyModifierFlags.MOD_ALT
             bModifierChecked = True
         End If
         If chkSHIFT.Checked Then
-            SerialConf.Modifiers += 4
+            SerialConf.Modifiers += GlobalHotKeyListener.HotKeyModifierFlags.MOD_SHIFT
         End If
 
         If rbtCR.Checked Then

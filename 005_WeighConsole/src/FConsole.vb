@@ -994,7 +994,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
         ' Keeps only the low 16 bits of the keyboard layout handle. That value is the layout
         ' argument passed to MapVirtualKeyEx.
         Dim Language As Integer = LangId And 65535
-        Dim ScanNumLock As Integer = MapVirtualKeyEx(NUMLOCK_SCANCODE1, 1, Language)
+        Dim ScanNumLock As Integer = MapVirtualKeyEx(NUMLOCK_SCANCODE1, MAPVK_VSC_TO_VK, Language)
 
 
         ' GetKeyState returns 0 only when NumLock is neither toggled nor held. NumLock is then
@@ -1017,7 +1017,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
             For Key = 0 To KEYCODE.Length - 1
                 If KEYCODE(Key).Symbol = symb Then
                     Dim scan As Integer = KEYCODE(Key).Scancode1
-                    Dim vsc As Integer = MapVirtualKeyEx(scan, 1, Language)
+                    Dim vsc As Integer = MapVirtualKeyEx(scan, MAPVK_VSC_TO_VK, Language)
                     If KEYCODE(Key).VirtualKey <> 0 Then
                         vsc = KEYCODE(Key).VirtualKey
                     End If

@@ -72,7 +72,7 @@ Public Class GlobalHotKeyListener
         ' A vkey of zero registers nothing and creates no window, so Dispose then has nothing
         ' to unregister.
         If vkey Then
-            If (fsModifiers And 2) > 0 Then
+            If (fsModifiers And HotKeyModifierFlags.MOD_CONTROL) > 0 Then
                 IsCtrlMod = True
             End If
             ' Sets up the modifiers
