@@ -621,11 +621,11 @@ Public Class SethUsb
                 fdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), fdata.GetType()), TFileData)
                 ptr.Free()
                 Select Case fdata.Result
-                    Case 1
+                    Case RES_DISK_NOT_READY
                         'no disk
                         res = SETHUSB_RESULT.RES_NO_DISK
                         cont = False
-                    Case 0
+                    Case RES_SUCCESS
                         Dim cf As New CFile
                         cf.Name = fdata.FileNamse
                         cf.Size = fdata.FileSize
@@ -704,12 +704,12 @@ Public Class SethUsb
             rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
             ptr.Free()
             Select Case rdata.Result
-                Case 0
+                Case RES_SUCCESS
                     res = SETHUSB_RESULT.RES_OK
-                Case 1
+                Case RES_DISK_NOT_READY
                     'no disk
                     res = SETHUSB_RESULT.RES_NO_DISK
-                Case 2
+                Case RES_FILE_NOT_FOUND
                     'no file
                     res = SETHUSB_RESULT.RES_NO_FILE
                 Case Else
@@ -864,17 +864,17 @@ Public Class SethUsb
             rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
             ptr.Free()
             Select Case rdata.Result
-                Case 0
+                Case RES_SUCCESS
                     res = SETHUSB_RESULT.RES_OK
-                Case 1
+                Case RES_DISK_NOT_READY
                     'no disk
                     res = SETHUSB_RESULT.RES_NO_DISK
-                Case 2
+                Case RES_FILE_NOT_FOUND
                     'no file
                     res = SETHUSB_RESULT.RES_NO_FILE
-                Case 7
+                Case RES_FILE_EXISTING
                     res = SETHUSB_RESULT.RES_FILE_EXISTING
-                Case 4
+                Case RES_INVALID_NAME
                     res = SETHUSB_RESULT.RES_INVALID_NAME
                 Case Else
                     res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
@@ -954,15 +954,15 @@ Public Class SethUsb
                             ptr.Free()
                             ' pos advances only when the module reports success, so progress counts
                             ' accepted bytes.
-                            If rdata.Result = 0 Then
+                            If rdata.Result = RES_SUCCESS Then
                                 pos += packet_size
                                 RaiseEvent OnProgress(pos, size)
                             Else
                                 Select Case rdata.Result
-                                    Case 1
+                                    Case RES_DISK_NOT_READY
                                         'no disk
                                         res = SETHUSB_RESULT.RES_NO_DISK
-                                    Case 6
+                                    Case RES_WRITE_ACCESS_DENIED
                                         res = SETHUSB_RESULT.RES_WRITE_ACCESS_DENIED
                                     Case Else
                                         res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
@@ -1020,15 +1020,15 @@ Public Class SethUsb
             rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
             ptr.Free()
             Select Case rdata.Result
-                Case 0
+                Case RES_SUCCESS
                     res = SETHUSB_RESULT.RES_OK
-                Case 1
+                Case RES_DISK_NOT_READY
                     'no disk
                     res = SETHUSB_RESULT.RES_NO_DISK
-                Case 2
+                Case RES_FILE_NOT_FOUND
                     'no dir
                     res = SETHUSB_RESULT.RES_NO_FILE
-                Case 6
+                Case RES_WRITE_ACCESS_DENIED
                     'write error
                     res = SETHUSB_RESULT.RES_WRITE_ACCESS_DENIED
                 Case Else
@@ -1071,15 +1071,15 @@ Public Class SethUsb
             rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
             ptr.Free()
             Select Case rdata.Result
-                Case 0
+                Case RES_SUCCESS
                     res = SETHUSB_RESULT.RES_OK
-                Case 1
+                Case RES_DISK_NOT_READY
                     'no disk
                     res = SETHUSB_RESULT.RES_NO_DISK
-                Case 2
+                Case RES_FILE_NOT_FOUND
                     'no file
                     res = SETHUSB_RESULT.RES_NO_FILE
-                Case 6
+                Case RES_WRITE_ACCESS_DENIED
                     'write error
                     res = SETHUSB_RESULT.RES_WRITE_ACCESS_DENIED
                 Case Else
@@ -1120,20 +1120,20 @@ Public Class SethUsb
             rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
             ptr.Free()
             Select Case rdata.Result
-                Case 0
+                Case RES_SUCCESS
                     res = SETHUSB_RESULT.RES_OK
-                Case 1
+                Case RES_DISK_NOT_READY
                     'no disk
                     res = SETHUSB_RESULT.RES_NO_DISK
-                Case 2
+                Case RES_FILE_NOT_FOUND
                     'no dir
                     res = SETHUSB_RESULT.RES_NO_FILE
-                Case 6
+                Case RES_WRITE_ACCESS_DENIED
                     'write error
                     res = SETHUSB_RESULT.RES_WRITE_ACCESS_DENIED
-                Case 7
+                Case RES_FILE_EXISTING
                     res = SETHUSB_RESULT.RES_FILE_EXISTING
-                Case 4
+                Case RES_INVALID_NAME
                     res = SETHUSB_RESULT.RES_INVALID_NAME
                 Case Else
                     res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
@@ -1157,7 +1157,7 @@ Public Class SethUsb
             rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TSystemVersion)
             ptr.Free()
             Select Case rdata.Result
-                Case 0
+                Case RES_SUCCESS
                     res = SETHUSB_RESULT.RES_OK
                     Version = rdata.Version
                 Case Else
@@ -1207,7 +1207,7 @@ Public Class SethUsb
             rdata = DirectCast(Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), rdata.GetType()), TOperationResult)
             ptr.Free()
             Select Case rdata.Result
-                Case 0
+                Case RES_SUCCESS
                     res = SETHUSB_RESULT.RES_OK
                 Case Else
                     res = SETHUSB_RESULT.RES_COMMUNICATION_ERROR
