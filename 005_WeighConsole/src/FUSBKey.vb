@@ -894,7 +894,7 @@ Public Class FUSBKey
                     End If
                     If CType(mPort, SerialPort).Port = 0 Then
                         mPort.Close()
-                        Thread.Sleep(BLOCK_SIZE_DIRECT)
+                        Thread.Sleep(500)
                         mPort.Open()
                     End If
                 End If
