@@ -285,7 +285,7 @@ Public Class Scale
         End While
         Dim res = cmd.LastException.Number
         cmd.Dispose()
-        Return CBool(IIf(res = 0, True, False))
+        Return res = 0
     End Function
 
     ''' <summary>

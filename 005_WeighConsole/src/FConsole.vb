@@ -987,7 +987,6 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
             Return
         End If
 
-        Dim ScrollLock As Short = GetKeyState(&H14)
         Dim NumLock As Short = GetKeyState(&H90)
 
         Dim LangId As Integer = GetKeyboardLayout(0)
@@ -1164,7 +1163,7 @@ ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer
         ' string, but callers only pass letters, comma and semicolon.
         Do While value > 0
             Dim remainder As Integer = value Mod 10
-            str = CStr(Chr(remainder + &H30)) & str
+            str = Chr(remainder + &H30) & str
             value = value \ 10
         Loop
         keybd_event(CType(VK_LALT, Byte), CType(LALT_SCANCODE1, Byte), 0, 0)

@@ -220,7 +220,7 @@ Public Class FUSBKey
         Dim value As Integer
 
         If val >= 0 AndAlso totval > 0 Then
-            per = CDbl(val) / CDbl(totval)
+            per = val / totval
             per *= 100.0#
             value = CInt(per)
             If value > 100 Then
@@ -365,16 +365,16 @@ Public Class FUSBKey
         Dim hkconfig As HotKeyConfig
 
         If Not mNoSwitchToCommandMode Then
-            If Not (CInt(mState) = CInt(UsbState.UsbDeviceNotFound)) AndAlso Not (CInt(mState) = CInt(UsbState.ScaleNotFound)) Then
+            If Not (mState = UsbState.UsbDeviceNotFound) AndAlso Not (mState = UsbState.ScaleNotFound) Then
                 SetState(UsbState.RootDirClose)
-                While CInt(mState) <> CInt(UsbState.Idle)
+                While mState <> UsbState.Idle
                     Application.DoEvents()
                 End While
             End If
         End If
         If Not mNoBridge Then
 
-            If Not (CInt(mState) = CInt(UsbState.UsbDeviceNotFound)) AndAlso Not (CInt(mState) = CInt(UsbState.ScaleNotFound)) Then
+            If Not (mState = UsbState.UsbDeviceNotFound) AndAlso Not (mState = UsbState.ScaleNotFound) Then
                 sec = 11.0#
             Else
                 ts = Microsoft.VisualBasic.DateAndTime.Timer()
@@ -518,7 +518,7 @@ Public Class FUSBKey
                                 Dim sz As Integer
                                 sz = it.Size
 
-                                If sz > CInt(10 * 1024) Then
+                                If sz > 10 * 1024 Then
                                     sz = sz + 512
                                     sz \= 1024
                                     s = sz.ToString() & " KB"
@@ -1474,9 +1474,9 @@ Public Class FUSBKey
 
         sec = 0
 
-        If CInt(mState) <> CInt(UsbState.UsbDeviceNotFound) AndAlso Not CInt(mState) = CInt(UsbState.ScaleNotFound) Then
+        If mState <> UsbState.UsbDeviceNotFound AndAlso Not mState = UsbState.ScaleNotFound Then
             SetState(UsbState.RootDirClose)
-            While CInt(mState) <> CInt(UsbState.Idle)
+            While mState <> UsbState.Idle
                 Application.DoEvents()
             End While
 

@@ -345,7 +345,7 @@ Public Class FWeighList
 
     Private Sub SetBar(ByVal value As Integer, ByVal max As Integer)
         ' Example: record 3 of 8 gives 37.5, which rounds to 38 percent.
-        Dim i As Double = CDbl(value) / CDbl(max)
+        Dim i As Double = value / max
         i *= 100
         Dim l As Integer = CInt(i)
 
@@ -577,7 +577,7 @@ Public Class FWeighList
             ' Integer and fractional parts are built separately so the result uses mDecsep.
             ' Padding keeps leading zeros, so 3005 with ndec 3 gives 3, separator, 005.
             sn = (n \ CInt(10 ^ ndec)).ToString & mDecsep & (n Mod (10 ^ ndec)).ToString.PadLeft(ndec, "0")
-            s9 = "0" & mDecsep & New String(CChar("0"), ndec)
+            s9 = "0" & mDecsep & New String("0"c, ndec)
         Else
             sn = n.ToString
             s9 = "0"
