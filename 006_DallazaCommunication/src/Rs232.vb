@@ -1364,11 +1364,11 @@ Public Class Rs232
             Dim buffer1(buffer.Length + 1) As Byte
             buffer.CopyTo(buffer1, 2)
             ' The RS-485 prefix is two bytes: the tens and the units of the address, each plus
-            ' &H30 (the value of DTR_CONTROL_BITS). For addresses 0–99 these are ASCII digits:
+            ' &H30 (ASCII "0"). For addresses 0–99 these are ASCII digits:
             ' address 7 gives &H30 &H37, address 23 gives &H32 &H33. From 100 on the first
             ' byte is no longer a digit, and above 2079 CByte throws OverflowException.
-            buffer1(0) = CByte(mi485Address \ 10 + DTR_CONTROL_BITS)
-            buffer1(1) = CByte(mi485Address Mod 10 + DTR_CONTROL_BITS)
+            buffer1(0) = CByte(mi485Address \ 10 + &H30)
+            buffer1(1) = CByte(mi485Address Mod 10 + &H30)
             buffer = buffer1
         End If
         If mComMedia = ComMedia.Com_Serial_port Then
