@@ -11,7 +11,7 @@ Public Class StxEtxProtocol
     Private Const DLE As Byte = &H10
     Private _Polynomial As UInt16
     Private _Seed As UInt16
-    Private _ToMask() As Byte = {2, 3, &H10}
+    Private _ToMask() As Byte = {STX, ETX, DLE}
     Private _RxPacketid As Byte
     ''' <summary>
     ''' Extra mask bytes are appended after STX, ETX and DLE; Nothing adds none.

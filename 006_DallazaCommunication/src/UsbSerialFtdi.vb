@@ -62,7 +62,7 @@ Public Class UsbSerialFtdi
                 ' string, which is then used to open the device.
                 Dim baOriginalName(64 - 1) As Byte
                 Try
-                    If FT_ListDevices(i, baOriginalName(0), FT_OPEN_BY_SERIAL_NUMBER Or FT_LIST_BY_INDEX) <> 0 Then
+                    If FT_ListDevices(i, baOriginalName(0), FT_OPEN_BY_SERIAL_NUMBER Or FT_LIST_BY_INDEX) <> FT_OK Then
                         Continue For
                     End If
                     ' Share mode 0 opens the device exclusively, so a device already in use fails
@@ -73,7 +73,7 @@ Public Class UsbSerialFtdi
                                   FILE_ATTRIBUTE_NORMAL Or FT_OPEN_BY_SERIAL_NUMBER, 0)
                     If (hHandle > 0) Then
                         baCOMPort = 0
-                        If (FT_GetComPortNumber(hHandle, baCOMPort) = 0) Then
+                        If (FT_GetComPortNumber(hHandle, baCOMPort) = FT_OK) Then
                             res.Add("COM" & baCOMPort.ToString())
                         End If
                         ' The handle is closed so the COM port stays free for the caller to open.
