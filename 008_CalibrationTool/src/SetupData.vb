@@ -498,15 +498,15 @@ Public Class SetupData
   ''' cannot make the setups differ.
   ''' </summary>
   Public Function IsSameExceptUserG(SetupDataSrc As SetupData) As Boolean
-    Dim CalZoneG_Save As String
+    Dim UseZoneG_Save As String
     Dim Result As Boolean
 
-    CalZoneG_Save = UseZoneG
+    UseZoneG_Save = UseZoneG
     UseZoneG = SetupDataSrc.UseZoneG
 
     Result = (SetupDataSrc = Me)
 
-    UseZoneG = CalZoneG_Save
+    UseZoneG = UseZoneG_Save
 
     Return Result
   End Function
