@@ -524,7 +524,7 @@ Partial Public Class CaToolForm
             Serializer.Serialize(Writer, m_Preferences)
             Writer.Close()
         Catch ex As Exception
-            ShowMessage(ex.Message, "", True, 4)
+            ShowMessage(ex.Message, "", True, MSG_BLINK_NTIMES)
         End Try
     End Sub
 

@@ -462,7 +462,7 @@ Partial Public Class CaToolForm
                 m_ErrorChannel = ((m_WeightStatus >> 4) And &HF) + 1
             End If
         Catch ex As Exception
-            ShowMessage(ex.Message, "", True, 4)
+            ShowMessage(ex.Message, "", True, MSG_BLINK_NTIMES)
         End Try
     End Sub
 
@@ -699,7 +699,7 @@ Partial Public Class CaToolForm
         Dim ErrorCode As String = Connection.LastErrorCode
         ' "00" means the connection reports no error.
         If ErrorCode <> "00" Then
-            ShowMessage(m_Config.GetErrorCodeDescription(ErrorCode), " (" & ErrorCode & ")", True, 4)
+            ShowMessage(m_Config.GetErrorCodeDescription(ErrorCode), " (" & ErrorCode & ")", True, MSG_BLINK_NTIMES)
         End If
     End Sub
 

@@ -33,13 +33,13 @@ Partial Public Class CaToolForm
                 PrevCalPtValue = m_SetupDataEdited.CalPointSampleWeight(PlatformSelectedIdx, AdcCalPtIdx - 1)
                 Dim ThisCalPtValue As Integer = m_SetupDataEdited.CalPointSampleWeight(PlatformSelectedIdx, AdcCalPtIdx)
                 If ThisCalPtValue <= PrevCalPtValue Then
-                    ShowMessageThenRestore("_WarnSampleSeq", "", True, 4, 10000, True)
+                    ShowMessageThenRestore("_WarnSampleSeq", "", True, MSG_BLINK_NTIMES, 10000, True)
                     m_txbCalPtSampleLoad(AdcCalPtIdx).Focus()
                     m_txbCalPtSampleLoad(AdcCalPtIdx).SelectAll()
                     Return False
                 End If
                 If ThisCalPtValue > m_SetupDataEdited.RangeMaxValue(PlatformSelectedIdx) Then
-                    ShowMessageThenRestore("_WarnRangeMax", "", True, 4, 10000, True)
+                    ShowMessageThenRestore("_WarnRangeMax", "", True, MSG_BLINK_NTIMES, 10000, True)
                     ' A weight above the maximum range puts the focus on the highest range box,
                     ' not on the sample box.
                     m_txbRanges(m_SetupDataEdited.RangeUpperBound(PlatformSelectedIdx)).Focus()
@@ -127,7 +127,7 @@ Partial Public Class CaToolForm
                 ' equal or lower value returns False before the point is locked, so the operator
                 ' can capture it again.
                 If (m_SetupDataEdited.CalPointAdcValue(PlatformSelectedIdx, m_CalCurrentPoint) <= m_SetupDataEdited.CalPointAdcValue(PlatformSelectedIdx, m_CalCurrentPoint - 1)) Then
-                    ShowMessageThenRestore("_CalLowAdcPts", "", True, 4, 6000, True)
+                    ShowMessageThenRestore("_CalLowAdcPts", "", True, MSG_BLINK_NTIMES, 6000, True)
                     Return False
                 End If
             End If

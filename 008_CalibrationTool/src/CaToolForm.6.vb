@@ -37,7 +37,7 @@ Partial Public Class CaToolForm
                         Select Case m_MyState
                             Case MyState._ConnectionRequest
                                 If Connection.Open(ComboSerialPorts.Text, CInt(ComboBaudRate.Text)) Then
-                                    ShowMessage("_TryConnecting", "", False, 0)
+                                    ShowMessage("_TryConnecting", "", False, MSG_BLINK_FOREVER)
                                     AppSetState(MyState._ActivateProtocolWRJE)
                                 Else
                                     ckb_Connect.Checked = False
@@ -223,7 +223,7 @@ Partial Public Class CaToolForm
                                 ' ConnectionTryngRestoring.
                                 Cursor = Cursors.WaitCursor
                                 MessageSaveAndClear()
-                                ShowMessage("_WarnConnectionLost", "", True, 0)
+                                ShowMessage("_WarnConnectionLost", "", True, MSG_BLINK_FOREVER)
                                 EnableEverything(False)
                                 AppSetState(MyState.ConnectionTryngRestoring)
 
@@ -285,7 +285,7 @@ Partial Public Class CaToolForm
             ChNum2Idx = ChIdx.ToString
 
         Catch exc As Exception
-            ShowMessage(exc.Message, "", True, 4)
+            ShowMessage(exc.Message, "", True, MSG_BLINK_NTIMES)
             Return Nothing
 
         End Try
@@ -397,7 +397,7 @@ Partial Public Class CaToolForm
         Dim SampleWeight As Integer
         Dim AdcValue As Integer
 
-        For PointIdx = 0 To 8
+        For PointIdx = 0 To CAL_MAX_POINTS
             If Not VerifyTxOk(Connection.TxAndWaitOk("CALPOINT?", CStr(PointIdx))) Then Return False
 
             SampleWeight = CInt(Connection.GetAnswer(1))
@@ -506,13 +506,13 @@ Partial Public Class CaToolForm
             ChannelCount = CInt(Connection.GetAnswer(1))
             ' 16 is also the largest count offered for digital platforms in
             ' UpdateChannelCountCombo.
-            If ((ChannelCount >= 1) And (ChannelCount <= 16)) Then
+            If ((ChannelCount >= 1) And (ChannelCount <= W06RJE.CHANNEL_COUNT_MAX)) Then
                 SetupDataDest.ChannelCount(PlatformIdx) = ChannelCount
             Else
                 ErrorManager.ReportMessage(
                     String.Concat("ReceiveSetupDataPlatform() aborted due to ChannelCount = ", CStr(ChannelCount))
                 )
-                ShowMessage("Number of channels cannot be ", CStr(ChannelCount), True, 4)
+                ShowMessage("Number of channels cannot be ", CStr(ChannelCount), True, MSG_BLINK_NTIMES)
                 Return False
             End If
 
@@ -539,7 +539,7 @@ Partial Public Class CaToolForm
             CntRangeExisting = 0
             ' Ranges 1 to 3 are stored at indices 0 to 2; the first range or division of zero ends
             ' the list.
-            For InstrumentReceiveIdx = 1 To 3
+            For InstrumentReceiveIdx = 1 To CAL_MAX_RANGES
                 ' RANGE? does not go through VerifyTxOk; its failure is judged here by
                 ' LastErrorCode.
                 If Connection.TxAndWaitOk("RANGE?", InstrumentReceiveIdx.ToString) Then
@@ -667,7 +667,7 @@ Partial Public Class CaToolForm
             Case SetupData.TypeOfPlatform.Analog
                 MaxChannelNum = 4
             Case SetupData.TypeOfPlatform.Digital
-                MaxChannelNum = 16
+                MaxChannelNum = W06RJE.CHANNEL_COUNT_MAX
             Case Else
                 Exit Sub
         End Select

@@ -190,7 +190,7 @@ Partial Public Class CaToolForm
       ) As Boolean
         Dim Valid As Boolean = G_IsValidString(theTextBox.Text)
         If Not Valid Then
-            ShowMessageThenRestore("_WarnInvalidG", "", True, 4, 10000, True)
+            ShowMessageThenRestore("_WarnInvalidG", "", True, MSG_BLINK_NTIMES, 10000, True)
             theTextBox.SelectAll()
         End If
         Return Valid
@@ -300,7 +300,7 @@ Partial Public Class CaToolForm
 
     Private Sub CalPtConvVal_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txb_CalPtConvVal_8.Validating, txb_CalPtConvVal_7.Validating, txb_CalPtConvVal_6.Validating, txb_CalPtConvVal_5.Validating, txb_CalPtConvVal_4.Validating, txb_CalPtConvVal_3.Validating, txb_CalPtConvVal_2.Validating, txb_CalPtConvVal_1.Validating
         If Not Util.IsDigitsOnly(sender.Text) Then
-            ShowMessageThenRestore("_ErrValue", "", True, 4, 5000, True)
+            ShowMessageThenRestore("_ErrValue", "", True, MSG_BLINK_NTIMES, 5000, True)
             sender.SelectAll()
             ' Cancel keeps focus in the box until the text is digits only.
             e.Cancel = True
@@ -326,7 +326,7 @@ Partial Public Class CaToolForm
             ' current culture's decimal separator, unlike the gravity check.
             value = CDbl(sender.Text)
         Catch _Exception As Exception
-            ShowMessageThenRestore("_ErrValue", "", True, 4, 5000, True)
+            ShowMessageThenRestore("_ErrValue", "", True, MSG_BLINK_NTIMES, 5000, True)
             sender.SelectAll()
             e.Cancel = True
         End Try

@@ -850,7 +850,7 @@ Public Class W06RJE
         M_ConnectionState = ConnectionState.Interrupted
         M_IsCommunicationInterrupted = True
         M_TimeOutTermination.Enabled = False
-        M_TimeOutTermination.Interval = 10000
+        M_TimeOutTermination.Interval = TimeOut.Ultimatum
         M_TimeOutTermination.Enabled = True
 
     End Sub
