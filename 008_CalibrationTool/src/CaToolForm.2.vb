@@ -103,13 +103,13 @@ Partial Public Class CaToolForm
     ''' throws.
     ''' </summary>
     Public Function GetFont(ByVal FontResource As String()) As PrivateFontCollection
-        Dim AsmName As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().Name.ToString()
+        Dim AsmName As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().Name
         Dim FontStream As Stream
         Dim Fonts As New PrivateFontCollection
         For i As Integer = 0 To FontResource.GetUpperBound(0)
             FontStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(AsmName & "." & FontResource(i))
             Dim FontData(CInt(FontStream.Length)) As Byte
-            FontStream.Read(FontData, 0, Int(CInt(FontStream.Length)))
+            FontStream.Read(FontData, 0, CInt(FontStream.Length))
             Dim FontPtr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(GetType(Byte)) * FontData.Length)
             Marshal.Copy(FontData, 0, FontPtr, FontData.Length)
             Fonts.AddMemoryFont(FontPtr, FontData.Length)
@@ -502,7 +502,7 @@ Partial Public Class CaToolForm
         Catch ex As Exception
             m_Preferences.LanguageCode = "ENG"
             m_Preferences.SerialPortName = "COM1"
-            m_Preferences.InstrumentAddressSelectedIndex = CStr(0)
+            m_Preferences.InstrumentAddressSelectedIndex = "0"
             m_Preferences.PlatformSelectedIndex = 0
             m_Preferences.BaudRate = 9600
         End Try

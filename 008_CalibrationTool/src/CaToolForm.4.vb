@@ -452,7 +452,7 @@ Partial Public Class CaToolForm
 
     Private Function RangeIdxFromTxbRange(ByVal TxbRange As TextBox) As Integer
         Dim Idx As Integer
-        For Idx = 0 To CType(m_txbRanges.GetUpperBound(0), Integer)
+        For Idx = 0 To m_txbRanges.GetUpperBound(0)
             If m_txbRanges(Idx).Name = TxbRange.Name Then
                 Return Idx
             End If
@@ -490,7 +490,7 @@ Partial Public Class CaToolForm
 
     Private Function CalGetPtIdxFromTxbSampleLoad(ByVal TxbSampleLoad As TextBox) As Integer
         Dim Idx As Integer
-        For Idx = 0 To CType(m_txbCalPtSampleLoad.GetUpperBound(0), Integer)
+        For Idx = 0 To m_txbCalPtSampleLoad.GetUpperBound(0)
             If TxbSampleLoad.Name = m_txbCalPtSampleLoad(Idx).Name Then
                 Return Idx
             End If
@@ -607,7 +607,7 @@ Partial Public Class CaToolForm
     '-------------------------------------------------------------------------------
     Protected Sub EquChekMarkHideAll()
         Dim ChannelIdx As Integer
-        For ChannelIdx = 0 To CType(m_EquLblCheck.GetUpperBound(0), Integer)
+        For ChannelIdx = 0 To m_EquLblCheck.GetUpperBound(0)
             m_EquLblCheck(ChannelIdx).Hide()
         Next
         lbl_EquErrorMark.Visible = False
@@ -732,7 +732,7 @@ Partial Public Class CaToolForm
         Next ChannelIdx
         ' make the others invisible
         ' Attention ! max Eq id 16
-        For ChannelIdx = GetNumOfChannels() To CType(m_EquLblChannel.GetUpperBound(0), Integer)
+        For ChannelIdx = GetNumOfChannels() To m_EquLblChannel.GetUpperBound(0)
             m_EquLblChannel(ChannelIdx).Visible = False
             m_EquLblAdcPoints(ChannelIdx).Visible = False
             m_EquLblCoeff(ChannelIdx).Visible = False
@@ -926,7 +926,7 @@ Partial Public Class CaToolForm
     Protected Function EquIsChannelDone(ByVal ChannelNo As Integer) As Boolean
         ' Channel numbers outside 1 to ChannelCount return False without indexing m_EquLblCheck;
         ' channel n is at index n - 1.
-        Return CBool(((1 <= ChannelNo) And (ChannelNo <= m_SetupDataEdited.ChannelCount(PlatformSelectedIdx)))) AndAlso m_EquLblCheck(ChannelNo - 1).Visible
+        Return ((1 <= ChannelNo) And (ChannelNo <= m_SetupDataEdited.ChannelCount(PlatformSelectedIdx))) AndAlso m_EquLblCheck(ChannelNo - 1).Visible
     End Function
     '-------------------------------------------------------------------------------
     '  Name: EquIsAllChannelsDone()

@@ -448,7 +448,7 @@ Partial Public Class CaToolForm
             ' The instrument numbers channels from 0, while m_Channels keeps slot 0 for the
             ' filtered total and channels in 1..N; e.g. a reply channel of 2 selects
             ' m_Channels(3).
-            If CBool(ChannelNo <> (m_ChannelNoRx - 1)) Then m_ChannelNoRx = ChannelNo + 1
+            If ChannelNo <> (m_ChannelNoRx - 1) Then m_ChannelNoRx = ChannelNo + 1
 
         End If
 
@@ -491,7 +491,7 @@ Partial Public Class CaToolForm
 
                     ' Wraps back to channel 1 after the last one; e.g. with 3 channels, 4 becomes
                     ' 1 and the next request is "CHFILTERED?,0".
-                    If CInt(m_ChannelNoRx) > NumChannels Then m_ChannelNoRx = 1
+                    If m_ChannelNoRx > NumChannels Then m_ChannelNoRx = 1
                     NewRequest = "CHFILTERED?," & CStr(m_ChannelNoRx - 1)
                 End If
             Case MyState.Calibrating
@@ -524,7 +524,7 @@ Partial Public Class CaToolForm
                 DisplayWeight(CStr(m_Channels(m_ChannelNoDisplayed).AdcPoints), _
                                m_Channels(m_ChannelNoDisplayed).IsStable)
             Case DisplayUnits.mV
-                DisplayWeight(CStr(m_Channels(m_ChannelNoDisplayed).MillivoltsFormatted), _
+                DisplayWeight(m_Channels(m_ChannelNoDisplayed).MillivoltsFormatted, _
                                 m_Channels(m_ChannelNoDisplayed).IsStable)
             Case DisplayUnits.Weight
                 ' Weight is shown only from a filtered-total reply; any other reply resets

@@ -143,7 +143,7 @@ Partial Public Class CaToolForm
                                     If m_EquState = EquState.Started Then
                                         ' The zero step is ready only when index 0 is stable and no
                                         ' channel is loaded yet.
-                                        ThisIsEqualizationReady = (m_Channels(0).IsStable And CBool(m_EquLoadedChannel = 0))
+                                        ThisIsEqualizationReady = (m_Channels(0).IsStable And (m_EquLoadedChannel = 0))
                                         ButtonSetColorCode(but_EquZero, ThisIsEqualizationReady)
                                     ElseIf m_EquLoadedChannel <= 0 Then
                                         m_EquArrow.Show(False, True)

@@ -370,7 +370,7 @@ Partial Public Class CaToolForm
 
             ' Confirmation is asked before BusyBegin, so declining leaves no busy state to
             ' release.
-            If MsgBox(CStr(GetTranslatedText("_TransmitInvalidConfirm")), MsgBoxStyle.YesNo + MsgBoxStyle.Question) <> MsgBoxResult.Yes Then
+            If MsgBox(GetTranslatedText("_TransmitInvalidConfirm"), MsgBoxStyle.YesNo + MsgBoxStyle.Question) <> MsgBoxResult.Yes Then
                 Return
             End If
         End If
@@ -400,7 +400,7 @@ Partial Public Class CaToolForm
         ' If unsent modification exist, ask for confirmation
         If m_SetupDataEdited <> m_SetupDataReceived Then
 
-            If MsgBox(CStr(GetTranslatedText("_UnsentChangesConfirm")), MsgBoxStyle.YesNo + MsgBoxStyle.Question) <> MsgBoxResult.Yes Then
+            If MsgBox(GetTranslatedText("_UnsentChangesConfirm"), MsgBoxStyle.YesNo + MsgBoxStyle.Question) <> MsgBoxResult.Yes Then
                 ' User not happy about this situation, give up.
                 Return
             End If

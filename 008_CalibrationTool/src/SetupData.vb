@@ -588,7 +588,7 @@ Public Class SetupData
   ''' </summary>
   Private Function FormatByDecimalCount(PlatformIdx As Integer, value As Integer) As String
     Dim divider = Me.Power10(Me.DecimalCount(PlatformIdx))
-    Return Format(CDbl(value) / CDbl(divider), Me.FormatString(PlatformIdx))
+    Return Format(value / divider, Me.FormatString(PlatformIdx))
   End Function
 
 End Class
