@@ -114,7 +114,7 @@ Partial Public Class CaToolForm
         End If
         ' Enabled is false while the code sets the address itself, so only an operator change is
         ' saved; the connection address is updated in both cases.
-        If cbx_InstrumentAddress.Enabled Then ' 3.4.l13 - seulement si c'est un changement USER.
+        If cbx_InstrumentAddress.Enabled Then ' seulement si c'est un changement USER.
             m_Preferences.InstrumentAddressSelectedIndex() = cbx_InstrumentAddress.SelectedIndex
             PreferencesSave()
         End If
@@ -168,7 +168,7 @@ Partial Public Class CaToolForm
                         m_SetupDataEdited.CopyTo(m_SetupDataReceived)
                     End If
                     RenderSetupDataEdited(0, True)
-                    EnableEditableControls(True) ' 3.4.l6 - enable the control (that where disabled at closing, see below).
+                    EnableEditableControls(True) ' enable the control (that where disabled at closing, see below).
                     ShowMessage("_ImportXmlOk", OpenFileDialog1.FileName)
                 Else
                     ShowMessage("_ErrLoad", "", True)
@@ -577,13 +577,13 @@ Partial Public Class CaToolForm
             If m_SetupDataEdited.Range(PlatformSelectedIdx, i) < m_SetupDataEdited.Range(PlatformSelectedIdx, i - 1) Then
                 m_txbRanges(i).Focus()
                 m_txbRanges(i).SelectAll()
-                ' Bug5 : Le message n'est pas traduit mais on ne veut pas empecher à cause d'une erreur aleatoire !
+                ' Le message n'est pas traduit mais on ne veut pas empecher à cause d'une erreur aleatoire !
                 ErrorManager.ReportMessage("RangeIsSequeceOk() aborted due to range inconsistency")
                 Return False
             End If
             If m_SetupDataEdited.Div(PlatformSelectedIdx, i) < m_SetupDataEdited.Div(PlatformSelectedIdx, i - 1) Then
                 m_cbxDiv(i).Focus()
-                ' Bug5 : Le message n'est pas traduit mais on ne veut pas empecher à cause d'une erreur aleatoire !
+                ' Le message n'est pas traduit mais on ne veut pas empecher à cause d'une erreur aleatoire !
                 ErrorManager.ReportMessage("RangeIsSequeceOk() aborted due to div inconsistency")
                 Return False
             End If
@@ -686,8 +686,8 @@ Partial Public Class CaToolForm
             PlatformSelectedIdx <> -1 _
             Then
             m_SetupDataEdited.DecimalCount(PlatformSelectedIdx, True) = cbx_DecimalDigits.SelectedIndex
-            UpdateTouchedValues(True) ' 3.4.l9
-            RenderSetupDataWithDecimals(m_SetupDataEdited, PlatformSelectedIdx) ' 3.4.l4 - add PlatformSelectedIdx
+            UpdateTouchedValues(True)
+            RenderSetupDataWithDecimals(m_SetupDataEdited, PlatformSelectedIdx)
         End If
     End Sub
 

@@ -535,8 +535,6 @@ Partial Public Class CaToolForm
 
         NumOfChannels = m_SetupDataEdited.ChannelCount(PlatformSelectedIdx)
         Dim MinLoadAdcPoints As Integer = m_Config.EquAutoLoadDetects(CType(m_SetupDataEdited.PlatformType(PlatformSelectedIdx), Integer)).MinLoadAdcPoints
-        ' see comment on SAAS-216 about the unused threshold
-        Dim unused_threshold As Integer = m_Config.EquAutoLoadDetects(CType(m_SetupDataEdited.PlatformType(PlatformSelectedIdx), Integer)).RandomNoiseMaxAdcPoints
 
         MaxAdcOffsetFromZero = 0
         LoadedChannelIdx = 0

@@ -219,7 +219,6 @@ Partial Public Class CaToolForm
         cbx_PlatformSelect.SelectedIndex = 0
         Connection.Close(True)
         AppSetState(MyState.NotConnected)
-        ' 1.3.cc0.8
         ' in case a communication was reset during a programming operation
         Cursor = Cursors.Default
     End Sub
@@ -582,7 +581,7 @@ Partial Public Class CaToolForm
     End Sub
 
     Private Sub OnEquOrCalStart()
-        ' 0.7 th) temporary bug fix.
+        ' temporary fix.
         ' change DisplayUnit to a supported value.
         ' mV is not supported in Cal yet when the instrument is 'non calibrated'
         If cbx_DisplayUnit.SelectedIndex = 2 Then
