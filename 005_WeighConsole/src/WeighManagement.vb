@@ -105,8 +105,8 @@ Public Class WeighManagement
 
                     End If
 
-                    RaiseEvent GotPID(sValue)
                     mAskPID = False
+                    RaiseEvent GotPID(sValue)
                 Else
                     sValue = mS.GetWeight(m_Serial)
                     If m_Serial.Port <> 0 Then
