@@ -340,7 +340,7 @@ Public Class Customers
                                 actual += 1
                             Next
                         Catch ex As Exception
-                                MessageBox.Show(FMain.Dictionary.GetText("TXT_IMPORTCUSTOMERS_ERROR", DTXT_IMPORTCUSTOMERS_ERROR), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(FMain.Dictionary.GetText("TXT_IMPORTCUSTOMERS_ERROR", DTXT_IMPORTCUSTOMERS_ERROR), Product.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                         fw.Close()
 

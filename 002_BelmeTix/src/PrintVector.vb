@@ -496,7 +496,7 @@ Public Class PrintVector
                 Export = False
             End If
         Finally
-                wbw.Close()
+            wbw.Close()
         End Try
     End Function
     Public Function Preview(ByVal Path_File As String) As Boolean
@@ -2074,7 +2074,7 @@ Public Class PrintVector
             sw.WriteLine("</Vector>")
             sw.WriteLine("</Vectors>")
         Finally
-                sw.Close()
+            sw.Close()
         End Try
 
         ' The report opens in the program associated with .xml files (Mono's shell execute runs no document).

@@ -151,7 +151,7 @@ Public Class PrintTable
             writer.WriteLine("</Records>")
             writer.WriteLine("</Archive>")
         Finally
-                writer.Close()
+            writer.Close()
         End Try
         Process.Start(FMain.FindFileAssociation("xml"), """" & Path.Combine(Application.StartupPath, "PrintArchive.xml") & """")
     End Sub

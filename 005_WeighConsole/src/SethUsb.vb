@@ -834,7 +834,7 @@ Public Class SethUsb
             End If
             Return res
         Finally
-                fs.Close()
+            fs.Close()
         End Try
     End Function
 
@@ -971,7 +971,7 @@ Public Class SethUsb
                         End If
                     Loop
                 Finally
-                        fs.Close()
+                    fs.Close()
                 End Try
                 cmd = Me.MakeCommand(ECOMMAND.FILE_CLOSE)
                 Dim close_res As SETHUSB_RESULT = Me.SendReceive(cmd, ECOMMAND.FILE_CLOSE, rx)

@@ -254,7 +254,7 @@ Partial Public Class CaToolForm
                         but_ExportXml.Enabled = m_SetupDataEdited.IsFilled
 
                     Finally
-                            InProgress = False
+                        InProgress = False
                     End Try
                 End If
             End If  ' In progress
