@@ -1732,28 +1732,12 @@ Public Class FXMLs
 
                     Else
                         MessageBox.Show("Archive structure error", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        If FMain.CommunicationPort Is Nothing Then
-                            comm_port.Close()
-                        Else
-                            If is_open = False Then
-                                comm_port.Close()
-                            End If
-                        End If
-                        CommunicationFlag = False
-                        Me.SetCursor(Cursors.Default)
+                        EndGetInfo(comm_port, is_open)
                         Return
                     End If
                 Else
                     MessageBox.Show("Receive archive structure error", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    If FMain.CommunicationPort Is Nothing Then
-                        comm_port.Close()
-                    Else
-                        If is_open = False Then
-                            comm_port.Close()
-                        End If
-                    End If
-                    CommunicationFlag = False
-                    Me.SetCursor(Cursors.Default)
+                    EndGetInfo(comm_port, is_open)
                     Return
                 End If
             End If
@@ -2110,18 +2094,19 @@ Public Class FXMLs
             MessageBox.Show(Me, FMain.Dictionary.GetText("TXT_PRN_CONFAILED", DTXT_PRN_CONFAILED), FMain.Dictionary.GetText("TXT_COMMUNICATION_ERROR", DTXT_COMMUNICATION_ERROR), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
 
-        If FMain.CommunicationPort Is Nothing Then
-            comm_port.Close()
-        Else
-            If is_open = False Then
-                comm_port.Close()
-            End If
-        End If
+        EndGetInfo(comm_port, is_open)
+    End Sub
 
+    ''' <summary>
+    ''' Ends btnGetInfo_Click: a port built from Port.xml is closed, the shared port only if it was
+    ''' closed on entry, and the busy flag and cursor are reset.
+    ''' </summary>
+    Private Sub EndGetInfo(ByVal comm_port As Dallaza.Communication.SerialPort, ByVal is_open As Boolean)
+        If FMain.CommunicationPort Is Nothing OrElse is_open = False Then
+            comm_port.Close()
+        End If
         CommunicationFlag = False
         Me.SetCursor(Cursors.Default)
-
-
     End Sub
 
     ''' <summary>
