@@ -489,10 +489,8 @@ Public Class PrintVector
                         Next
                     End If
                 Next
-                wbw.Close()
                 Export = True
             Else
-                wbw.Close()
                 Export = False
             End If
         Finally

@@ -829,8 +829,6 @@ Public Class SethUsb
                 End If
                 ' -1 tells listeners the transfer is over, whatever the outcome.
                 RaiseEvent OnProgress(-1, size)
-            Else
-                fs.Close()
             End If
             Return res
         Finally
