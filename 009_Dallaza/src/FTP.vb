@@ -278,6 +278,8 @@ Public Class FTP
 
         Catch ex As Exception
             MsgBox(ex.Message, , "BibI")
+            ' The caller's transfer stops here too, rather than going on without a data stream.
+            Throw
         End Try
         cmdPasv2Port = intDPort
     End Function
@@ -296,7 +298,7 @@ Public Class FTP
             RaiseEvent Transferring(lngtransferred, BytesWillRec)
 
             'BytesWillRec = 0 means data transfering till the end of stream
-            Do While BytesWillRec = 0 AndAlso mDataStream.DataAvailable
+            Do While BytesWillRec = 0 AndAlso intBytesRec > 0
                 'Read out all stream data
                 ReDim mBytes(mTCPData.ReceiveBufferSize)
                 intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
@@ -306,7 +308,8 @@ Public Class FTP
                 Beep()
                 Application.DoEvents()
             Loop
-            Do While lngtransferred < BytesWillRec
+            'A closed stream (Read gives 0) ends the transfer short of the declared size
+            Do While lngtransferred < BytesWillRec AndAlso intBytesRec > 0
                 'Read out all stream data
                 ReDim mBytes(mTCPData.ReceiveBufferSize)
                 intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
@@ -359,6 +362,7 @@ Public Class FTP
             ReDim mBytes(CInt(FileLen(strFN)))
             Dim fsMyFile As System.IO.FileStream = IO.File.OpenRead(strFN)
             intBytesRec = fsMyFile.Read(mBytes, 0, FileLen(strFN))
+            fsMyFile.Close()
             memFile.Write(mBytes, 0, mBytes.Length - 1)
             memFile.WriteTo(mDataStream)
             'Close stream
@@ -398,7 +402,7 @@ Public Class FTP
             'Copy stream data to the buffer 
             bteIn = memFile.ToArray()
             'Write a new file with that buffer 
-            Dim fsOut As System.IO.FileStream = System.IO.File.OpenWrite(strDest)
+            Dim fsOut As System.IO.FileStream = System.IO.File.Create(strDest)
             fsOut.Write(bteIn, 0, bteIn.Length)
             fsOut.Close()
             If Not strReply.Contains(vbLf & "226 ") AndAlso Me.GetResponse().Substring(0, 4) <> "226 " Then
@@ -456,6 +460,7 @@ Public Class FTP
             If strTmp.Substring(0, 4) <> "150 " Then
                 RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
             End If
+            Return strDir
 
         Catch ex As Exception
             RaiseEvent ErrorOccured(EC.DirListFailed, ex.ToString)
@@ -476,7 +481,7 @@ Public Class FTP
             lngtransferred = intBytesRec
 
             'BytesWillRec = 0 means data transfering till the end of stream
-            Do While BytesWillRec = 0 AndAlso mDataStream.DataAvailable
+            Do While BytesWillRec = 0 AndAlso intBytesRec > 0
                 'Read out all stream data
                 ReDim mBytes(mTCPData.ReceiveBufferSize)
                 intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)

@@ -180,38 +180,73 @@ Public Class DallazaTests
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' A listing, downloads and an upload against a loopback server that sends each transfer in two
+    ''' parts with a pause between them, as a slow network does, and closes the data connection at
+    ''' its end.
+    ''' </summary>
     <Fact>
-    Public Sub Ftp_DirListReturnsTheListing()
+    Public Sub Ftp_TransfersReadTheDataConnectionToItsEnd()
         Dim control As New TcpListener(IPAddress.Loopback, 0)
         Dim data As New TcpListener(IPAddress.Loopback, 0)
         control.Start()
         data.Start()
         Dim dataPort As Integer = CType(data.LocalEndpoint, IPEndPoint).Port
+        Dim listing As Byte() = Text.Encoding.ASCII.GetBytes("-rw-r--r-- 1 ftp ftp 10 Jan 1 2020 scale.diz" & vbCrLf)
+        Dim stored As New MemoryStream
         Dim server As New Thread(
             Sub()
                 Using c As TcpClient = control.AcceptTcpClient()
                     Dim reader As New StreamReader(c.GetStream())
                     Dim writer As New StreamWriter(c.GetStream()) With {.AutoFlush = True}
                     writer.Write("220 ready" & vbCrLf)
-                    reader.ReadLine()
-                    writer.Write(String.Format("227 Entering Passive Mode (127,0,0,1,{0},{1})", dataPort \ 256, dataPort Mod 256) & vbCrLf)
-                    Using d As TcpClient = data.AcceptTcpClient()
-                        reader.ReadLine()
-                        writer.Write("150 listing" & vbCrLf)
-                        Thread.Sleep(300)
-                        Dim listing As Byte() = Text.Encoding.ASCII.GetBytes("-rw-r--r-- 1 ftp ftp 10 Jan 1 2020 scale.diz" & vbCrLf)
-                        d.GetStream().Write(listing, 0, listing.Length)
-                    End Using
-                    Thread.Sleep(300)
-                    writer.Write("226 done" & vbCrLf)
-                    Thread.Sleep(300)
+                    Dim line As String = reader.ReadLine()
+                    Do While line IsNot Nothing AndAlso line <> "QUIT"
+                        If line = "PASV" Then
+                            writer.Write(String.Format("227 Entering Passive Mode (127,0,0,1,{0},{1})", dataPort \ 256, dataPort Mod 256) & vbCrLf)
+                        ElseIf line.StartsWith("LIST") OrElse line.StartsWith("RETR") OrElse line.StartsWith("STOR") Then
+                            Using d As TcpClient = data.AcceptTcpClient()
+                                writer.Write("150 sending" & vbCrLf)
+                                If line.StartsWith("STOR") Then
+                                    d.GetStream().CopyTo(stored)
+                                Else
+                                    Thread.Sleep(300)
+                                    d.GetStream().Write(listing, 0, 20)
+                                    Thread.Sleep(300)
+                                    d.GetStream().Write(listing, 20, listing.Length - 20)
+                                End If
+                            End Using
+                            Thread.Sleep(300)
+                            writer.Write("226 done" & vbCrLf)
+                        Else
+                            writer.Write("200 ok" & vbCrLf)
+                        End If
+                        line = reader.ReadLine()
+                    Loop
+                    writer.Write("221 bye" & vbCrLf)
                 End Using
             End Sub)
         server.IsBackground = True
         server.Start()
         Dim ftp As New Dallaza.FTP(IPAddress.Loopback, CType(control.LocalEndpoint, IPEndPoint).Port)
         Assert.True(ftp.Connected)
-        Assert.Equal("-rw-r--r-- 1 ftp ftp 10 Jan 1 2020 scale.diz" & vbCrLf, ftp.DirList(".."))
+        Assert.Equal(Text.Encoding.ASCII.GetString(listing), ftp.DirList(".."))
+        ' A download of unknown size over an older, longer file of the same name.
+        Dim target As String = Path.GetTempFileName()
+        File.WriteAllBytes(target, New Byte(99) {})
+        ftp.FtpGetFile("scale.diz", target, 0)
+        Assert.Equal(listing, File.ReadAllBytes(target))
+        ' A declared size larger than what comes ends with the data connection.
+        Dim download As Task = Task.Run(Sub() ftp.FtpGetFile("scale.diz", target, 1000))
+        Assert.True(download.Wait(10000))
+        Assert.Equal(listing, File.ReadAllBytes(target))
+        ' The uploaded file is free again for its program.
+        ftp.FtpPutFile(target, "copy.diz", listing.Length)
+        Assert.Equal(listing, stored.ToArray())
+        File.Open(target, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+        File.Delete(target)
+        Assert.Equal(Text.Encoding.ASCII.GetString(listing), ftp.FileDet("scale.diz"))
+        ftp.Close()
         server.Join(5000)
         control.Stop()
         data.Stop()
