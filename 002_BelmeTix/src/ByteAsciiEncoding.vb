@@ -246,9 +246,9 @@ Public Class ByteAsciiEncoding
         Dim d As String = "1.1"
         Dim dsep As String = "."
         Dim dres As Double = 0
-        ' Parsing "1.1" shows whether the current culture uses "." as its decimal separator. If
-        ' not, "." in the input is turned into ",".
-        If Not Double.TryParse(d, dres) Then
+        ' Parsing "1.1" shows whether the current culture uses "." as its decimal separator (one
+        ' that groups thousands with "." reads 11). If not, "." in the input is turned into ",".
+        If Not Double.TryParse(d, dres) OrElse dres <> 1.1 Then
             dsep = ","
             ByteAscii = ByteAscii.Replace(".", dsep)
         End If
@@ -401,8 +401,8 @@ Public Class ByteAsciiEncoding
     End Function
 
     Public Shared Function DoubleToBinaryString(ByVal val As Double, ByVal decimals10 As Integer, ByVal decimals2 As Integer) As String
-        ' The integer part must fit in Integer, or CInt throws an OverflowException.
-        Dim pint As Integer = CInt(Fix(val))
+        ' The integer part must fit in Long, or CLng throws an OverflowException.
+        Dim pint As Long = CLng(Fix(val))
         Dim pval As Double = val - pint
 
         Dim sint As String = IntToBinaryString(pint)

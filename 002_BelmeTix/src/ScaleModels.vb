@@ -56,9 +56,9 @@ Public Class ScaleModels
                                 Case "DESCRIPTION"
                                     ' With per-language child elements this builds a 2 x n array:
                                     ' row 0 holds the language and row 1 the text. For two entries
-                                    ' marked "en" and "it", Description(0,1) = "it". Plain text
-                                    ' gives a single column with an empty language.
-                                    If (field.FirstChild.HasChildNodes) Then
+                                    ' marked "en" and "it", Description(0,1) = "it". Plain text,
+                                    ' or none, gives a single column with an empty language.
+                                    If (field.FirstChild IsNot Nothing AndAlso field.FirstChild.HasChildNodes) Then
                                         Dim ind1 As Integer = 0
                                         For Each element As Xml.XmlNode In field.ChildNodes
                                             ' Every child element needs a language attribute;

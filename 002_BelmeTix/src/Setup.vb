@@ -527,8 +527,8 @@ Public Class Setup
     ''' <summary>
     ''' Writes element values back into m_Value and keeps the record layout of the current
     ''' m_Value. It first patches a flat hex copy, then slices it back into the original
-    ''' records. It returns False when m_Value is empty, or when nothing changed and force_write
-    ''' is off.
+    ''' records. It returns False when m_Value is empty, when nothing changed and force_write
+    ''' is off, or when its records do not parse (m_Value is then kept).
     ''' </summary>
     Public Function SaveElement(Optional ByVal force_write As Boolean = True) As Boolean
         Dim cou As Integer
@@ -611,9 +611,9 @@ Public Class Setup
                         ii += 2
                     End While
                 Catch ex As Exception
-                    ' Any parsing failure leaves totstr empty, and that empty string is what
-                    ' gets stored.
-                    totstr = ""
+                    ' Any parsing failure, such as a last record without CRLF, keeps m_Value as
+                    ' it was and returns False.
+                    Return False
                 End Try
                 m_Value = totstr
                 Return True
@@ -1651,6 +1651,8 @@ handle_frame:
                     str = str.Replace("+", "P")
                     str = str.Replace(" ", "_")
                     str = str.Replace("/", ":")
+                    str = str.Replace("(", "OB")
+                    str = str.Replace(")", "CB")
                     If myE.Number > 1 Then
                         If strconf < 0 Then strconf = 0
                         str += "_N" + strconf.ToString
@@ -1796,10 +1798,12 @@ handle_frame:
                                     last_elem_location = myE.Location
                                     tmploc = last_elem_location + myE.Dimension - 1
                                 End If
+                                ' A node whose value fails to convert counts as not found below,
+                                ' so its bytes are still filled and later locations stay aligned.
+                                fnd = True
                             Catch ex As Exception
                             End Try
 
-                            fnd = True
                             Exit For
                         End If
                     Next

@@ -76,6 +76,27 @@ Public Class BelmeTixInstrumentJobsTests
     End Sub
 
     ''' <summary>
+    ''' FSetup's Import of an XML file: a parameter whose name has parentheses is found under the
+    ''' node name that Export gives it, and its value is taken.
+    ''' </summary>
+    <Fact>
+    Public Sub Setup_ImportedFromXmlFindsItsParameters()
+        InstrumentsTests.Run(New CommCommandGotoSetup(mPort))
+        Dim su As Setup = ReadSetup()
+        Dim capacity As SetupElement = su.Elements.Cast(Of SetupElement).First(Function(e) e.Name = "Capacity")
+        capacity.Name = "Capacity (max)"
+        Dim exported As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(exported, "<SETUP><Capacity_OBmaxCB>200.00</Capacity_OBmaxCB></SETUP>")
+        Try
+            Assert.True(su.Import(exported))
+            Assert.True(su.LoadElement())
+            Assert.Equal("200.00", su.Elements.Cast(Of SetupElement).First(Function(e) e.Name.StartsWith("Capacity")).Value)
+        Finally
+            File.Delete(exported)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' FDatabase's send and receive of a table: the records sent are read back at their indexes,
     ''' and the indexes never written come back empty.
     ''' </summary>

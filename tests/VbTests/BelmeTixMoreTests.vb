@@ -137,7 +137,8 @@ Public Class BelmeTixMoreTests
 
     ''' <summary>
     ''' FScale's model list reads every driver file of Setups, Version.xml too, through
-    ''' ScaleModels.ReadVersionInfo; the installed version is still read afterwards.
+    ''' ScaleModels.ReadVersionInfo; the installed version is still read afterwards. A custom
+    ''' models.xml whose model has an empty description still loads.
     ''' </summary>
     <Fact>
     Public Sub ScaleModels_ReadVersionInfoLeavesVersionXmlReadable()
@@ -150,8 +151,14 @@ Public Class BelmeTixMoreTests
             Next
             Assert.Equal("STANDIN010203EN", vers)
             Assert.Equal("1.0.0", BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(setups, "Version.xml")).Version)
+            Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Customization", "Instruments"))
+            File.WriteAllText(Path.Combine(Application.StartupPath, "Customization", "Instruments", "models.xml"), "<MODELS><MODEL><NAME>PLAIN</NAME><DESCRIPTION/></MODEL></MODELS>")
+            Dim models As BelmeTix.ScaleModels.SModel() = New BelmeTix.ScaleModels(False).Models
+            Assert.Equal("PLAIN", models.Single().Name)
+            Assert.Equal("", models.Single().Description(1, 0))
         Finally
             File.Delete(Path.Combine(setups, "Version.xml"))
+            If Directory.Exists(Path.Combine(Application.StartupPath, "Customization")) Then Directory.Delete(Path.Combine(Application.StartupPath, "Customization"), True)
         End Try
     End Sub
 

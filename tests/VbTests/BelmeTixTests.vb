@@ -46,6 +46,15 @@ Public Class BelmeTixTests
         Assert.Equal(-1.5, ByteAsciiEncoding.BytesToFloatNumber(ByteAsciiEncoding.FloatDoubleToBytes("-1.5", 4)))
         Assert.Equal("0000000000000440", ByteAsciiEncoding.FloatDoubleToBytes("2.5", 8))
         Assert.Equal(-2.5, ByteAsciiEncoding.BytesToDoubleNumber(ByteAsciiEncoding.FloatDoubleToBytes("-2.5", 8)))
+        Assert.Equal(5000000000.0, ByteAsciiEncoding.BytesToDoubleNumber(ByteAsciiEncoding.FloatDoubleToBytes("5000000000", 8)))
+        ' A culture that writes decimals with "," and groups with "." reads "1.5" as 1.5 too.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal("0000C03F", ByteAsciiEncoding.FloatDoubleToBytes("1.5", 4))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     ''' <summary>
@@ -76,6 +85,10 @@ Public Class BelmeTixTests
         Dim s As New Setup With {.Value = "S20800000001020304FF" & vbCrLf}
         Assert.True(s.SaveElement())
         Assert.Equal("S20800000001020304ED" & vbCrLf, s.Value)
+        ' A last record without CRLF leaves the setup as it was.
+        s.Value = "S20800000001020304ED" & vbCrLf & "S20800000401020304E9"
+        Assert.False(s.SaveElement())
+        Assert.Equal("S20800000001020304ED" & vbCrLf & "S20800000401020304E9", s.Value)
     End Sub
 
 End Class
