@@ -178,8 +178,11 @@ Partial Public Class CaToolForm
                                           Optional ByVal _
                                           IncludeCalibrationData As Boolean = True) As Boolean
 
+        ' Any failed command makes the result False, but the following ones are still sent.
+        Dim RetVal As Boolean = PlatformSelect(PlIdx, False)
+
         ' If platform switch succsessful transmit platform data
-        If PlatformSelect(PlIdx, False) Then
+        If RetVal Then
 
             ' If platform type has been modified, transmit the new value
             If m_SetupDataEdited.PlatformType(PlIdx) <> m_SetupDataReceived.PlatformType(PlIdx) Then
@@ -187,50 +190,50 @@ Partial Public Class CaToolForm
                 ' Only fields that differ from m_SetupDataReceived are sent, so that copy must
                 ' match what the instrument holds. Each field is sent on its own, and a failed
                 ' command does not stop the following ones.
-                VerifyTxOk( _
+                RetVal = VerifyTxOk( _
                     Connection.TxAndWaitOk("CHTYPE", CInt(m_SetupDataEdited.PlatformType(PlIdx))) _
-                )
+                ) And RetVal
             End If
 
 
             ' If channel number has been modified, transmit the new value
             If m_SetupDataEdited.ChannelCount(PlIdx) <> m_SetupDataReceived.ChannelCount(PlIdx) Then
 
-                VerifyTxOk( _
+                RetVal = VerifyTxOk( _
                     Connection.TxAndWaitOk("CHNUM", m_SetupDataEdited.ChannelCount(PlIdx)) _
-                )
+                ) And RetVal
             End If
 
             ' If weight unit has been modified, transmit the new value
             If m_SetupDataEdited.WeightUnit(PlIdx) <> m_SetupDataReceived.WeightUnit(PlIdx) Then
 
-                VerifyTxOk( _
+                RetVal = VerifyTxOk( _
                     Connection.TxAndWaitOk("UM", m_SetupDataEdited.WeightUnit(PlIdx)) _
-                )
+                ) And RetVal
             End If
 
             ' If decimal digit number has been modified, transmit the new value
             If m_SetupDataEdited.DecimalCount(PlIdx, False) <> m_SetupDataReceived.DecimalCount(PlIdx, False) Then
 
-                VerifyTxOk( _
+                RetVal = VerifyTxOk( _
                     Connection.TxAndWaitOk("DECPOS", m_SetupDataEdited.DecimalCount(PlIdx, False)) _
-                )
+                ) And RetVal
             End If
 
             ' If calibration zone has been modified, transmit the new value
             If m_SetupDataEdited.CalZoneG(PlIdx) <> m_SetupDataReceived.CalZoneG(PlIdx) Then
 
-                VerifyTxOk( _
+                RetVal = VerifyTxOk( _
                     Connection.TxAndWaitOk("CALZONE", m_SetupDataEdited.CalZoneG(PlIdx)) _
-                )
+                ) And RetVal
             End If
 
             ' If multirange has been modified, transmit the new value
             If m_SetupDataEdited.Multirange(PlIdx) <> m_SetupDataReceived.Multirange(PlIdx) Then
 
-                VerifyTxOk( _
+                RetVal = VerifyTxOk( _
                     Connection.TxAndWaitOk("MULRANGE", m_SetupDataEdited.Multirange(PlIdx)) _
-                )
+                ) And RetVal
             End If
 
             ' If filtering parameters have been modified, transmit the new values
@@ -241,25 +244,27 @@ Partial Public Class CaToolForm
                     Connection.TxAndWaitOk("RATE", m_SetupDataEdited.FilterRate(PlIdx)) _
                 ) Then
 
-                    VerifyTxOk( _
+                    RetVal = VerifyTxOk( _
                         Connection.TxAndWaitOk("TRIM", _
                                                m_SetupDataEdited.FilterWindowSize(PlIdx), _
                                                m_SetupDataEdited.FilterAverageSize(PlIdx), _
                                                m_SetupDataEdited.FilterPitSize(PlIdx) _
-                    ))
-
+                    )) And RetVal
+                Else
+                    RetVal = False
                 End If
             End If
 
             ' Transmit ranges and divisions for this platform
-            TxRange(PlIdx)
+            RetVal = TxRange(PlIdx) And RetVal
 
             ' Transmit calibration data if requested by caller
             If IncludeCalibrationData Then
 
-                TransmitCalibrationData(m_SetupDataEdited, PlIdx)
+                RetVal = TransmitCalibrationData(m_SetupDataEdited, PlIdx) And RetVal
             End If
         End If
+        Return RetVal
     End Function
 
 
@@ -323,9 +328,10 @@ Partial Public Class CaToolForm
             If SetupDataSrc(i) Then
 
                 ' Calibration data is sent only when IsCalibrationDataValid holds for that
-                ' platform, whatever IncludeCalibrationData says.
-                TransmitPlatformData(SetupDataSrc, i, IncludeCalibrationData _
-                    And CBool(SetupDataSrc.IsCalibrationDataValid(i)))
+                ' platform, whatever IncludeCalibrationData says. A failed platform makes the result
+                ' False.
+                If Not TransmitPlatformData(SetupDataSrc, i, IncludeCalibrationData _
+                    And CBool(SetupDataSrc.IsCalibrationDataValid(i))) Then RetVal = False
             End If
         Next 'i
 
@@ -335,9 +341,7 @@ Partial Public Class CaToolForm
 
         ' USEZONE applies to all platforms and is sent once, after the platform loop and the
         ' restored selection.
-        RetVal = VerifyTxOk(Connection.TxAndWaitOk("USEZONE", m_SetupDataEdited.UseZoneG))
-
-        If Not RetVal Then
+        If Not VerifyTxOk(Connection.TxAndWaitOk("USEZONE", m_SetupDataEdited.UseZoneG)) Then
             Connection.PeriodicRequestResume()
             Return False
         End If
