@@ -143,6 +143,7 @@ Public Class BelmeTixMoreTests
     <Fact>
     Public Sub ScaleModels_ReadVersionInfoLeavesVersionXmlReadable()
         Dim setups As String = Path.Combine(Application.StartupPath, "Setups")
+        Dim custom As String = Path.Combine(Application.StartupPath, "Customization")
         File.WriteAllText(Path.Combine(setups, "Version.xml"), "<XMLVersionFile><Version>1.0.0</Version></XMLVersionFile>")
         Try
             Dim vers As String = "", mver As String = "", lang As String = "", update As Boolean
@@ -151,14 +152,14 @@ Public Class BelmeTixMoreTests
             Next
             Assert.Equal("STANDIN010203EN", vers)
             Assert.Equal("1.0.0", BelmeTix.XMLVersionFile.DeserializeXMLFileVersion(Path.Combine(setups, "Version.xml")).Version)
-            Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Customization", "Instruments"))
-            File.WriteAllText(Path.Combine(Application.StartupPath, "Customization", "Instruments", "models.xml"), "<MODELS><MODEL><NAME>PLAIN</NAME><DESCRIPTION/></MODEL></MODELS>")
+            Directory.CreateDirectory(Path.Combine(custom, "Instruments"))
+            File.WriteAllText(Path.Combine(custom, "Instruments", "models.xml"), "<MODELS><MODEL><NAME>PLAIN</NAME><DESCRIPTION/></MODEL></MODELS>")
             Dim models As BelmeTix.ScaleModels.SModel() = New BelmeTix.ScaleModels(False).Models
             Assert.Equal("PLAIN", models.Single().Name)
             Assert.Equal("", models.Single().Description(1, 0))
         Finally
             File.Delete(Path.Combine(setups, "Version.xml"))
-            If Directory.Exists(Path.Combine(Application.StartupPath, "Customization")) Then Directory.Delete(Path.Combine(Application.StartupPath, "Customization"), True)
+            If Directory.Exists(custom) Then Directory.Delete(custom, True)
         End Try
     End Sub
 
